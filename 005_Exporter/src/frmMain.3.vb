@@ -100,7 +100,7 @@ Partial Public Class frmMain
                     Dim objCatJson As String = JsonConvert.SerializeObject(objCreateCategories, Formatting.Indented)
                     Dim jsonAnswer As String = SendJson(GetSettings("categoriesurl", ""), objCatJson, "POST")
 
-                    Dim objAnswer As APIStandardResponse = JsonConvert.DeserializeObject(jsonAnswer, GetType(APIStandardResponse))
+                    Dim objAnswer As APIResponseStatus = JsonConvert.DeserializeObject(jsonAnswer, GetType(APIResponseStatus))
                     Select Case objAnswer.ResponseStatus.Code
                         Case APICodes.Success
                             WriteInfoLog("Finished creating categories successfully.")
@@ -220,7 +220,7 @@ Partial Public Class frmMain
                                 Dim objCatFilterJson As String = JsonConvert.SerializeObject(objCreateFilter, Formatting.Indented)
                                 Dim jsonCatFilterAnswer As String = SendJson(GetSettings("filtersurl", ""), objCatFilterJson, "POST")
 
-                                Dim objCatFilterAnswer As APICreateFilterResponse = JsonConvert.DeserializeObject(jsonCatFilterAnswer, GetType(APICreateFilterResponse))
+                                Dim objCatFilterAnswer As APIResponseStatus = JsonConvert.DeserializeObject(jsonCatFilterAnswer, GetType(APIResponseStatus))
                                 Select Case objCatFilterAnswer.ResponseStatus.Code
                                     Case APICodes.Success
                                         WriteInfoLog("Finished creating filter successfully.")
@@ -327,7 +327,7 @@ Partial Public Class frmMain
                 Dim objCatFilterJson As String = JsonConvert.SerializeObject(objCreateFilter, Formatting.Indented)
                 Dim jsonCatFilterAnswer As String = SendJson(GetSettings("filtersurl", ""), objCatFilterJson, "POST")
 
-                Dim objCatFilterAnswer As APICreateFilterResponse = JsonConvert.DeserializeObject(jsonCatFilterAnswer, GetType(APICreateFilterResponse))
+                Dim objCatFilterAnswer As APIResponseStatus = JsonConvert.DeserializeObject(jsonCatFilterAnswer, GetType(APIResponseStatus))
                 Select Case objCatFilterAnswer.ResponseStatus.Code
                     Case APICodes.Success
                         WriteInfoLog("Finished creating filter successfully.")
@@ -440,12 +440,12 @@ Partial Public Class frmMain
         Visible = True
         Me.WindowState = FormWindowState.Normal
     End Sub
-    Private Sub frmMain_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub frmMain_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         ' Keep the form running, hide it from the screen.
         e.Cancel = True
         Visible = False
     End Sub
-    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         backProcess = New BackgroundWorker
         backLoginProcess = New BackgroundWorker
         Visible = False ' Comment out during debug

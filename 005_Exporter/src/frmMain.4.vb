@@ -230,8 +230,9 @@ Partial Public Class frmMain
         ' strPath is the application base directory and is joined without a separator, so it must
         ' end with one.
         If File.Exists(strPath & "FileSettings.xml") = False Then
-            ' exportArray must already be allocated by the caller. Nothing here resizes it, and
-            ' the loops below write one slot per name or argument.
+            ' exportArray gets one slot per profile: here the first table, below one per name or
+            ' argument.
+            ReDim exportArray(0)
             exportArray(0) = 0
             backProcess.RunWorkerAsync()
             Exit Sub
@@ -241,6 +242,7 @@ Partial Public Class frmMain
             If args.Length = 1 Then
                 'there are no args - run from files
                 counter = 0
+                ReDim exportArray(dsettingsTable.Tables(0).Rows.Count - 1)
                 WriteInfoLog("Processing all files on FileSettings.xml:  ")
                 For Each strRow As DataRow In dsettingsTable.Tables(0).Rows
                     exportArray(counter) = strRow("name")
@@ -248,6 +250,7 @@ Partial Public Class frmMain
                 Next
             Else
                 Dim X As Integer = 0
+                ReDim exportArray(args.Length - 2)
                 ' Index 0 is the executable path, so config names start at index 1.
                 For i As Integer = 1 To args.Length - 1
                     exportArray(X) = args(i)
@@ -268,10 +271,10 @@ Partial Public Class frmMain
         End If
         Dim strMessage As String = ""
         Dim webReturnMessage As String
-        Dim loginStatus As APILoginResponseStatus
+        Dim loginStatus As GPCommon.APILoginResponse
         ' Without a "plugin" setting, the licence is checked for pluginId "generic".
         webReturnMessage = SendJson(HttpUtility.UrlPathEncode(GetSettings("authorizeurl", "") & "?pluginId=" & IIf(GetSettings("plugin", "") = "", "generic", GetSettings("plugin", ""))), "", "GET")
-        loginStatus = Newtonsoft.Json.JsonConvert.DeserializeObject(webReturnMessage, GetType(APILoginResponseStatus))
+        loginStatus = Newtonsoft.Json.JsonConvert.DeserializeObject(webReturnMessage, GetType(GPCommon.APILoginResponse))
 
         Select Case loginStatus.ResponseStatus.Code
             Case GPAPILoginResponse.LoginDenied

@@ -22,7 +22,7 @@ Partial Public Class frmMain
 
 
     Private dsSettings As DataSet
-    Private Shared log As ILog
+    Private Shared log As ILog = LogManager.GetLogger(System.Reflection.MethodBase.GetCurrentMethod().DeclaringType)
     Private sColToRows As String
     Public IsToMap As Object
     Private pBackupFolderName As String

@@ -13,7 +13,7 @@ Partial Public Class frmMain
     Private pWebServiceFileName As String
     Private pWebServiceFileStaticName As String
     Public DataTypeAsString As String
-    Private RemoveCols As Collection
+    Private RemoveCols As New Collection
     Public logText As String
 
     ''' <summary>
