@@ -117,7 +117,7 @@ Public Class ProcessHandler
         inventoryItemsFilePath = strDirPath + "\" + IIf(GetSettings("inventory_items_file") = "", "inventory_items.csv", GetSettings("inventory_items_file"))
         ' run_exe_path is joined onto the export directory as it is and is not resolved through
         ' GetFilePath.
-        runExePath = strDirPath + "\" + IIf(GetSettings("run_exe_path") = "", ".\exporter\Exporter.exe", GetSettings("run_exe_path"))
+        runExePath = strDirPath + "\" + IIf(GetSettings("run_exe_path", ".\exporter\Exporter.exe") = "", ".\exporter\Exporter.exe", GetSettings("run_exe_path"))
     End Sub
     Public Sub ExportPerItemPriceLevels()
         ExportFile("per_item_prices")
@@ -223,6 +223,29 @@ Public Class ProcessHandler
         Dim tblColumns As New Collection
 
         Dim respXML As String = QBXMLQuery("GeneralSummaryReportQueryRq", "lots")
+        xdocResult.LoadXml(respXML)
+
+        ' Read like the aging report: ColDesc titles by colID (colID 1 is the row label), one row
+        ' per DataRow, the RowData value as ItemName.
+        rgNodes = xdocResult.GetElementsByTagName("ColDesc")
+        For Each xnCol As XmlNode In rgNodes
+            If xnCol.Attributes.GetNamedItem("colID").InnerText <> "1" Then
+                tblColumns.Add(xnCol.ChildNodes.Item(0).Attributes.GetNamedItem("value").InnerText, xnCol.Attributes.GetNamedItem("colID").InnerText)
+            End If
+        Next
+
+        rgNodes = xdocResult.GetElementsByTagName("DataRow")
+        For Each xnRow As XmlNode In rgNodes
+            Dim tmpRow As DataRow = tblResults.Rows.Add
+            For Each xnCol As XmlNode In xnRow.ChildNodes
+                If xnCol.Name = "RowData" Then
+                    AddColumnOrValue(tmpRow, tblColumns, "ItemName", xnCol.Attributes.GetNamedItem("value").InnerText)
+                End If
+                If xnCol.Name = "ColData" AndAlso xnCol.Attributes.GetNamedItem("colID").InnerText <> "1" Then
+                    AddColumnOrValue(tmpRow, tblColumns, tblColumns(xnCol.Attributes.GetNamedItem("colID").InnerText), xnCol.Attributes.GetNamedItem("value").InnerText)
+                End If
+            Next
+        Next
 
         Return tblResults
     End Function
@@ -639,11 +662,11 @@ Public Class ProcessHandler
 
         rgNodes = xdocResult.GetElementsByTagName("ColDesc")
         For Each xnCol As XmlNode In rgNodes
-            If xnCol.Attributes.Item("colID").InnerText <> "1" Then
+            If xnCol.Attributes.GetNamedItem("colID").InnerText <> "1" Then
                 ' tblColumns maps each colID to its column title, skipping colID 1, the row label
                 ' column. AddColumnOrValue later adds title-keyed entries to the same Collection,
                 ' so it holds both kinds of key.
-                tblColumns.Add(xnCol.ChildNodes.Item(0).Attributes.Item("value").InnerText, xnCol.Attributes.Item("colID").InnerText)
+                tblColumns.Add(xnCol.ChildNodes.Item(0).Attributes.GetNamedItem("value").InnerText, xnCol.Attributes.GetNamedItem("colID").InnerText)
             End If
         Next
 
@@ -654,13 +677,13 @@ Public Class ProcessHandler
             Dim tmpRow As DataRow = tblResults.Rows.Add
             For Each xnCol As XmlNode In xnRow.ChildNodes
                 If xnCol.Name = "RowData" Then
-                    AddColumnOrValue(tmpRow, tblColumns, "CustomerName", xnCol.Attributes.Item("value").InnerText)
+                    AddColumnOrValue(tmpRow, tblColumns, "CustomerName", xnCol.Attributes.GetNamedItem("value").InnerText)
                 End If
                 If xnCol.Name = "ColData" Then
-                    If xnCol.Attributes.Item("colID").InnerText <> "1" Then
+                    If xnCol.Attributes.GetNamedItem("colID").InnerText <> "1" Then
                         ' The colID of each ColData is looked up to get the title taken from
                         ' ColDesc above.
-                        AddColumnOrValue(tmpRow, tblColumns, tblColumns(xnCol.Attributes.Item("colID").InnerText), xnCol.Attributes.Item("value").InnerText)
+                        AddColumnOrValue(tmpRow, tblColumns, tblColumns(xnCol.Attributes.GetNamedItem("colID").InnerText), xnCol.Attributes.GetNamedItem("value").InnerText)
                     End If
                 End If
             Next
@@ -688,7 +711,7 @@ Public Class ProcessHandler
             Dim tmpNode As XmlNode = xnRow.ParentNode
             ' Scan main invoice data
             For Each xnCol As XmlNode In tmpNode.ChildNodes
-                If xnCol.InnerText = "InvoiceLineRet" Then
+                If xnCol.Name = "InvoiceLineRet" Then
                     Continue For
                 End If
 
@@ -814,7 +837,7 @@ Public Class ProcessHandler
             Dim tmpNode As XmlNode = xnRow.ParentNode
             ' Scan main credit memo data
             For Each xnCol As XmlNode In tmpNode.ChildNodes
-                If xnCol.InnerText = "CreditMemoLineRet" Then
+                If xnCol.Name = "CreditMemoLineRet" Then
                     Continue For
                 End If
 
@@ -857,8 +880,8 @@ Public Class ProcessHandler
         rgNodes = xdocResult.GetElementsByTagName("ColDesc")
 
         For Each xnCol As XmlNode In rgNodes
-            If xnCol.Attributes.Item("colID").InnerText <> "1" Then
-                tblColumns.Add(xnCol.ChildNodes.Item(0).Attributes.Item("value").InnerText, xnCol.Attributes.Item("colID").InnerText)
+            If xnCol.Attributes.GetNamedItem("colID").InnerText <> "1" Then
+                tblColumns.Add(xnCol.ChildNodes.Item(0).Attributes.GetNamedItem("value").InnerText, xnCol.Attributes.GetNamedItem("colID").InnerText)
             End If
         Next
 
@@ -874,18 +897,18 @@ Public Class ProcessHandler
                     ' read, which relies on RowData preceding the ColData elements. lastCustomer
                     ' starts as Nothing, which VB compares as an empty string, so the first named
                     ' customer starts at 1.
-                    If lastCustomer <> xnCol.Attributes.Item("value").InnerText Then
+                    If lastCustomer <> xnCol.Attributes.GetNamedItem("value").InnerText Then
                         sameCustomer = 1
                     Else
                         sameCustomer = sameCustomer + 1
                     End If
-                    AddColumnOrValue(tmpRow, tblColumns, "CustomerName", xnCol.Attributes.Item("value").InnerText)
-                    lastCustomer = xnCol.Attributes.Item("value").InnerText
+                    AddColumnOrValue(tmpRow, tblColumns, "CustomerName", xnCol.Attributes.GetNamedItem("value").InnerText)
+                    lastCustomer = xnCol.Attributes.GetNamedItem("value").InnerText
                 End If
                 If xnCol.Name = "ColData" Then
-                    If xnCol.Attributes.Item("colID").InnerText <> "1" Then
-                        If tblColumns(xnCol.Attributes.Item("colID").InnerText) = "Date" Then
-                            Dim newDt As Date = CDate(xnCol.Attributes.Item("value").InnerText)
+                    If xnCol.Attributes.GetNamedItem("colID").InnerText <> "1" Then
+                        If tblColumns(xnCol.Attributes.GetNamedItem("colID").InnerText) = "Date" Then
+                            Dim newDt As Date = CDate(xnCol.Attributes.GetNamedItem("value").InnerText)
                             ' Adds one minute per consecutive row of the same customer. A run of
                             ' three rows for a date-only value D becomes D 00:01:00, D 00:02:00
                             ' and D 00:03:00. The count restarts at 1 whenever the customer name
@@ -894,9 +917,9 @@ Public Class ProcessHandler
                             ' The invariant culture fixes the output as month/day/year with a
                             ' 24-hour time, whatever the machine's regional settings are.
                             newDtStr = newDt.ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
-                            AddColumnOrValue(tmpRow, tblColumns, tblColumns(xnCol.Attributes.Item("colID").InnerText), newDtStr)
+                            AddColumnOrValue(tmpRow, tblColumns, tblColumns(xnCol.Attributes.GetNamedItem("colID").InnerText), newDtStr)
                         Else
-                            AddColumnOrValue(tmpRow, tblColumns, tblColumns(xnCol.Attributes.Item("colID").InnerText), xnCol.Attributes.Item("value").InnerText)
+                            AddColumnOrValue(tmpRow, tblColumns, tblColumns(xnCol.Attributes.GetNamedItem("colID").InnerText), xnCol.Attributes.GetNamedItem("value").InnerText)
                         End If
                     End If
                 End If

@@ -146,6 +146,9 @@ Public Class frmMain
         ' DoWork handles one entry per run. RunWorkerCompleted starts the worker again for the
         ' next entry.
         Dim filetoProcess = exportArray(exportCounter)
+        ' The counter advances before the export, so later exports still run after a failed export
+        ' or a failed send. RunWorkerCompleted reads the new value to find the next entry.
+        exportCounter = exportCounter + 1
 
         If qbProcess.ExportFile(filetoProcess) Then
 
@@ -172,9 +175,6 @@ Public Class frmMain
 
         End If
 
-        ' The counter advances even after a failed export, so later exports still run.
-        ' RunWorkerCompleted reads the new value to find the next entry.
-        exportCounter = exportCounter + 1
     End Sub
 
     Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
