@@ -250,7 +250,7 @@ Public Class Main
         End Using
     End Function
     Public Function GetExportFileName(ByVal ObjectName As String, ByVal SettingsTable As Data.DataTable, Optional ByVal IsStatic As Boolean = False, Optional ByVal RunAsService As Boolean = True, Optional ByVal RemoveSpaces As Boolean = False) As String
-        Dim strFile4Export As String = GetFileFullName(ObjectName, "root_client_files_directory", "csv", SettingsTable, IsStatic, RunAsService, False)
+        Dim strFile4Export As String = GetFileFullName(ObjectName, "root_client_files_directory", "csv", SettingsTable, IsStatic, RunAsService, RemoveSpaces)
         Return strFile4Export
     End Function
 
@@ -320,8 +320,8 @@ Public Class Main
     End Function
 
     Public Function GetClientFolder(ByVal RootDirectoryKey As String, ByVal SettingsTable As DataTable, Optional ByVal RunAsService As Boolean = True) As String
-        objSettings.RunAsService = RunAsService
         objSettings.SettingTable = SettingsTable
+        objSettings.RunAsService = RunAsService
         Dim rootDirectory As String = objSettings.GetSettings(RootDirectoryKey, curPath)
         Dim partnerDirectory As String = objSettings.GetSettings("partner_directory")
         Dim applicationDirectory As String = objSettings.GetSettings("application_directory")
@@ -413,8 +413,8 @@ Public Class Main
     End Function
 
     Public Sub DataTableToCSV(ByVal table As DataTable, ByVal filename As String, ByVal SettingsTable As DataTable, Optional ByVal RunAsService As Boolean = True, Optional ByVal EncodeUTF8 As Boolean = False)
-        objSettings.RunAsService = RunAsService
         objSettings.SettingTable = SettingsTable
+        objSettings.RunAsService = RunAsService
         Dim writer As StreamWriter
         Dim strDelim As String = IIf(objSettings.GetSettings("delim") = "", "44", objSettings.GetSettings("delim"))
         If EncodeUTF8 Then
@@ -495,9 +495,7 @@ Public Class Main
         Dim view As DataView = New DataView(SettingTable, "", "key", DataViewRowState.CurrentRows)
         Dim idx As Int32 = view.Find(sKey)
         If idx > -1 Then
-            If Not IsDBNull(view(idx).Item("value")) Then
-                view(idx).Item("value") = sValue.Replace(vbCrLf, "").Trim
-            End If
+            view(idx).Item("value") = sValue.Replace(vbCrLf, "").Trim
         Else
             SettingTable.Rows.Add(sKey, sValue)
             SettingTable.AcceptChanges()
@@ -511,6 +509,8 @@ Public Class Main
 
         Dim strTarget, strSource As String
         For Each rowNewMapping As DataRow In dtNewMapping.Rows
+            strTarget = Nothing
+            strSource = Nothing
             If rowNewMapping.Item("TargetCustomName") <> "" Or rowNewMapping.Item("TargetFixedName") <> "" Then
                 If rowNewMapping.Item("TargetFixedName") <> "" Then
                     strTarget = rowNewMapping.Item("TargetFixedName")
@@ -684,6 +684,8 @@ Public Class Main
             strIsCustom = ""
             strIsConst = ""
             strDataTypeId = ""
+            strTarget = Nothing
+            strSource = Nothing
             If rowNewMapping.Item("TargetCustomName") <> "" Or rowNewMapping.Item("TargetFixedName") <> "" Then
                 If rowNewMapping.Item("TargetFixedName") <> "" Then
                     strTarget = rowNewMapping.Item("TargetFixedName")

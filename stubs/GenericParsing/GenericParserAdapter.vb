@@ -10,7 +10,7 @@ Public Class GenericParserAdapter
     Public Property ColumnDelimiter As Char = ","c
     Public Property ColumnWidths As Integer()
     Public Property TextQualifier As Char = """"c
-    Public Property CommentCharacter As Char
+    Public Property CommentCharacter As Char = "#"c
     Public Property TrimResults As Boolean
     Public Property FirstRowHasHeader As Boolean
     Public Property IncludeFileLineNumber As Boolean
@@ -73,7 +73,8 @@ Public Class GenericParserAdapter
         dt.Columns.Add(unique)
     End Sub
 
-    ' Each record with the file line it starts on; comment and empty lines are left out.
+    ' Each record with the file line it starts on; comment and empty lines are left out (a line
+    ' starting with CommentCharacter, "#" unless the caller sets another or Nothing).
     Private Function ReadRecords(ByVal text As String) As List(Of KeyValuePair(Of Integer, List(Of String)))
         Dim records As New List(Of KeyValuePair(Of Integer, List(Of String)))
         Dim pos As Integer = 0
@@ -109,6 +110,7 @@ Public Class GenericParserAdapter
 
     Private Function ReadFixed(ByVal text As String, ByRef pos As Integer, ByRef line As Integer) As List(Of String)
         Dim raw As String = SkipLine(text, pos, line)
+        If raw = "" Then Return Nothing
         Dim values As New List(Of String)
         Dim start As Integer = 0
         For Each width As Integer In ColumnWidths
