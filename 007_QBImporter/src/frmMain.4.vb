@@ -304,7 +304,7 @@ Partial Public Class frmMain
     End Function
 
     ''' <summary>
-    ''' Writes each header "custom_" mapping to the sales order sTxnID as its own DataExtMod
+    ''' Writes each header "custom_" mapping to the transaction sTxnID as its own DataExtMod
     ''' request, skipping empty values.
     ''' </summary>
     Private Sub UpdateTxnCustomFields(ByVal rowHeader As DataRow, ByVal dtMappingHeaders As DataTable)
@@ -330,7 +330,8 @@ Partial Public Class frmMain
                         msgSetRequest.ClearRequests()
                         Dim DataExtMod As IDataExtMod = msgSetRequest.AppendDataExtModRq
                         DataExtMod.OwnerID.SetValue("0")
-                        DataExtMod.ORListTxn.TxnDataExt.TxnDataExtType.SetValue(ENTxnDataExtType.tdetSalesOrder)
+                        ' The record type follows the transaction just added, e.g. "Credit Memo" -> tdetCreditMemo.
+                        DataExtMod.ORListTxn.TxnDataExt.TxnDataExtType.SetValue([Enum].Parse(GetType(ENTxnDataExtType), "tdet" & trnType.Replace(" ", "")))
                         DataExtMod.ORListTxn.TxnDataExt.TxnID.SetValue(sTxnID)
                         DataExtMod.DataExtName.SetValue(CustomFieldName)
                         DataExtMod.DataExtValue.SetValue(strPutValue)

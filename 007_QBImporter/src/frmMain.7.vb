@@ -86,7 +86,7 @@ Partial Public Class frmMain
                             Dim addDis As IDiscountLineAdd
                             ' The discount line is only created when a percent is mapped, so
                             ' invoices without one carry no discount line.
-                            addDis = objInvoice.DiscountLineAdd.ORDiscountLineAdd
+                            addDis = objInvoice.DiscountLineAdd
                             addDis.ORDiscountLineAdd.RatePercent.SetValue(Value)
                         End If
                     Case "SalesRep"

@@ -77,7 +77,7 @@ Partial Public Class frmMain
                     Case "DiscPercent"
                         If Not expressionValue = ("") Then
                             Dim oRDiscountLineAdd As IDiscountLineAdd
-                            oRDiscountLineAdd = SalesReceiptAdd.DiscountLineAdd.ORDiscountLineAdd
+                            oRDiscountLineAdd = SalesReceiptAdd.DiscountLineAdd
                             oRDiscountLineAdd.ORDiscountLineAdd.RatePercent.SetValue(CDbl(expressionValue))
                         End If
                     Case "SalesRep"

@@ -162,8 +162,8 @@ Partial Public Class frmMain
             Me.Visible = False
             Try
                 Me.Text = Me.Text & "   Version: " & My.Application.Info.Version.ToString
-                SaveBellatroIdFile("", "", "wrntyidfile", "\wrntyid.xml")
-                SaveBellatroIdFile("", "", "trn_wrntyidfile", "\trn_wrntyid.xml")
+                SaveWrntyIdFile("", "", "wrntyidfile", "\wrntyid.xml")
+                SaveWrntyIdFile("", "", "trn_wrntyidfile", "\trn_wrntyid.xml")
                 NotifyIcon1.Icon = Me.Icon
                 ' Any running QBExporter process is killed before ProcessFiles opens the
                 ' QuickBooks session. Kill does not wait for the process to exit.
@@ -207,6 +207,8 @@ Partial Public Class frmMain
         Try
             ' Errors are only logged at debug level. The DataSet is then left without the expected
             ' tables, and the caller's Tables(0) throws inside its per-file Try.
+            ' The DataSet is kept across files and ReadXml appends, so the rows read before are dropped.
+            dsMapping.Clear()
             dsMapping.ReadXml(System.AppDomain.CurrentDomain.BaseDirectory & fileName & ".xml")
         Catch ex As Exception
             WriteDebugLog("problem in readin gone of the mapping xml files. details: " & ex.ToString)
@@ -229,7 +231,7 @@ Partial Public Class frmMain
             OnlineSettingsTbl = OnlineFullDataSet.Tables("settings_table")
         End If
 
-        Dim di As New IO.DirectoryInfo(GetFilePath(GetSettings("folder", "")))
+        Dim di As IO.DirectoryInfo
         Dim dsActiveHead As New DataSet()
         Dim dsActiveItem As New DataSet()
         Dim dsAccount As New DataSet()
@@ -237,6 +239,7 @@ Partial Public Class frmMain
 
         Dim sExt As String = GetSettings("extension", "xml")
         Try
+            di = New IO.DirectoryInfo(GetFilePath(GetSettings("folder", "")))
             If Not RunFromOnline Then
                 Dim aryFi As IO.FileInfo() = di.GetFiles("*." & sExt)
                 ' QuickBooks is only connected when at least one file with the extension exists.
@@ -261,12 +264,14 @@ Partial Public Class frmMain
                                 ' while loading.
                                 dom.XmlResolver = Nothing
                                 dom.Load(fi.FullName)
+                                dsFull.ReadXml(fi.FullName)
                                 AddUpdateCustomer(dom)
                             Else
                                 dsFull.ReadXml(fi.FullName)
                                 Dim BPtable, SPtable As DataTable
                                 BPtable = dsFull.Tables(0)
                                 SPtable = dsAccount.Tables(0)
+                                InternalID = If(BPtable.Columns.Contains("BellatroID"), "BellatroID", "InternalID")
                                 If BPtable.Rows.Count > 0 Then
                                     AddUpdateCustomerFromDataRow(BPtable.Rows(0), SPtable)
                                 End If
@@ -309,7 +314,7 @@ Partial Public Class frmMain
                                 dsActivities1.ReadXml(fi.FullName)
                                 Dim tblActivities1 As DataTable = dsActivities1.Tables(0)
                                 Dim tblMapping As DataTable = dsActivities.Tables(0)
-                                AddNewPayment(tblActivities1, tblMapping)
+                                allOk = AddNewPayment(tblActivities1, tblMapping)
                                 AddProcessDate(dsActivities1, fi.FullName)
                                 If allOk Then
                                     HandleFileAfterProcess(fi.FullName)
