@@ -130,14 +130,14 @@ Public Class frmMain_4
         Try
             ' Failures are checked before any bar update, so a failed step shows the error text
             ' instead of progress.
-            If qbHandlerExport.processStatus = ProcessStatus.Failed Then
+            If qbHandlerExport.processStatus = ProcessHandler.statusCodes.ErrorStop Then
                 lblError.Text = "Error while exporting from QB. Please contact support."
                 SendNotification("Auto-Message from QB Wizard: error while exporting , User: " & strUser & vbCrLf _
                                  & qbHandlerExport.logText)
                 Exit Sub
             End If
 
-            If objExport.processStatus = ProcessStatus.Failed Then
+            If objExport.processStatus = Exporter.statusCodes.ErrorStop Then
                 lblError.Text = "Error while uploading data. Please contact support."
                 SendNotification("Auto-Message from QB Wizard: error while uploading , User: " & strUser & vbCrLf _
                                  & objExport.logText)

@@ -1,0 +1,31 @@
+' The wizard's last step, shown by frmMain_4 when the first export and upload are done; Finish ends the wizard.
+Public Class frmMain_5
+    Inherits System.Windows.Forms.Form
+    Friend WithEvents lblDone As New Label
+    Friend WithEvents btnFinish As New Button
+
+    Public Sub New()
+        Me.Text = "Zendanor for QuickBooks Setup"
+        lblDone.Text = "Setup is finished."
+        lblDone.AutoSize = True
+        lblDone.Location = New Point(20, 20)
+        btnFinish.Text = "&Finish"
+        btnFinish.Location = New Point(180, 60)
+        Me.Controls.AddRange(New Control() {lblDone, btnFinish})
+        Me.AcceptButton = btnFinish
+        Me.ClientSize = New Size(280, 100)
+    End Sub
+
+    Private Sub frmMain_5_Load(sender As Object, e As EventArgs) Handles Me.Load
+        WriteWizardLog("started 5th form")
+    End Sub
+
+    Private Sub btnFinish_Click(sender As Object, e As EventArgs) Handles btnFinish.Click
+        Me.Close()
+    End Sub
+
+    Private Sub frmMain_5_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        isExitConfirmed = True
+        Application.Exit()
+    End Sub
+End Class
