@@ -365,8 +365,8 @@ Public Class Main
         objRequest.ContentLength = byteData.Length
 
         If Not SettingTable Is Nothing Then
-            objRequest.Timeout = IIf(GetSettingsFromDataTable(SettingTable, "desktop_request_timeout") = "", 300000, GetSettingsFromDataTable(SettingTable, "api_timeout"))
-            objRequest.ReadWriteTimeout = IIf(GetSettingsFromDataTable(SettingTable, "desktop_request_write_timeout") = "", 300000, GetSettingsFromDataTable(SettingTable, "api_timeout"))
+            objRequest.Timeout = IIf(GetSettingsFromDataTable(SettingTable, "desktop_request_timeout") = "", 300000, GetSettingsFromDataTable(SettingTable, "desktop_request_timeout"))
+            objRequest.ReadWriteTimeout = IIf(GetSettingsFromDataTable(SettingTable, "desktop_request_write_timeout") = "", 300000, GetSettingsFromDataTable(SettingTable, "desktop_request_write_timeout"))
         End If
 
         If httpMethod = "POST" Then
@@ -1065,7 +1065,7 @@ Public Class Main
         End Using
     End Function
 
-    Public Shared Sub UpdateCustomerInPepperi(ByVal CustomerExId As String, ByVal CustomerDataRow As DataRow, ByVal SettingTable As DataTable, Optional ByVal DebugString As String = "")
+    Public Shared Sub UpdateCustomerInPepperi(ByVal CustomerExId As String, ByVal CustomerDataRow As DataRow, ByVal SettingTable As DataTable, Optional ByRef DebugString As String = "")
         Dim FTP_Writer As System.Net.FtpWebRequest
         Try
             Dim customerWrntyId As String
