@@ -178,7 +178,7 @@ Partial Public Class frmMain
 
             ' A "$$$" prefix marks a remote run on one config file. The rest of the argument is
             ' Base64 of the config path's UTF-8 bytes.
-            If args(1).Substring(0, 3) = "$$$" Then
+            If args(1).StartsWith("$$$") Then
                 'this app run from remote server - run on 1 zip.
                 IsRunOnDesktopRemotely = True
                 WriteDebugLog("running from remote server")

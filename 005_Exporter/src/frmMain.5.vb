@@ -431,7 +431,7 @@ Partial Public Class frmMain
                                 ' replaced by "_" and colons removed, then "_" and the file name.
                                 ' That gives yyyy-MM-dd_HHmmss_name.csv. With "makezip", the
                                 ' compressed file is archived.
-                                HandleFileAfterUpload(source, Date.Now.ToString("s").Replace("T", "_").Replace(":", "") & "_" & source.Substring(source.LastIndexOf("\") + 1), True)
+                                HandleFileAfterUpload(source, Date.Now.ToString("s").Replace("T", "_").Replace(":", "") & "_" & source.Substring(source.LastIndexOfAny("\/".ToCharArray()) + 1), True)
                                 ' The FTP copy is deleted only after the new file was written, and
                                 ' not when "keepsource" is "1".
                                 If GetSettings("keepsource", "") <> "1" And isGetFromFtp Then

@@ -15,9 +15,16 @@ Partial Public Class frmMain
         ProcessAllFiles()
     End Sub
 
+    ' ProcessCurrentFile keeps these once set (a host may preset them), so each profile of the run
+    ' starts them clear and reads its own settings.
     Private Sub backProcess_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles backProcess.DoWork
         For Each profile As Object In exportArray
             CurrentFile = profile
+            IsDoNotSend = False
+            bToChange = False
+            isToAddExpressions = False
+            DataTypeAsString = ""
+            RemoveCols = New Collection
             ProcessCurrentFile()
         Next
     End Sub

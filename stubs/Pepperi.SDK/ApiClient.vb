@@ -1,10 +1,11 @@
 ' Stand-in for the Pepperi SDK (not served by any package registry here): the bulk CSV upload
 ' with only the members this repo calls. It talks HTTP to the API base URI it is given:
-'   POST <base>bulk/<resource>/csv_file?overwrite=<method>[&subtype=<id>]  (the CSV as the body)
+'   POST <base>bulk/<resource>?overwrite=<method>[&subtype=<id>]  (the CSV, as UTF-8, as the body)
 '        answers {"JobID": "..."}
-'   GET  <base>bulk/jobinfo/<JobID>
-'        answers {"ID": "...", "Status": "...", "StatusCode": n, "Error": "..."}; 1 and 2 mean
+'   GET  <base>bulk/jobs/<JobID>
+'        answers {"JobID": "...", "Status": "...", "StatusCode": n, "Error": "..."}; 1 and 2 mean
 '        the job still runs, 3 that it finished well, anything else that it failed.
+' (stubs/WebService serves these under /sdk/.)
 ' Requests carry the consumer key (X-Pepperi-ConsumerKey) and Basic "TokenAuth:<token>".
 Imports System.IO
 Imports System.IO.Compression
@@ -86,7 +87,7 @@ Namespace Pepperi.SDK.Contracts
     End Class
 
     Public Class GetBulkJobInfoResponse
-        Public Property ID As String
+        Public Property JobID As String
         Public Property Status As String
         Public Property StatusCode As Integer
         Public Property [Error] As String
@@ -118,7 +119,7 @@ Namespace Pepperi.SDK.Endpoints.Fixed
                     End Using
                 End Using
             End If
-            Dim url As String = base & "bulk/" & resource & "/csv_file?overwrite=" & overwrite.ToString()
+            Dim url As String = base & "bulk/" & resource & "?overwrite=" & overwrite.ToString()
             If Not String.IsNullOrEmpty(subTypeId) Then url &= "&subtype=" & Uri.EscapeDataString(subTypeId)
             logger.Log("bulk upload of " & filePath & " to " & url)
             Return JsonConvert.DeserializeObject(Of BulkUploadResponse)(Send("POST", url, body))
@@ -128,7 +129,7 @@ Namespace Pepperi.SDK.Endpoints.Fixed
         Public Function WaitForBulkJobToComplete(ByVal jobId As String, ByVal intervalMs As Integer, ByVal maxAttempts As Integer) As GetBulkJobInfoResponse
             Dim info As GetBulkJobInfoResponse = Nothing
             For attempt As Integer = 1 To maxAttempts
-                info = JsonConvert.DeserializeObject(Of GetBulkJobInfoResponse)(Send("GET", base & "bulk/jobinfo/" & Uri.EscapeDataString(jobId), Nothing))
+                info = JsonConvert.DeserializeObject(Of GetBulkJobInfoResponse)(Send("GET", base & "bulk/jobs/" & Uri.EscapeDataString(jobId), Nothing))
                 logger.Log("bulk job " & jobId & ": " & info.Status)
                 If info.StatusCode <> 1 AndAlso info.StatusCode <> 2 Then Exit For
                 Threading.Thread.Sleep(intervalMs)

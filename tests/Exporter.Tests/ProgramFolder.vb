@@ -1,0 +1,152 @@
+Imports System.Net
+Imports System.Net.Sockets
+
+''' <summary>
+''' The program reads its profiles from its own folder, the test output folder here. Each test
+''' writes the settings files it needs there and everything it leaves is removed afterwards. The
+''' code joins names to AppDomain.BaseDirectory as if it ended with a separator, as it does in a
+''' start; in this test host it does not, so the form's files are found at InHost(name) (beside
+''' the folder, prefixed with its name) and a started program's at AtStart(name).
+''' </summary>
+Public MustInherit Class ProgramFolder
+    Implements IDisposable
+
+    Public Shared ReadOnly Folder As String = AppDomain.CurrentDomain.BaseDirectory
+    Private Shared ReadOnly Folders As String() = {Folder, Path.GetDirectoryName(Folder.TrimEnd("/"c, "\"c))}
+    Private ReadOnly before As New HashSet(Of String)(Folders.SelectMany(AddressOf Directory.GetFileSystemEntries))
+    Protected ReadOnly Temp As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "exporter-test-" & Guid.NewGuid().ToString("N"))).FullName
+
+    ''' <summary>A table of the given comma-separated columns, filled row by row from values.</summary>
+    Public Shared Function Table(ByVal name As String, ByVal columns As String, ByVal ParamArray values() As String) As DataTable
+        Dim t As New DataTable(name)
+        For Each c As String In columns.Split(","c)
+            t.Columns.Add(c)
+        Next
+        For i As Integer = 0 To values.Length - 1 Step t.Columns.Count
+            t.Rows.Add(values.Skip(i).Take(t.Columns.Count).Cast(Of Object).ToArray())
+        Next
+        Return t
+    End Function
+
+    ''' <summary>Saves the tables as one of the program's settings files, as 001_ExporterEditor does.</summary>
+    Public Shared Sub Save(ByVal fileName As String, ByVal ParamArray tables() As DataTable)
+        Dim ds As New DataSet(Path.GetFileNameWithoutExtension(fileName))
+        For Each t As DataTable In tables
+            ds.Tables.Add(t)
+        Next
+        ds.WriteXml(Path.Combine(Folder, fileName))
+    End Sub
+
+    Public Shared Function Profile(ByVal name As String, ByVal ParamArray keyValues() As String) As DataTable
+        Return Table(name, "key,value", keyValues)
+    End Function
+
+    Public Shared Function InHost(ByVal name As String) As String
+        Return Folder & name
+    End Function
+
+    Public Shared Function AtStart(ByVal name As String) As String
+        Return Path.Combine(Folder, name)
+    End Function
+
+    ''' <summary>The one file that fits the path, whose file name may hold wildcards.</summary>
+    Public Shared Function Output(ByVal pattern As String) As String
+        Return Directory.GetFiles(Path.GetDirectoryName(pattern), Path.GetFileName(pattern)).Single()
+    End Function
+
+    Public Shared Function FreePort() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Return port
+    End Function
+
+    Private ReadOnly forms As New List(Of Exporter.frmMain)
+
+    ''' <summary>A new frmMain set to run the named profile, closed with the test.</summary>
+    Protected Function ExporterFor(ByVal profileName As String) As Exporter.frmMain
+        Dim f As New Exporter.frmMain
+        f.CurrentFile = profileName
+        forms.Add(f)
+        Return f
+    End Function
+
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
+        For Each f As Exporter.frmMain In forms
+            f.Dispose()
+        Next
+        For Each entry As String In Folders.SelectMany(AddressOf Directory.GetFileSystemEntries)
+            If before.Contains(entry) Then Continue For
+            If Directory.Exists(entry) Then Directory.Delete(entry, True) Else File.Delete(entry)
+        Next
+        Directory.Delete(Temp, True)
+    End Sub
+End Class
+
+''' <summary>A web API on 127.0.0.1 that answers every request with a licence refusal (code 3) and keeps the paths asked.</summary>
+Public Class RefusingApi
+    Implements IDisposable
+
+    Private ReadOnly listener As New HttpListener
+    Public ReadOnly Url As String = "http://127.0.0.1:" & ProgramFolder.FreePort() & "/"
+    Public ReadOnly Requests As New List(Of String)
+
+    Public Sub New()
+        listener.Prefixes.Add(Url)
+        listener.Start()
+        Dim t As New Threading.Thread(Sub()
+                                          Try
+                                              Do
+                                                  Dim c As HttpListenerContext = listener.GetContext()
+                                                  SyncLock Requests
+                                                      Requests.Add(c.Request.Url.PathAndQuery)
+                                                  End SyncLock
+                                                  Dim body As Byte() = Text.Encoding.UTF8.GetBytes("{""ResponseStatus"":{""Code"":""3"",""Message"":""no licence""}}")
+                                                  c.Response.ContentType = "application/json"
+                                                  c.Response.OutputStream.Write(body, 0, body.Length)
+                                                  c.Response.Close()
+                                              Loop
+                                          Catch ex As Exception
+                                          End Try
+                                      End Sub)
+        t.IsBackground = True
+        t.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        listener.Close()
+    End Sub
+End Class
+
+''' <summary>Debian's pyftpdlib serving a folder on 127.0.0.1 (user u, password p, writable).</summary>
+Public Class FtpServer
+    Implements IDisposable
+
+    Public ReadOnly Port As Integer = ProgramFolder.FreePort()
+    Private ReadOnly server As Process
+
+    Public Sub New(ByVal root As String)
+        Dim psi As New ProcessStartInfo("/usr/bin/python3", "-m pyftpdlib -i 127.0.0.1 -p " & Port & " -u u -P p -w -d """ & root & """")
+        psi.UseShellExecute = False
+        psi.RedirectStandardError = True
+        psi.RedirectStandardOutput = True
+        server = Process.Start(psi)
+        server.BeginErrorReadLine()
+        server.BeginOutputReadLine()
+        For i As Integer = 1 To 100
+            Try
+                Using c As New Sockets.TcpClient("127.0.0.1", Port)
+                End Using
+                Exit For
+            Catch ex As Sockets.SocketException
+                Threading.Thread.Sleep(100)
+            End Try
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        server.Kill()
+        server.WaitForExit()
+    End Sub
+End Class
