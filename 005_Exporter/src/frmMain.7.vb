@@ -248,7 +248,7 @@ Partial Public Class frmMain
     End If
 
     For Each rowJoin As DataRow In pJoinTable.Rows
-
+      isXMLInput = False
 
       Dim strOtherFilepath As String
       Dim strOtherTables As String

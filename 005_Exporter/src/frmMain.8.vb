@@ -110,12 +110,13 @@ Partial Public Class frmMain
                 rows = JoinedView.FindRows(aSearch)
             Else
                 ' In select mode, sKeyColumns holds filter text rather than column names. Its $$$
-                ' placeholders are filled from the current row. Blank keys are not treated as
-                ' unmatched here.
+                ' placeholders are filled from the current row. A filter that fails, as a blank key
+                ' can make it, matches nothing.
                 sJoinColNameString = GetSqlFromRow(sKeyString, FirstRow)
                 Try
                     rows = JoinedTable.Select(sJoinColNameString)
                 Catch ex As Exception
+                    rows = New Object() {}
                 End Try
 
             End If

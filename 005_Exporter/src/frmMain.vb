@@ -308,6 +308,11 @@ Partial Public Class frmMain
                             End If
                         Next
                     End If
+                    For Each removeitem As String In Me.RemoveCols
+                        If col.ColumnName = removeitem Then
+                            tkSupport = True
+                        End If
+                    Next
 
                     If (Not tkSupport) Then
 
