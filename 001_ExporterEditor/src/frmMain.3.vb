@@ -232,8 +232,9 @@ Partial Public Class frmMain
             End If
         End If
 
-        ' Both the SQL and the main settings datasets are written, whatever the answer to the
-        ' prompt.
+        ' The typed connection and statement go into the profile's sql row. Both the SQL and
+        ' the main settings datasets are written, whatever the answer to the prompt.
+        If Not SaveSqlDataSet() Then Return
         SaveDataSet(dsSQL, sXMLSQL, True)
         SaveDataSet(dsMainSettings, sXMLMainSettings, True)
 

@@ -18,8 +18,8 @@ Partial Public Class frmMain
         Try
             If File.Exists(sMainSettingsPath & "\MainSettings.xml") Then
 
-                ' The main settings file is read only on the first call. Later calls search the
-                ' cached view, so edits saved to MainSettings.xml afterwards are not seen here.
+                ' The main settings file is read on the first call after a save or a profile
+                ' switch. Later calls search the cached view.
                 If dsSettings Is Nothing Then
                     dsSettings = New DataSet
                     dsSettings.ReadXml(sMainSettingsPath & "\MainSettings.xml")
@@ -172,9 +172,9 @@ Partial Public Class frmMain
             End While
             Select Case srcType
                 Case SourceType.SQL
-                    cmboTypes.SelectedIndex = 0
+                    cmboDbType.SelectedIndex = 0
                 Case SourceType.ODBC
-                    cmboTypes.SelectedIndex = 1
+                    cmboDbType.SelectedIndex = 1
             End Select
         Else
             dsFileSettings = New DataSet
@@ -284,7 +284,7 @@ Partial Public Class frmMain
                 End If
 
                 Select Case srcType
-                    Case SourceType.Delimited 'Delimited
+                    Case SourceType.TXT_DELIM 'Delimited
                         UpdateMainSettings("source", strSource, True)
                         UpdateMainSettings("datatype", strObjectType, True)
                         UpdateMainSettings("delim", strDelimIn, True)
@@ -294,7 +294,7 @@ Partial Public Class frmMain
                         UpdateMainSettings("sql", "", True)
                         UpdateMainSettings("odbc", "", True)
 
-                    Case SourceType.FixedWidth
+                    Case SourceType.TXT_FIXED
                         UpdateMainSettings("source", strSource, True)
                         UpdateMainSettings("datatype", strObjectType, True)
 
@@ -485,7 +485,9 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub cmboSettings_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmboSettings.SelectedIndexChanged
-
+        dsSettings = Nothing
+        ' Mono raises this with no item selected when Rename or Delete removes the selected one.
+        If cmboSettings.SelectedItem Is Nothing Then Return
         HandleSelectedTab(TabControl1.SelectedTab.Name)
     End Sub
 
@@ -508,6 +510,7 @@ Partial Public Class frmMain
             Next
         Next
         ds.WriteXml(AppDomain.CurrentDomain.BaseDirectory + filename + ".xml", XmlWriteMode.WriteSchema)
+        dsSettings = Nothing
         If isPromptSuccess Then
             MsgBox("Saved successfully To : " + System.AppDomain.CurrentDomain.BaseDirectory + "\" + filename + ".xml")
         End If

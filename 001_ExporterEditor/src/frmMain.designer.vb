@@ -1097,7 +1097,7 @@ Partial Class frmMain
         '
         'btnClients
         '
-        Me.btnClients.BackgroundImage = My.Resources.Resources.GDM_Icon_User_Client_Round
+        Me.btnClients.BackgroundImage = My.Resources.Resources.TELVINO_Icon_User_Client_Round
         Me.btnClients.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Zoom
         Me.btnClients.Location = New System.Drawing.Point(957, 6)
         Me.btnClients.Margin = New System.Windows.Forms.Padding(4)

@@ -16,11 +16,11 @@ Public Class frmSourceText
         End If
 
         If RadioComma.Checked = True Then
-            strDelimIn = ","
+            strDelimIn = "44"
         ElseIf RadioSemiColon.Checked Then
-            strDelimIn = ";"
+            strDelimIn = "59"
         ElseIf RadioTab.Checked Then
-            ' Tab is kept as the text "9", not a tab character.
+            ' Delimiters are kept as character codes: "44", "59", and "9" for Tab.
             strDelimIn = "9"
         ElseIf RadioOther.Checked Then
             strDelimIn = txtDelim.Text
