@@ -46,18 +46,18 @@ Partial Public Class frmMain
             Dim pExportObjectMapping As DataTable
 
             ' The field is filled by ExportData. Without it, the mapping comes from the
-            ' changer.xml table named by CurrentFile.
+            ' changer.xml table named by CurrentFile, whose target column is wrnty.
             If pExportObjecMapping Is Nothing Then
                 dsChanger.ReadXml(strPath & "\changer.xml")
                 pExportObjectMapping = dsChanger.Tables.Item(CurrentFile)
+                pExportObjectMapping.Columns.Add("bellatro", GetType(String), "wrnty")
             Else
                 pExportObjectMapping = pExportObjecMapping
             End If
 
             If pExportObjectMapping.Rows.Count > 0 Then
                 ' Find and FindRows on this view search the bellatro column, which ExportData adds
-                ' as a copy of the target column. A mapping table read from changer.xml needs its
-                ' own bellatro column, or this sort throws.
+                ' as a copy of the target column, and the changer.xml branch above as one of wrnty.
                 Dim dvNewMapping As New DataView(pExportObjectMapping, "", "bellatro", DataViewRowState.CurrentRows)
                 Dim row_idx As Integer = dvNewMapping.Find(key:="MainCategory")
 
@@ -133,6 +133,7 @@ Partial Public Class frmMain
         If pExportObjecMapping Is Nothing Then
             dsChanger.ReadXml(strPath & "\changer.xml")
             pExportObjectMapping = dsChanger.Tables.Item(CurrentFile)
+            pExportObjectMapping.Columns.Add("bellatro", GetType(String), "wrnty")
         Else
             pExportObjectMapping = pExportObjecMapping
         End If

@@ -461,7 +461,8 @@ Partial Public Class frmMain
                             ' file even when a zip is uploaded.
                             Dim sfile As String = source
                             If GetSettings("is_new_api", "") = "1" Then
-                                Returnedfilename = UploadWithNewApi(source, DataTypeAsString)
+                                UploadWithNewApi(source, DataTypeAsString)
+                                Returnedfilename = Path.GetFileName(source)
                             ElseIf GetSettings("webapi", "") = "1" Then
                                 ' Only the web API path appends ".csv" to the name it returns.
                                 Returnedfilename = UploadWithApi(source, DataTypeAsString) & ".csv"

@@ -410,9 +410,9 @@ Partial Public Class frmMain
         Dim newExcelCSV = ExcelFileName & Date.Now.ToString("s").Replace("T", "_").Replace(":", "") & ".csv"
         sExcelCSVDelelete = newExcelCSV
 
-        ' Setting "44" saves comma-separated text. Any other value saves tab-delimited text under
-        ' the same .csv name.
-        If GetSettings("delim", "") = "44" Then
+        ' A comma delimiter ("44", or empty as the reader takes it) saves comma-separated text. Any
+        ' other value saves tab-delimited text under the same .csv name.
+        If GetDelimeter(GetSettings("delim", "")) = "," Then
             wkBk.SaveAs(newExcelCSV, Excel.XlFileFormat.xlCSVWindows)
         Else
             wkBk.SaveAs(newExcelCSV, Excel.XlFileFormat.xlTextWindows)

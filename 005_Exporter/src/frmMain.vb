@@ -460,7 +460,8 @@ Partial Public Class frmMain
             If (GetSettings("is_new_api", "") = "1") Then
 
                 InvokeProcessStatus(statusCodes.WritingCSV, "uploading through the NEW API..file name: " & valToReplace)
-                tempVal = UploadWithNewApi(valToReplace, Me.DataTypeAsString)
+                ' It returns the debug zip's path or Nothing, so the file is backed up under its own name.
+                UploadWithNewApi(valToReplace, Me.DataTypeAsString)
 
             Else
 

@@ -35,7 +35,9 @@ Namespace Microsoft.Office.Interop.Excel
                 Using reader As IExcelDataReader = ExcelReaderFactory.CreateReader(stream)
                     While reader.Read()
                         Dim values(reader.FieldCount - 1) As Object
-                        reader.GetValues(values)
+                        For i As Integer = 0 To values.Length - 1
+                            values(i) = reader.GetValue(i)
+                        Next
                         rows.Add(values)
                     End While
                 End Using

@@ -62,6 +62,41 @@ Public MustInherit Class ProgramFolder
         Return port
     End Function
 
+    Protected lastRun As Exporter.frmMain
+
+    ' Writes the source (unless it names a file), runs profile "t" with the given settings and returns the output's lines.
+    Protected Function Export(ByVal source As String, ByVal ParamArray keyValues() As String) As String()
+        Assert.True(Run(source, keyValues), lastRun.logText)
+        Return File.ReadAllLines(Output(InHost("o_*_t.csv")))
+    End Function
+
+    Protected Function Run(ByVal source As String, ByVal ParamArray keyValues() As String) As Boolean
+        If Not File.Exists(source) Then source = TempFile("src.csv", source)
+        Save("MainSettings.xml", Profile("t", {"source", source, "newdelim", "44", "donotsend", "1", "prefix", "o_", "filename", "t.csv"}.Concat(keyValues).ToArray()))
+        lastRun = ExporterFor("t")
+        Return lastRun.ProcessCurrentFile()
+    End Function
+
+    Protected Function TempFile(ByVal name As String, Optional ByVal text As String = Nothing) As String
+        Dim file As String = Path.Combine(Temp, name)
+        If text IsNot Nothing Then IO.File.WriteAllText(file, text.Replace("|", vbLf))
+        Return file
+    End Function
+
+    ' Starts Exporter.exe as a user does, from its folder, and waits for it to end on its timer.
+    Protected Function RunProgram(ByVal args As String, Optional ByVal whileRunning As Action = Nothing) As Integer
+        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Folder, "Exporter.exe") & """ " & args)
+        psi.WorkingDirectory = Folder
+        psi.UseShellExecute = False
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        If String.IsNullOrEmpty(psi.EnvironmentVariables("DISPLAY")) Then psi.EnvironmentVariables("DISPLAY") = ":99"
+        Using p As Process = Process.Start(psi)
+            If whileRunning IsNot Nothing Then whileRunning()
+            Assert.True(p.WaitForExit(90000), "the program did not end on its timer")
+            Return p.ExitCode
+        End Using
+    End Function
+
     Private ReadOnly forms As New List(Of Exporter.frmMain)
 
     ''' <summary>A new frmMain set to run the named profile, closed with the test.</summary>

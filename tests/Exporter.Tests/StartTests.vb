@@ -5,20 +5,6 @@ Imports System.Text
 Public Class StartTests
     Inherits ProgramFolder
 
-    ' Starts Exporter.exe as a user does, from its folder, and waits for it to end on its timer.
-    Private Function RunProgram(ByVal args As String, Optional ByVal whileRunning As Action = Nothing) As Integer
-        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Folder, "Exporter.exe") & """ " & args)
-        psi.WorkingDirectory = Folder
-        psi.UseShellExecute = False
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        If String.IsNullOrEmpty(psi.EnvironmentVariables("DISPLAY")) Then psi.EnvironmentVariables("DISPLAY") = ":99"
-        Using p As Process = Process.Start(psi)
-            If whileRunning IsNot Nothing Then whileRunning()
-            Assert.True(p.WaitForExit(90000), "the program did not end on its timer")
-            Return p.ExitCode
-        End Using
-    End Function
-
     <Fact>
     Public Sub DesktopRun_RunsEveryProfileOfFileSettings_ThenEndsOnTheTimer()
         File.WriteAllText(Path.Combine(Temp, "in1.csv"), "id;name;price" & vbLf & "0;skipped;0" & vbLf & "1;""Smith, John"";10.5" & vbLf &

@@ -5,27 +5,6 @@
 Public Class TransformTests
     Inherits ProgramFolder
 
-    Private lastRun As Exporter.frmMain
-
-    ' Writes the source, runs profile "t" with the given settings and returns the output's lines.
-    Private Function Export(ByVal source As String, ByVal ParamArray keyValues() As String) As String()
-        Assert.True(Run(source, keyValues), lastRun.logText)
-        Return File.ReadAllLines(Output(InHost("o_*_t.csv")))
-    End Function
-
-    Private Function Run(ByVal source As String, ByVal ParamArray keyValues() As String) As Boolean
-        File.WriteAllText(TempFile("src.csv"), source.Replace("|", vbLf))
-        Save("MainSettings.xml", Profile("t", {"source", TempFile("src.csv"), "newdelim", "44", "donotsend", "1", "prefix", "o_", "filename", "t.csv"}.Concat(keyValues).ToArray()))
-        lastRun = ExporterFor("t")
-        Return lastRun.ProcessCurrentFile()
-    End Function
-
-    Private Function TempFile(ByVal name As String, Optional ByVal text As String = Nothing) As String
-        Dim file As String = Path.Combine(Temp, name)
-        If text IsNot Nothing Then IO.File.WriteAllText(file, text.Replace("|", vbLf))
-        Return file
-    End Function
-
     <Fact>
     Public Sub Rename_WithRemove_KeepsOnlyMappedColumns_HeaderAndRowsAligned()
         Save("changer.xml", Table("t", "old,new", "a", "A", "b", "B", "zz", "Z"))

@@ -1,0 +1,108 @@
+Imports System.IO.Compression
+Imports System.Xml.Linq
+
+''' <summary>Issue 8: database and Excel sources, remote and embedded runs, catalog setup and bulk upload.</summary>
+Public Class CloudTests
+    Inherits ProgramFolder
+
+    Private ReadOnly web As New WebService.Server(FreePort())
+
+    Public Sub New()
+        web.Start()
+    End Sub
+
+    Public Overrides Sub Dispose()
+        web.Stop()
+        MyBase.Dispose()
+    End Sub
+
+    ' The web stand-in's requests, as "METHOD path" and their bodies.
+    Private Function Requests() As List(Of Newtonsoft.Json.Linq.JObject)
+        If Not File.Exists(web.RequestLog) Then Return New List(Of Newtonsoft.Json.Linq.JObject)
+        Return File.ReadAllLines(web.RequestLog).Select(AddressOf Newtonsoft.Json.Linq.JObject.Parse).ToList()
+    End Function
+
+    <Fact>
+    Public Sub ExcelSource_IsSavedAsText_ThatTheReaderReads_CommaByDefaultOrTab()
+        Dim rows As String()() = {New String() {"id", "name"}, New String() {"1", "Smith, John"}, New String() {"2", "x"}}
+        Assert.Equal({"id,name", "1,""Smith, John""", "2,x"}, Export(Xlsx("a.xlsx", rows)))
+        Assert.Equal({"id,name", "1,""Smith, John""", "2,x"}, Export(Xlsx("b.xlsx", rows), "delim", "9"))
+        Assert.False(File.Exists(Path.Combine(Temp, "b.xlsx")))
+    End Sub
+
+    <Fact>
+    Public Sub CatalogSetup_PostsSettingsCategoriesMappingsAndFilters_ToTheirUrls()
+        Save("changer.xml", Table("t", "old,new,wrnty", "code", "code", "ItemExternalID", "cat", "cat", "MainCategory", "color", "color", "Filter(Property)"))
+        Assert.Equal({"code,cat,color", "1,Tools,red", "2,Toys,red", "3,Toys,blue"},
+                     Export("code,cat,color|1,Tools,red|2,Toys,red|3,Toys,blue", "datatype", "items", "reconfig", "1", "create_categories", "1", "remap", "1",
+                            "create_filters", "1", "api_delimiter", "59", "settingurl", web.BaseUrl & "exporter/settings", "categoriesurl", web.BaseUrl & "exporter/categories",
+                            "mappingurl", web.BaseUrl & "exporter/mappings", "filtersurl", web.BaseUrl & "exporter/filters"))
+        Dim sent = Requests()
+        Assert.Equal({"/exporter/settings", "/exporter/categories", "/exporter/mappings", "/exporter/filters", "/exporter/filters"}, sent.Select(Function(r) CStr(r("Path"))))
+        Assert.Contains("""Value"": "";""", CStr(sent(0)("Body")))
+        Assert.Contains("""Tools""", CStr(sent(1)("Body")))
+        Assert.Contains("""Key"": ""MainCategory""", CStr(sent(2)("Body")))
+        Assert.Contains("Finished creating filter successfully.", lastRun.logText)
+        Assert.Contains("Finished setting mapping successfully.", lastRun.logText)
+    End Sub
+
+    <Fact>
+    Public Sub BulkUpload_ForEachDataType_PostsTheCsv_WaitsForTheJob_AndBacksTheFilesUp()
+        Dim types As String() = {"items", "inventory", "accounts", "transactions", "transaction_lines", "contacts", "user_defined_tables",
+                                 "price_lists", "special_price_lists", "account_catalogs", "account_users", "account_inventory", "item_prices"}
+        Save("FileSettings.xml", Table("file", "name", types))
+        Save("GeneralSettings.xml", Profile("general", "timerinterval", "300", "newdelim", "59", "is_new_api", "1", "new_api_base_uri", web.BaseUrl & "sdk/",
+                                            "overwrite_type", "selective", "sub_type_id", "T1"))
+        Save("MainSettings.xml", types.Select(Function(t) Profile(t, "datatype", t, "source", TempFile(t & ".csv", "k,v|1,x"), "filename", t & "_out.csv",
+                                                                  "write_debug_zip_file", If(t = "items", "1", ""))).ToArray())
+        Assert.Equal(0, RunProgram(""))
+        Dim posts = Requests().Where(Function(r) CStr(r("Method")) = "POST").ToList()
+        Assert.Equal(types.Select(Function(t) "/sdk/bulk/" & t & "?overwrite=selective&subtype=t1"), posts.Select(Function(r) CStr(r("Path"))))
+        Assert.All(posts, Sub(r) Assert.Equal("k;v" & vbLf & "1;x" & vbLf, CStr(r("Body")).Replace(vbCr, "").TrimStart(ChrW(&HFEFF))))
+        ' The written file and the source are both moved to the backup folder.
+        For Each t As String In types
+            Assert.Single(Directory.GetFiles(AtStart("exportedfiles"), "????-??-??_??????_" & t & "_out.csv"))
+            Assert.Single(Directory.GetFiles(AtStart("exportedfiles"), "????-??-??_??????_" & t & ".csv"))
+        Next
+        Assert.Empty(Directory.GetFiles(Folder, "*_out.csv"))
+        Using zip As ZipArchive = ZipFile.OpenRead(Output(AtStart("*_items_*.zip")))
+            Assert.Single(zip.Entries)
+        End Using
+    End Sub
+
+    ' A minimal workbook: one sheet of inline-string cells.
+    Private Function Xlsx(ByVal name As String, ByVal rows As String()()) As String
+        Dim file As String = Path.Combine(Temp, name)
+        Dim main As XNamespace = "http://schemas.openxmlformats.org/spreadsheetml/2006/main"
+        Dim rel As String = "http://schemas.openxmlformats.org/officeDocument/2006/relationships"
+        Dim pkg As XNamespace = "http://schemas.openxmlformats.org/package/2006/relationships"
+        Dim ct As XNamespace = "http://schemas.openxmlformats.org/package/2006/content-types"
+        Dim sheetRows As New List(Of XElement)
+        For i As Integer = 0 To rows.Length - 1
+            Dim row As New XElement(main + "row", New XAttribute("r", i + 1))
+            For j As Integer = 0 To rows(i).Length - 1
+                row.Add(New XElement(main + "c", New XAttribute("r", ChrW(65 + j) & (i + 1)), New XAttribute("t", "inlineStr"), New XElement(main + "is", New XElement(main + "t", rows(i)(j)))))
+            Next
+            sheetRows.Add(row)
+        Next
+        Dim parts As New Dictionary(Of String, XElement) From {
+            {"[Content_Types].xml", New XElement(ct + "Types",
+                New XElement(ct + "Default", New XAttribute("Extension", "rels"), New XAttribute("ContentType", "application/vnd.openxmlformats-package.relationships+xml")),
+                New XElement(ct + "Default", New XAttribute("Extension", "xml"), New XAttribute("ContentType", "application/xml")),
+                New XElement(ct + "Override", New XAttribute("PartName", "/xl/workbook.xml"), New XAttribute("ContentType", "application/vnd.openxmlformats-officedocument.spreadsheetml.sheet.main+xml")),
+                New XElement(ct + "Override", New XAttribute("PartName", "/xl/worksheets/sheet1.xml"), New XAttribute("ContentType", "application/vnd.openxmlformats-officedocument.spreadsheetml.worksheet+xml")))},
+            {"_rels/.rels", New XElement(pkg + "Relationships", New XElement(pkg + "Relationship", New XAttribute("Id", "rId1"), New XAttribute("Type", rel & "/officeDocument"), New XAttribute("Target", "xl/workbook.xml")))},
+            {"xl/workbook.xml", New XElement(main + "workbook", New XAttribute(XNamespace.Xmlns + "r", rel),
+                New XElement(main + "sheets", New XElement(main + "sheet", New XAttribute("name", "Sheet1"), New XAttribute("sheetId", "1"), New XAttribute(XName.Get("id", rel), "rId1"))))},
+            {"xl/_rels/workbook.xml.rels", New XElement(pkg + "Relationships", New XElement(pkg + "Relationship", New XAttribute("Id", "rId1"), New XAttribute("Type", rel & "/worksheet"), New XAttribute("Target", "worksheets/sheet1.xml")))},
+            {"xl/worksheets/sheet1.xml", New XElement(main + "worksheet", New XElement(main + "sheetData", sheetRows))}}
+        Using zip As New ZipArchive(IO.File.Create(file), ZipArchiveMode.Create)
+            For Each part In parts
+                Using s As Stream = zip.CreateEntry(part.Key).Open()
+                    part.Value.Save(s)
+                End Using
+            Next
+        End Using
+        Return file
+    End Function
+End Class
