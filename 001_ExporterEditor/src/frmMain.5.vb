@@ -65,16 +65,15 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Server, database and users build a SQL Server connection string; an ODBC string is typed as
-    ''' it is. User name and password do not apply with Windows authentication.
+    ''' Server, database and Windows user build a SQL Server connection string; an ODBC string is
+    ''' typed as it is. User name and password do not apply with Windows authentication.
     ''' </summary>
     Private Sub chkWin_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkWin.CheckedChanged, cmboDbType.SelectedIndexChanged
-        Dim isSqlServer As Boolean = cmboDbType.SelectedIndex <> 1
-        txtServer.Enabled = isSqlServer
-        txtDB.Enabled = isSqlServer
-        chkWin.Enabled = isSqlServer
-        txtUser.Enabled = isSqlServer And Not chkWin.Checked
-        txtPass.Enabled = isSqlServer And Not chkWin.Checked
+        txtServer.Enabled = cmboDbType.SelectedIndex <> 1
+        txtDB.Enabled = cmboDbType.SelectedIndex <> 1
+        chkWin.Enabled = cmboDbType.SelectedIndex <> 1
+        txtUser.Enabled = Not chkWin.Checked
+        txtPass.Enabled = Not chkWin.Checked
     End Sub
 
     Private Sub cmboTypes_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmboTypes.SelectedIndexChanged
