@@ -10,7 +10,7 @@ Partial Public Class frmMain
     Inherits Form
 
 #Region "Fields"
-    Private objMain As GPCommon.Main
+    Private objMain As New GPCommon.Main
     Private icoTray As Icon
     Private isGetFromFtp As Boolean
     Private selectedEncoding As System.Text.Encoding
@@ -535,7 +535,8 @@ Partial Public Class frmMain
                 pExportObjecMapping.AcceptChanges()
             End If
             WriteDebugLog("after expressions...")
-            ChangeFormatOfAllColumns(ExportedDataTable)
+            ' A remote run has no table yet: its data is formatted once loaded, before it is saved.
+            If SourceOfDataAlreadyPopulated Then ChangeFormatOfAllColumns(ExportedDataTable)
             WriteDebugLog("after format all columns...")
             InitGeneralParams()
             WriteDebugLog("after init general parameters...")
@@ -616,6 +617,7 @@ Partial Public Class frmMain
 
                     ' In remote mode, a CSV is written and optionally copied over the static file.
                     ' The server then gets the file, and the local copy is deleted after sending.
+                    ChangeFormatOfAllColumns(curTable)
                     filename = GPCommon.Main.SaveDataTableToCSV(curTable, TaskName, SettingTable)
                     WriteInfoLog("success - sending back file: " & filename)
                     If staticfile <> "" Then

@@ -70,6 +70,44 @@ Public Class CloudTests
         End Using
     End Sub
 
+    Private Shared Function Mapping(ByVal ParamArray values() As String) As DataTable
+        Return Table("mapping_table", "TargetCustomName,TargetFixedName,SourceFixedName,SourceCustomName,SourceConstValue", values)
+    End Function
+
+    <Fact>
+    Public Sub RemoteRun_SavesTheFormattedCsv_PostsItToTheServer_AndEnds()
+        Dim config As New DataSet("remote")
+        config.Tables.Add(Profile("settings_table", "source", TempFile("r.csv", "id,day,price|1,2024-03-05,3.5"), "signalr_export_response_url", web.BaseUrl & "results/export",
+                                  "tasklogid", "77", "clientid", "c1", "exporter_culture", "en-US", "exporter_dates_format", "yyyy/MM/dd", "exporter_dates_format_columns", "day",
+                                  "exporter_numbers_format", "0.00", "exporter_numbers_format_columns", "price"))
+        For Each name As String In {"format_table", "replace_table", "split_table", "join_table", "union_table", "sql_table", "pivot_table"}
+            config.Tables.Add(Table(name, "col"))
+        Next
+        config.Tables.Add(Mapping("", "ItemExternalID", "id", "", ""))
+        config.WriteXml(Path.Combine(Temp, "task1.xml"), XmlWriteMode.WriteSchema)
+
+        Assert.Equal(0, RunProgram("$$$" & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(Path.Combine(Temp, "task1.xml")))))
+
+        Dim posted As XElement = XElement.Parse(CStr(Requests().Single(Function(r) CStr(r("Path")) = "/results/export")("Body")))
+        Assert.Equal("ExportResponse_Success", posted.Element("Result").Value)
+        Assert.Equal("id,day,price|1,2024/03/05,3.50|", posted.Element("FileContent").Value.Replace(vbCrLf, "|").Replace(vbLf, "|").TrimStart(ChrW(&HFEFF)))
+        Assert.Equal("77", posted.Element("TaskLogId").Value)
+        Assert.Equal("c1", posted.Element("ClientId").Value)
+        Assert.Empty(Directory.GetFiles(Folder, "task1_*.csv"))
+    End Sub
+
+    <Fact>
+    Public Sub EmbeddedRun_WritesTheFinalAndStaticFiles_UnderTheClientFolders_WithConstantColumns()
+        Dim settings As DataTable = Profile("settings", "root_client_files_directory", Temp & "/", "partner_directory", "p/", "application_directory", "a/", "client_directory", "c",
+                                            "exporter_numbers_format", "0.00", "exporter_numbers_format_columns", "price", "newdelim", "44", "donotsend", "1")
+        Dim name As String = ExporterFor("").ExportData(settings, Nothing, Table("changer", "old,new"), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
+                                                       Mapping("", "ItemExternalID", "code", "", "", "", "Brand", "", "", "'ACME'"),
+                                                       Table("data", "code,price", "1", "3.5", "2", "x"), "", False, Exporter.TargetObjectsEnum.Items, "My Task")
+        Dim folderOut As String = Path.Combine(Temp, "p", "a", "c", "export")
+        Assert.Equal(Path.Combine(folderOut, Path.GetFileName(name.Replace("\", "/"))), Directory.GetFiles(folderOut, "MyTask_final_*.csv").Single())
+        Assert.Equal({"code,price,Brand", "1,3.50,ACME", "2,x,ACME"}, File.ReadAllLines(Path.Combine(folderOut, "MyTask.csv")))
+    End Sub
+
     ' A minimal workbook: one sheet of inline-string cells.
     Private Function Xlsx(ByVal name As String, ByVal rows As String()()) As String
         Dim file As String = Path.Combine(Temp, name)
