@@ -1,0 +1,43 @@
+Imports System.Reflection
+
+''' <summary>Job 7: the two forms nothing in the program opens, shown by the test.</summary>
+Public Class FormTests
+
+    <Fact>
+    Public Sub Job7_TestConn_HostQueryShowsConnectionIsOk()
+        ' testConn begins its session on this fixed company file path.
+        Dim qbw As String = "C:\Users\Public\Documents\Intuit\QuickBooks\Sample Company Files\QuickBooks 2013\sample_wholesale-distribution business.QBW"
+        If Path.GetDirectoryName(qbw) <> "" Then Directory.CreateDirectory(Path.GetDirectoryName(qbw))
+        File.WriteAllText(qbw, "<QBCompany/>")
+        Dim shown As New List(Of String)
+        Dim closer As New Timer With {.Interval = 100}
+        AddHandler closer.Tick, Sub()
+                                    For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+                                        shown.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
+                                        box.Close()
+                                    Next
+                                End Sub
+        Try
+            Using f As New QB_Importer.testConn()
+                f.Show()
+                closer.Start()
+                CType(f.Controls("Button1"), Button).PerformClick()
+                closer.Stop()
+            End Using
+        Finally
+            File.Delete(qbw)
+        End Try
+        Assert.Equal({"connection is ok!"}, shown)
+    End Sub
+
+    <Fact>
+    Public Sub Job7_FrmTestCrypto_ShowsTheEncryptedTextThatDecryptReads()
+        Using f As New QB_Importer.frmTestCrypto()
+            f.Show()
+            f.Controls("TextBox1").Text = "s3cret"
+            CType(f.Controls("Button1"), Button).PerformClick()
+            Assert.NotEqual("s3cret", f.Controls("TextBox2").Text)
+            Assert.Equal("s3cret", GPCommon.CryptoHandler.Decrypt(f.Controls("TextBox2").Text, "CRYPTO_KEY_PLACEHOLDER"))
+        End Using
+    End Sub
+End Class
