@@ -410,7 +410,8 @@ Partial Public Class frmMain
             sqlComm.Connection.Open()
             dtRead.Load(sqlComm.ExecuteReader)
             sqlComm.Connection.Close()
-        ElseIf isODBC Then
+        Else
+            ' ODBC, also for a pivot's sql in a job that reads a file.
             Dim odbcComm As New OdbcCommand(sqlCommand, New OdbcConnection(connectionString))
             odbcComm.CommandTimeout = IIf(GetSettings("commandtimeout") = "", 300, GetSettings("commandtimeout"))
             odbcComm.Connection.Open()

@@ -532,6 +532,8 @@ Partial Public Class frmMain
                 End With
 
                 pExportObjecMapping.Columns.Add(column)
+                ' SetMappings reads the target as changer.xml names it, wrnty.
+                pExportObjecMapping.Columns.Add("wrnty", GetType(String), "ISNULL(target, '')")
                 pExportObjecMapping.AcceptChanges()
             End If
             WriteDebugLog("after expressions...")

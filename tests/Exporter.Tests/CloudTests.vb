@@ -23,6 +23,20 @@ Public Class CloudTests
     End Function
 
     <Fact>
+    Public Sub OdbcSource_RunsTheStatementWithItsParameters_AndPivotsFromSql()
+        Using db As New Postgres
+            db.Execute("create table items(id int, grp varchar(5), name varchar(20)); insert into items values (1,'A','one'),(2,'B','two'),(3,'A','three');" &
+                       "create table stock(item int, store varchar(5), qty int); insert into stock values (1,'s1',4),(1,'s2',6),(3,'s1',1)")
+            Save("sql.xml", Table("t", "statement,connection,client_type", "select id, name from items where grp = '$$$g$$$' order by id", db.ConnectionString, "ODBC"))
+            Save(InHost("sqlparams.xml"), Table("t", "parameter,value", "g", "A"))
+            Assert.Equal({"id,name", "1,one", "3,three"}, Export("", "is_sql_source", "1", "sqlparams", "1", "commandtimeout", "30"))
+
+            Save("pivot.xml", Table("t", "file,sql,key,functions,pivotcolumn,pivotvalue", "", "select item, store, qty from stock", "item=id", "Sum", "store", "qty"))
+            Assert.Equal({"id,name,s1_Sum,s2_Sum", "1,one,4,6", "2,two,0,0"}, Export("id,name|1,one|2,two", "pivot", "1", "connection", db.ConnectionString))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ExcelSource_IsSavedAsText_ThatTheReaderReads_CommaByDefaultOrTab()
         Dim rows As String()() = {New String() {"id", "name"}, New String() {"1", "Smith, John"}, New String() {"2", "x"}}
         Assert.Equal({"id,name", "1,""Smith, John""", "2,x"}, Export(Xlsx("a.xlsx", rows)))
@@ -97,15 +111,19 @@ Public Class CloudTests
     End Sub
 
     <Fact>
-    Public Sub EmbeddedRun_WritesTheFinalAndStaticFiles_UnderTheClientFolders_WithConstantColumns()
+    Public Sub EmbeddedRun_WritesTheFinalAndStaticFiles_UnderTheClientFolders_WithConstantColumns_AndSendsItsMapping()
         Dim settings As DataTable = Profile("settings", "root_client_files_directory", Temp & "/", "partner_directory", "p/", "application_directory", "a/", "client_directory", "c",
-                                            "exporter_numbers_format", "0.00", "exporter_numbers_format_columns", "price", "newdelim", "44", "donotsend", "1")
+                                            "exporter_numbers_format", "0.00", "exporter_numbers_format_columns", "price", "newdelim", "44", "donotsend", "1",
+                                            "remap", "1", "mappingurl", web.BaseUrl & "exporter/mappings")
         Dim name As String = ExporterFor("").ExportData(settings, Nothing, Table("changer", "old,new"), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing,
                                                        Mapping("", "ItemExternalID", "code", "", "", "", "Brand", "", "", "'ACME'"),
                                                        Table("data", "code,price", "1", "3.5", "2", "x"), "", False, Exporter.TargetObjectsEnum.Items, "My Task")
         Dim folderOut As String = Path.Combine(Temp, "p", "a", "c", "export")
         Assert.Equal(Path.Combine(folderOut, Path.GetFileName(name.Replace("\", "/"))), Directory.GetFiles(folderOut, "MyTask_final_*.csv").Single())
         Assert.Equal({"code,price,Brand", "1,3.50,ACME", "2,x,ACME"}, File.ReadAllLines(Path.Combine(folderOut, "MyTask.csv")))
+        Dim mapped = Newtonsoft.Json.Linq.JObject.Parse(CStr(Requests().Single()("Body")))("headerMappings")(0)
+        Assert.Equal("Items", CStr(mapped("Key")))
+        Assert.Equal({"ItemExternalID=code", "Brand=Brand"}, mapped("Value").Select(Function(kv) CStr(kv("Key")) & "=" & CStr(kv("Value"))))
     End Sub
 
     ' A minimal workbook: one sheet of inline-string cells.

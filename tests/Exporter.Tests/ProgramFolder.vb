@@ -28,13 +28,13 @@ Public MustInherit Class ProgramFolder
         Return t
     End Function
 
-    ''' <summary>Saves the tables as one of the program's settings files, as 001_ExporterEditor does.</summary>
+    ''' <summary>Saves the tables as one of the program's settings files (in its folder unless a full path is given), as 001_ExporterEditor does.</summary>
     Public Shared Sub Save(ByVal fileName As String, ByVal ParamArray tables() As DataTable)
         Dim ds As New DataSet(Path.GetFileNameWithoutExtension(fileName))
         For Each t As DataTable In tables
             ds.Tables.Add(t)
         Next
-        ds.WriteXml(Path.Combine(Folder, fileName))
+        ds.WriteXml(If(Path.IsPathRooted(fileName), fileName, Path.Combine(Folder, fileName)))
     End Sub
 
     Public Shared Function Profile(ByVal name As String, ByVal ParamArray keyValues() As String) As DataTable
