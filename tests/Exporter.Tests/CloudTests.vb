@@ -5,23 +5,6 @@ Imports System.Xml.Linq
 Public Class CloudTests
     Inherits ProgramFolder
 
-    Private ReadOnly web As New WebService.Server(FreePort())
-
-    Public Sub New()
-        web.Start()
-    End Sub
-
-    Public Overrides Sub Dispose()
-        web.Stop()
-        MyBase.Dispose()
-    End Sub
-
-    ' The web stand-in's requests, as "METHOD path" and their bodies.
-    Private Function Requests() As List(Of Newtonsoft.Json.Linq.JObject)
-        If Not File.Exists(web.RequestLog) Then Return New List(Of Newtonsoft.Json.Linq.JObject)
-        Return File.ReadAllLines(web.RequestLog).Select(AddressOf Newtonsoft.Json.Linq.JObject.Parse).ToList()
-    End Function
-
     <Fact>
     Public Sub OdbcSource_RunsTheStatementWithItsParameters_AndPivotsFromSql()
         Using db As New Postgres

@@ -54,6 +54,19 @@ Public MustInherit Class ProgramFolder
         Return Directory.GetFiles(Path.GetDirectoryName(pattern), Path.GetFileName(pattern)).Single()
     End Function
 
+    ''' <summary>The web stand-in on 127.0.0.1 (its licence route always refuses), kept for the test.</summary>
+    Protected ReadOnly web As New WebService.Server(FreePort())
+
+    Public Sub New()
+        web.Start()
+    End Sub
+
+    ''' <summary>The paths (with their query) and bodies the web stand-in was sent, in order.</summary>
+    Protected Function Requests() As List(Of Newtonsoft.Json.Linq.JObject)
+        If Not File.Exists(web.RequestLog) Then Return New List(Of Newtonsoft.Json.Linq.JObject)
+        Return File.ReadAllLines(web.RequestLog).Select(AddressOf Newtonsoft.Json.Linq.JObject.Parse).ToList()
+    End Function
+
     Public Shared Function FreePort() As Integer
         Dim l As New TcpListener(IPAddress.Loopback, 0)
         l.Start()
@@ -108,6 +121,7 @@ Public MustInherit Class ProgramFolder
     End Function
 
     Public Overridable Sub Dispose() Implements IDisposable.Dispose
+        web.Stop()
         For Each f As Exporter.frmMain In forms
             f.Dispose()
         Next
@@ -116,41 +130,6 @@ Public MustInherit Class ProgramFolder
             If Directory.Exists(entry) Then Directory.Delete(entry, True) Else File.Delete(entry)
         Next
         Directory.Delete(Temp, True)
-    End Sub
-End Class
-
-''' <summary>A web API on 127.0.0.1 that answers every request with a licence refusal (code 3) and keeps the paths asked.</summary>
-Public Class RefusingApi
-    Implements IDisposable
-
-    Private ReadOnly listener As New HttpListener
-    Public ReadOnly Url As String = "http://127.0.0.1:" & ProgramFolder.FreePort() & "/"
-    Public ReadOnly Requests As New List(Of String)
-
-    Public Sub New()
-        listener.Prefixes.Add(Url)
-        listener.Start()
-        Dim t As New Threading.Thread(Sub()
-                                          Try
-                                              Do
-                                                  Dim c As HttpListenerContext = listener.GetContext()
-                                                  SyncLock Requests
-                                                      Requests.Add(c.Request.Url.PathAndQuery)
-                                                  End SyncLock
-                                                  Dim body As Byte() = Text.Encoding.UTF8.GetBytes("{""ResponseStatus"":{""Code"":""3"",""Message"":""no licence""}}")
-                                                  c.Response.ContentType = "application/json"
-                                                  c.Response.OutputStream.Write(body, 0, body.Length)
-                                                  c.Response.Close()
-                                              Loop
-                                          Catch ex As Exception
-                                          End Try
-                                      End Sub)
-        t.IsBackground = True
-        t.Start()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        listener.Close()
     End Sub
 End Class
 

@@ -10,29 +10,27 @@ Public Class StartTests
         File.WriteAllText(Path.Combine(Temp, "in1.csv"), "id;name;price" & vbLf & "0;skipped;0" & vbLf & "1;""Smith, John"";10.5" & vbLf &
                           "2;Anné;7" & vbLf & "3;Dropped;1" & vbLf & "4;Zoe;2" & vbLf & "9;trailer;0" & vbLf, Encoding.GetEncoding(1252))
         File.WriteAllText(Path.Combine(Temp, "fixed.txt"), "001Widget    12.50" & vbLf & "002Gadget     3.00" & vbLf)
-        Using api As New RefusingApi
-            Save("FileSettings.xml", Table("file", "name", "p1", "p2"))
-            Save("GeneralSettings.xml", Profile("general", "timerinterval", "300"))
-            Save("MainSettings.xml",
-                 Profile("p1", "source", Path.Combine(Temp, "in1.csv"), "delim", "59", "skipstart", "1", "skipend", "1", "rowbulks", "2",
-                         "filter", "name <> 'Dropped'", "encoding-in", "windows-1252", "newdelim", "44", "prefix", "t1_", "filename", "one.csv",
-                         "donotsend", "1", "backup", "\bk1", "run_exe_path", "/bin/sh@-c ""echo ran > ran1.txt"""),
-                 Profile("p2", "source", Path.Combine(Temp, "fixed.txt"), "fixed_cols", "3,10,5", "headers", "0", "newdelim", "9",
-                         "text_qualifier_out", "39", "removecols", "Column3", "reversecols", "Column2", "encoding-out", "utf-8",
-                         "write_key_val_file", "1", "key_val_main_key_col", "Column1", "makezip", "1", "prefix", "t2_", "filename", "two.txt",
-                         "webapi", "1", "authorizeurl", api.Url & "auth"))
+        Save("FileSettings.xml", Table("file", "name", "p1", "p2"))
+        Save("GeneralSettings.xml", Profile("general", "timerinterval", "300"))
+        Save("MainSettings.xml",
+             Profile("p1", "source", Path.Combine(Temp, "in1.csv"), "delim", "59", "skipstart", "1", "skipend", "1", "rowbulks", "2",
+                     "filter", "name <> 'Dropped'", "encoding-in", "windows-1252", "newdelim", "44", "prefix", "t1_", "filename", "one.csv",
+                     "donotsend", "1", "backup", "\bk1", "run_exe_path", "/bin/sh@-c ""echo ran > ran1.txt"""),
+             Profile("p2", "source", Path.Combine(Temp, "fixed.txt"), "fixed_cols", "3,10,5", "headers", "0", "newdelim", "9",
+                     "text_qualifier_out", "39", "removecols", "Column3", "reversecols", "Column2", "encoding-out", "utf-8",
+                     "write_key_val_file", "1", "key_val_main_key_col", "Column1", "makezip", "1", "prefix", "t2_", "filename", "two.txt",
+                     "webapi", "1", "authorizeurl", web.BaseUrl & "auth"))
 
-            Assert.Equal(0, RunProgram(""))
+        Assert.Equal(0, RunProgram(""))
 
-            Assert.Equal({"id,name,price", "1,""Smith, John"",10.5", "2,Anné,7", "4,Zoe,2"}, File.ReadAllLines(Output(AtStart("t1_*_one.csv"))))
-            Assert.False(File.Exists(Path.Combine(Temp, "in1.csv")))
-            Assert.Single(Directory.GetFiles(AtStart("bk1"), "*_in1.csv"))
-            Assert.True(File.Exists(AtStart("ran1.txt")))
-            ' p2 does not inherit p1's donotsend: its upload asks for the licence, which is refused.
-            Assert.Equal({"Column1" & vbTab & "Column2", "001" & vbTab & "tegdiW", "002" & vbTab & "tegdaG"}, Gunzip(Output(AtStart("t2_*_two.txt.gz"))))
-            Assert.Equal("MainKey" & vbTab & "Values", Gunzip(Output(AtStart("key_val_t2_*")))(0))
-            Assert.Equal({"/auth?pluginId=generic"}, api.Requests)
-        End Using
+        Assert.Equal({"id,name,price", "1,""Smith, John"",10.5", "2,Anné,7", "4,Zoe,2"}, File.ReadAllLines(Output(AtStart("t1_*_one.csv"))))
+        Assert.False(File.Exists(Path.Combine(Temp, "in1.csv")))
+        Assert.Single(Directory.GetFiles(AtStart("bk1"), "*_in1.csv"))
+        Assert.True(File.Exists(AtStart("ran1.txt")))
+        ' p2 does not inherit p1's donotsend: its upload asks for the licence, which is refused.
+        Assert.Equal({"Column1" & vbTab & "Column2", "001" & vbTab & "tegdiW", "002" & vbTab & "tegdaG"}, Gunzip(Output(AtStart("t2_*_two.txt.gz"))))
+        Assert.Equal("MainKey" & vbTab & "Values", Gunzip(Output(AtStart("key_val_t2_*")))(0))
+        Assert.Equal({"/auth?pluginId=generic"}, Requests().Select(Function(r) CStr(r("Path"))))
     End Sub
 
     <Fact>
@@ -85,22 +83,20 @@ Public Class StartTests
 
     <Fact>
     Public Sub Upload_ByApiAndByFtp_EndsInAuthorizationFailed_WithTheCsvWrittenAndLogged()
-        Using api As New RefusingApi
-            Dim common As String() = {"newdelim", "44", "authorizeurl", api.Url & "auth"}
-            File.WriteAllText(Path.Combine(Temp, "s.csv"), "k,v" & vbLf & "1,x" & vbLf)
-            Save("MainSettings.xml",
-                 Profile("byapi", common.Concat({"source", Path.Combine(Temp, "s.csv"), "filename", "api.csv", "webapi", "1", "uploadurl", api.Url & "upload"}).ToArray()),
-                 Profile("byftp", common.Concat({"source", Path.Combine(Temp, "s.csv"), "filename", "ftp.csv", "ftp", "ftp://127.0.0.1:1/in", "user", "u", "pass", "p"}).ToArray()))
-            For Each name As String In {"byapi", "byftp"}
-                Dim f As Exporter.frmMain = ExporterFor(name)
-                Assert.False(f.ProcessCurrentFile())
-                Assert.Contains("Authorization failed for user:", f.logText)
-                Assert.Contains("running on local desktop. file : " & Output(InHost("*_" & name.Substring(2) & ".csv")), f.logText)
-                Assert.Equal({"k,v", "1,x"}, File.ReadAllLines(Output(InHost("*_" & name.Substring(2) & ".csv"))))
-                Assert.True(File.Exists(Path.Combine(Temp, "s.csv")))
-            Next
-            Assert.Equal({"/auth?pluginId=generic", "/auth?pluginId=generic"}, api.Requests)
-        End Using
+        Dim common As String() = {"newdelim", "44", "authorizeurl", web.BaseUrl & "auth"}
+        File.WriteAllText(Path.Combine(Temp, "s.csv"), "k,v" & vbLf & "1,x" & vbLf)
+        Save("MainSettings.xml",
+             Profile("byapi", common.Concat({"source", Path.Combine(Temp, "s.csv"), "filename", "api.csv", "webapi", "1", "uploadurl", web.BaseUrl & "upload"}).ToArray()),
+             Profile("byftp", common.Concat({"source", Path.Combine(Temp, "s.csv"), "filename", "ftp.csv", "ftp", "ftp://127.0.0.1:1/in", "user", "u", "pass", "p"}).ToArray()))
+        For Each name As String In {"byapi", "byftp"}
+            Dim f As Exporter.frmMain = ExporterFor(name)
+            Assert.False(f.ProcessCurrentFile())
+            Assert.Contains("Authorization failed for user:", f.logText)
+            Assert.Contains("running on local desktop. file : " & Output(InHost("*_" & name.Substring(2) & ".csv")), f.logText)
+            Assert.Equal({"k,v", "1,x"}, File.ReadAllLines(Output(InHost("*_" & name.Substring(2) & ".csv"))))
+            Assert.True(File.Exists(Path.Combine(Temp, "s.csv")))
+        Next
+        Assert.Equal({"/auth?pluginId=generic", "/auth?pluginId=generic"}, Requests().Select(Function(r) CStr(r("Path"))))
     End Sub
 
     Private Shared Function Gunzip(ByVal file As String) As String()
