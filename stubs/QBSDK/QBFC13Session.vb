@@ -185,7 +185,6 @@ Namespace Global.QBFC13Lib
     End Interface
 
     Public Interface IResponseList
-        ReadOnly Property Count As Integer
         Function GetAt(ByVal index As Integer) As IResponse
     End Interface
 
@@ -204,7 +203,6 @@ Namespace Global.QBFC13Lib
 
     Public Interface ICustomerRetList
         Inherits IQBBase
-        ReadOnly Property Count As Integer
         Function GetAt(ByVal index As Integer) As ICustomerRet
     End Interface
 
@@ -229,12 +227,6 @@ Namespace Global.QBFC13Lib
         Public ReadOnly Property ResponseList As IResponseList Implements IMsgSetResponse.ResponseList
             Get
                 Return Me
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer Implements IResponseList.Count
-            Get
-                Return result.Responses.Count
             End Get
         End Property
 
@@ -295,12 +287,6 @@ Namespace Global.QBFC13Lib
         Public ReadOnly Property Type As IQBENType(Of ENObjectType) Implements IQBBase.Type
             Get
                 Return New QBEnumValue(Of ENObjectType)(ENObjectType.otCustomerRetList)
-            End Get
-        End Property
-
-        Public ReadOnly Property Count As Integer Implements ICustomerRetList.Count
-            Get
-                Return rets.Count
             End Get
         End Property
 
