@@ -32,10 +32,14 @@ Public Class CloudTests
         Save("changer.xml", Table("t", "old,new,wrnty", "code", "code", "ItemExternalID", "cat", "cat", "MainCategory", "color", "color", "Filter(Property)"))
         Assert.Equal({"code,cat,color", "1,Tools,red", "2,Toys,red", "3,Toys,blue"},
                      Export("code,cat,color|1,Tools,red|2,Toys,red|3,Toys,blue", "datatype", "items", "reconfig", "1", "create_categories", "1", "remap", "1",
-                            "create_filters", "1", "api_delimiter", "59", "settingurl", web.BaseUrl & "exporter/settings", "categoriesurl", web.BaseUrl & "exporter/categories",
+                            "prepare_filters", "1", "api_delimiter", "59", "settingurl", web.BaseUrl & "exporter/settings", "categoriesurl", web.BaseUrl & "exporter/categories",
                             "mappingurl", web.BaseUrl & "exporter/mappings", "filtersurl", web.BaseUrl & "exporter/filters"))
+        Assert.Equal({"/exporter/settings", "/exporter/categories", "/exporter/mappings"}, Requests().Select(Function(r) CStr(r("Path"))))
+        ' The filters prepared per value are posted later, as 006's wizard does after the upload.
+        lastRun.RunSavedFilters()
         Dim sent = Requests()
-        Assert.Equal({"/exporter/settings", "/exporter/categories", "/exporter/mappings", "/exporter/filters", "/exporter/filters"}, sent.Select(Function(r) CStr(r("Path"))))
+        Assert.Equal({"/exporter/filters", "/exporter/filters"}, sent.Skip(3).Select(Function(r) CStr(r("Path"))))
+        Assert.Contains("""FilterName"": ""red""", CStr(sent(3)("Body")))
         Assert.Contains("""Value"": "";""", CStr(sent(0)("Body")))
         Assert.Contains("""Tools""", CStr(sent(1)("Body")))
         Assert.Contains("""Key"": ""MainCategory""", CStr(sent(2)("Body")))
