@@ -7,8 +7,12 @@ Public Class FormTests
     Public Sub Job7_TestConn_HostQueryShowsConnectionIsOk()
         ' testConn begins its session on this fixed company file path.
         Dim qbw As String = "C:\Users\Public\Documents\Intuit\QuickBooks\Sample Company Files\QuickBooks 2013\sample_wholesale-distribution business.QBW"
-        If Path.GetDirectoryName(qbw) <> "" Then Directory.CreateDirectory(Path.GetDirectoryName(qbw))
-        File.WriteAllText(qbw, "<QBCompany/>")
+        ' On Linux that names a file in the current folder, read as a file of that very name or (as
+        ' a URI) below a folder "C:": both are written.
+        Dim tree As String = qbw.Replace("\", "/")
+        Directory.CreateDirectory(Path.GetDirectoryName(tree))
+        File.WriteAllText(tree, "<QBCompany/>")
+        Process.Start("cp", """" & tree & """ """ & qbw & """").WaitForExit()
         Dim shown As New List(Of String)
         Dim closer As New Timer With {.Interval = 100}
         AddHandler closer.Tick, Sub()
@@ -25,7 +29,7 @@ Public Class FormTests
                 closer.Stop()
             End Using
         Finally
-            File.Delete(qbw)
+            Process.Start("rm", "-r C: """ & qbw & """").WaitForExit()
         End Try
         Assert.Equal({"connection is ok!"}, shown)
     End Sub
