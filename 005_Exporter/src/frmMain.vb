@@ -642,11 +642,11 @@ Partial Public Class frmMain
         Dim preText As String = GetSettings("prefix", "")
         Dim fname As String
         ' Upload-only, static-file and server runs rebuild the remote name from prefix and
-        ' filename. It is timestamped unless the type is "activity" or is_ftp_out_static_name is
+        ' filename. It is timestamped unless the type is "activities" or is_ftp_out_static_name is
         ' "1". Otherwise the local name is reused.
         If (isOnlyUpload Or (Not Me.staticfile = "") Or RunFromWebService) Then
             Select Case Me.DataTypeAsString
-                Case "activity"
+                Case "activities"
                     fname = preText + GetSettings("filename", "")
                 Case Else
                     If GetSettings("is_ftp_out_static_name", "") = "1" Then
