@@ -103,7 +103,7 @@ Partial Class frmMain_3
         Me.cmboTranType.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.cmboTranType.Font = New System.Drawing.Font("Microsoft Sans Serif", 12.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(177, Byte))
         Me.cmboTranType.FormattingEnabled = True
-        Me.cmboTranType.Items.AddRange(New Object() {"Sales Order", "Invoice", "Estimate"})
+        Me.cmboTranType.Items.AddRange(New Object() {"Sales Order", "Sales Receipt", "Invoice"})
         Me.cmboTranType.Location = New System.Drawing.Point(341, 102)
         Me.cmboTranType.Margin = New System.Windows.Forms.Padding(4)
         Me.cmboTranType.Name = "cmboTranType"

@@ -61,7 +61,7 @@ Public Class frmMain_3
         WriteWizardLog("started 3rd form")
         Dim force_trn_type As String = ""
         If force_trn_type = "" Then
-            cmboTranType.SelectedText = "Sales Order"
+            force_trn_type = "Sales Order"
         End If
         Try
             cmboTranType.Text = force_trn_type

@@ -78,7 +78,7 @@ Public Class frmMain_4
         iMainPerc = 45
         Me.backProcess.ReportProgress(45)
         qbHandlerExport.ExportFixedPriveLevels()
-        iMainPerc = iMainPerc
+        iMainPerc = 50
 
         strMainProgress = "Exporting per item price levels..."
         WriteWizardLog(strMainProgress)
@@ -172,6 +172,11 @@ Public Class frmMain_4
     End Sub
 
     Private Sub backProcess_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles backProcess.RunWorkerCompleted
+        If e.Error IsNot Nothing Then
+            WriteWizardLog("error while exporting , User: " & strUser & vbCrLf & e.Error.ToString)
+            lblError.Text = "Error while uploading data. Please contact support."
+            Exit Sub
+        End If
         ProgressBarSub.Value = qbHandlerExport.processStatus
         ' The form is hidden, not closed, so FormClosing does not ask the user to confirm exit.
         Me.Visible = False

@@ -44,4 +44,75 @@ Public Class StepTests
         Assert.Equal({message}, Said)
         Assert.Equal("", Requests())
     End Sub
+
+    <Fact>
+    Public Sub Step2_ReadAndWriteApprovalsUnlockNextWhichSavesTheCompanyFile()
+        Dim company As String = NewCompanyFile()
+        Dim step2 As frmMain_2 = Steps.frmMain_2
+        step2.Show()
+        Find(Of TextBox)(step2, "txtCompany").Text = company
+        Expect("Yes")
+        Click(step2, "btnApproveExp")
+        Assert.True(Until(Function() Find(Of PictureBox)(step2, "picApproveRead").Visible))
+        Assert.False(Find(Of Button)(step2, "btnNext").Enabled)
+        Click(step2, "btnApproveImp")
+        Assert.True(Until(Function() Find(Of Button)(step2, "btnNext").Enabled))
+        Assert.Contains("{\""companyfile\"":\""" & company & "\""}", Requests())
+
+        Click(step2, "btnNext")
+        Assert.Equal(company, GetSettings("companyfile", AppDomain.CurrentDomain.BaseDirectory & "QBExporterSettings.xml"))
+        Assert.Equal(company, strcompanyFile)
+        Assert.True(Steps.frmMain_3.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub Step3_StartsOnSalesOrderAndQueuesTheChosenTypeAsTheImportersCode()
+        Dim step3 As frmMain_3 = Steps.frmMain_3
+        step3.Show()
+        Dim types As ComboBox = Find(Of ComboBox)(step3, "cmboTranType")
+        Assert.Equal({"Sales Order", "Sales Receipt", "Invoice"}, types.Items.Cast(Of String)())
+        Assert.Equal("Sales Order", types.Text)
+        Assert.True(Find(Of Button)(step3, "btnNext").Enabled)
+
+        types.SelectedItem = "Sales Receipt"
+        Click(step3, "btnNext")
+        ' Step 4 opens and sends the queue to the cloud first.
+        Assert.True(Until(Function() Requests().Contains("{\""force_trn_type\"":\""88\""}")))
+        Assert.True(Until(Function() Not Steps.frmMain_4.backProcess.IsBusy))
+    End Sub
+
+    <Fact>
+    Public Sub Step4_ExportsFromTheHostUploadsThroughTheExporterToItsLicenceCheckAndOpensStep5()
+        Dim exported As String = AppDomain.CurrentDomain.BaseDirectory & "exported_files\"
+        Dim files As String() = {"qbitems.csv", "qbfixprices.csv", "qbitemprices.csv", "qbcusts.csv"}
+        For Each name As String In files
+            File.Delete(exported & name)
+        Next
+        strcompanyFile = NewCompanyFile()
+        Dim step4 As frmMain_4 = Steps.frmMain_4
+        step4.Show()
+
+        Assert.True(Until(Function() Steps.frmMain_5.Visible))
+        Assert.All(files, Sub(name) Assert.True(File.Exists(exported & name), name))
+        Dim sent As String = Requests()
+        Assert.Contains("""Path"":""/wizard/scheduler?ClientToken=&ApplicationId=13""", sent)
+        Assert.Contains("ItemServiceRet", sent) ' the items' main categories
+        Assert.Contains("""Key\"": \""Accounts\""", sent) ' the customers' mapping
+        Assert.Contains("""Path"":""/auth?pluginId=generic""", sent)
+        Assert.Equal("Error while uploading data. Please contact support.", Find(Of Label)(step4, "lblError").Text)
+    End Sub
+
+    <Fact>
+    Public Sub Step4_StaysWithAnErrorWhenTheCloudCannotBeReached()
+        Server.Stop()
+        Server = Nothing
+        strcompanyFile = NewCompanyFile()
+        Dim step4 As frmMain_4 = Steps.frmMain_4
+        step4.Show()
+
+        Assert.True(Until(Function() Not step4.backProcess.IsBusy))
+        Assert.Equal("Error while uploading data. Please contact support.", Find(Of Label)(step4, "lblError").Text)
+        Assert.True(step4.Visible)
+        Assert.False(Steps.frmMain_5.Visible)
+    End Sub
 End Class

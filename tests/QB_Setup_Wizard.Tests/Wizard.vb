@@ -66,6 +66,20 @@ Module Wizard
         Return condition()
     End Function
 
+    ' A company file for the host stand-in: two items, a price level of each kind and a customer.
+    Function NewCompanyFile() As String
+        Dim file As String = Path.Combine(Path.GetTempPath(), "wizard-" & Guid.NewGuid().ToString("N") & ".qbw")
+        IO.File.WriteAllText(file, "<QBCompany>" &
+            "<ItemServiceRet><ListID>10-1</ListID><Name>Labor</Name><FullName>Labor</FullName><SalesOrPurchase><Price>40.00</Price></SalesOrPurchase></ItemServiceRet>" &
+            "<ItemInventoryRet><ListID>11-1</ListID><Name>Bolt</Name><FullName>Bolt</FullName><SalesPrice>0.50</SalesPrice></ItemInventoryRet>" &
+            "<PriceLevelRet><ListID>20-1</ListID><Name>Wholesale</Name><PriceLevelType>PerItem</PriceLevelType>" &
+            "<PriceLevelPerItemRet><ItemRef><ListID>11-1</ListID><FullName>Bolt</FullName></ItemRef><CustomPrice>0.40</CustomPrice></PriceLevelPerItemRet></PriceLevelRet>" &
+            "<PriceLevelRet><ListID>21-1</ListID><Name>Plus</Name><PriceLevelType>FixedPercentage</PriceLevelType><PriceLevelFixedPercentage>10.00</PriceLevelFixedPercentage></PriceLevelRet>" &
+            "<CustomerRet><ListID>30-1</ListID><Name>Ann Lee</Name><FullName>Ann Lee</FullName><Phone>555-1000</Phone></CustomerRet>" &
+            "</QBCompany>")
+        Return file
+    End Function
+
     Function Requests() As String
         Return If(File.Exists(Server.RequestLog), File.ReadAllText(Server.RequestLog), "")
     End Function
