@@ -12,6 +12,7 @@ Public MustInherit Class ImporterRun
     Protected ReadOnly App As String = Path.Combine(Dir, "app")
     Protected ReadOnly Inbox As String = Path.Combine(Dir, "in")
     Protected ReadOnly CompanyFile As String = Path.Combine(Dir, "company.xml")
+    Private ReadOnly errors As New Text.StringBuilder
 
     Protected Sub New()
         Directory.CreateDirectory(App)
@@ -57,7 +58,15 @@ Public MustInherit Class ImporterRun
         psi.UseShellExecute = False
         psi.WorkingDirectory = App
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
-        Return Process.Start(psi)
+        psi.RedirectStandardError = True
+        Dim p As Process = Process.Start(psi)
+        AddHandler p.ErrorDataReceived, Sub(sender, e)
+                                            SyncLock errors
+                                                errors.AppendLine(e.Data)
+                                            End SyncLock
+                                        End Sub
+        p.BeginErrorReadLine()
+        Return p
     End Function
 
     ''' <summary>Runs the program to its end on the close timer.</summary>
@@ -65,12 +74,15 @@ Public MustInherit Class ImporterRun
         AssertEnds(StartProgram(args))
     End Sub
 
-    Protected Shared Sub AssertEnds(p As Process)
+    Protected Sub AssertEnds(p As Process)
         If Not p.WaitForExit(60000) Then
             p.Kill()
             Assert.Fail("the program did not end on its timer")
         End If
-        Assert.Equal(0, p.ExitCode)
+        p.WaitForExit()
+        SyncLock errors
+            Assert.True(p.ExitCode = 0, "exit code " & p.ExitCode & ": " & errors.ToString())
+        End SyncLock
     End Sub
 
     Protected Function Company() As XElement
