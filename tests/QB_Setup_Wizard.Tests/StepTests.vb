@@ -115,4 +115,31 @@ Public Class StepTests
         Assert.True(step4.Visible)
         Assert.False(Steps.frmMain_5.Visible)
     End Sub
+
+    <Fact>
+    Public Sub CancelAsksToConfirmLogsTheReasonAndPostsTheWizardLogOnExit()
+        Steps.frmMain_1.Show() ' its Load hooks the exit
+        Dim step3 As frmMain_3 = Steps.frmMain_3
+        step3.Show()
+        Expect("No")
+        Click(step3, "btnCancel")
+        Assert.True(step3.Visible)
+        Expect("Yes")
+        Expect("OK", "trying another tool")
+        ' The exit event comes at the end of the message loop, as in the program.
+        Dim user As New Timer With {.Interval = 100}
+        AddHandler user.Tick, Sub()
+                                  user.Stop()
+                                  Click(step3, "btnCancel")
+                              End Sub
+        user.Start()
+        Application.Run(step3)
+
+        Assert.Equal({"Are you sure you want to leave Zendanor for Quickbooks Setup?", "Are you sure you want to leave Zendanor for Quickbooks Setup?",
+                      "To help us help you - please specify the reason you are quiting the wizard"}, Said)
+        Assert.Contains("reason : trying another tool", Requests())
+        Assert.Contains("""Path"":""/wizard/settings""", Requests())
+        Assert.Contains("wizard_log", Requests())
+        Assert.False(step3.Visible)
+    End Sub
 End Class

@@ -7,6 +7,7 @@ Imports QB_Setup_Wizard
 ' InputBox) by clicking the button a test expects.
 Module Wizard
     Public Server As WebService.Server
+    Private standInUrl As String = "http://127.0.0.1:8765/" ' as App.config names it
     ' What the answered dialogs said (a MessageBox's text, an InputBox's prompt), in order.
     Public Said As New List(Of String)
     Private ReadOnly answers As New Queue(Of String())
@@ -21,8 +22,16 @@ Module Wizard
             Dim keys As New Specialized.NameValueCollection(ConfigurationSettings.AppSettings)
             Web.HttpUtility.UrlPathEncode("")
             If ConfigurationSettings.AppSettings.Count = 0 Then ConfigurationSettings.AppSettings.Add(keys)
-            Dim standIn As New WebService.Server(18006)
+            ' The stand-in runs on a free port; the URL settings are pointed at it.
+            Dim port As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            port.Start()
+            Dim standIn As New WebService.Server(CType(port.LocalEndpoint, Net.IPEndPoint).Port)
+            port.Stop()
             standIn.Start()
+            For Each key As String In ConfigurationSettings.AppSettings.AllKeys
+                ConfigurationSettings.AppSettings.Set(key, ConfigurationSettings.AppSettings(key).Replace(standInUrl, standIn.BaseUrl))
+            Next
+            standInUrl = standIn.BaseUrl
             Server = standIn
         End If
         File.Delete(Server.RequestLog)
