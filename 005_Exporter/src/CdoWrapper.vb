@@ -1,6 +1,3 @@
-Imports System.Text
-Imports System.Text.RegularExpressions
-
 ''' <summary>The parts of an e-mail message that AddEmailColumns writes to the table.</summary>
 Public Class EmailDetails
     Public Subject As String = ""

@@ -1,5 +1,3 @@
-Imports System.Security.Cryptography
-
 ''' <summary>
 ''' Symmetric encryption of short stored values (AES; the key text is hashed to the AES key, the
 ''' random IV leads the Base64 result).

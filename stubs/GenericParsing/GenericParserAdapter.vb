@@ -1,7 +1,5 @@
 ' Stand-in for the GenericParsing library (not served by any package registry here): a small
 ' delimited and fixed-width text parser with only the members this repo calls.
-Imports System.IO
-Imports System.Text
 
 Public Class GenericParserAdapter
     Private sourcePath As String

@@ -1,7 +1,5 @@
 ' Stand-in for the Loggly client (a cloud log service, not served here): each event is written
 ' as one JSON line to loggly.log in the program's folder instead of being sent.
-Imports System.IO
-Imports Newtonsoft.Json
 
 Public Interface ILogglyClient
     Sub Log(ByVal logEvent As LogglyEvent)

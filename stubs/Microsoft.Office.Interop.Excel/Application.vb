@@ -2,9 +2,6 @@
 ' spreadsheet host here): opens a workbook with the ExcelDataReader package and saves its first
 ' sheet as comma-separated (xlCSVWindows) or tab-delimited (xlTextWindows) text in the system's
 ' code page. Only the members this repo calls.
-Imports System.IO
-Imports System.Text
-Imports ExcelDataReader
 
 Namespace Microsoft.Office.Interop.Excel
 

@@ -7,14 +7,6 @@
 '        the job still runs, 3 that it finished well, anything else that it failed.
 ' (stubs/WebService serves these under /sdk/.)
 ' Requests carry the consumer key (X-Pepperi-ConsumerKey) and Basic "TokenAuth:<token>".
-Imports System.IO
-Imports System.IO.Compression
-Imports System.Net
-Imports System.Text
-Imports Newtonsoft.Json
-Imports Pepperi.SDK.Contracts
-Imports Pepperi.SDK.Endpoints.Fixed
-Imports Pepperi.SDK.Helpers
 
 Namespace Pepperi.SDK
 

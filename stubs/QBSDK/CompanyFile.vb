@@ -45,12 +45,6 @@
 '    the element is made when a value is set below it), Append(name) (a new list entry),
 '    SetValue(v) (Boolean true/false, Date yyyy-MM-dd, numbers invariant, QBFC enum dmEmail -> Email),
 '    GetValue() (Nothing when absent), Exists, Children(name); New(element) wraps a Ret to read.
-Imports System.Globalization
-Imports System.IO
-Imports System.Runtime.InteropServices
-Imports System.Text
-Imports System.Text.RegularExpressions
-Imports System.Xml
 
 ''' <summary>HRESULTs of the stand-in. NotRunning and SingleUser are the ones the callers test;
 ''' the others are this stand-in's own.</summary>

@@ -25,8 +25,6 @@
 '        RowCount = records of the kept CSV after the header (quoted line breaks don't split a record).
 '        An unknown job answers 404 {"Error":"no job <n>"}.
 ' Any other path answers 404.
-Imports Newtonsoft.Json
-Imports Newtonsoft.Json.Linq
 
 Public Module Program
     Sub Main(ByVal args As String())

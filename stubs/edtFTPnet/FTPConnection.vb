@@ -1,8 +1,6 @@
 ' Stand-in for the edtFTPnet library (EnterpriseDT.Net.Ftp, not served by any package registry
 ' here): an FTP client with only the members this repo calls. The framework's FtpWebRequest does
 ' the transfers; ServerAddress may carry a port as "host:port".
-Imports System.IO
-Imports System.Net
 
 Namespace EnterpriseDT.Net.Ftp
 

@@ -1,6 +1,3 @@
-Imports System.IO.Compression
-Imports System.Xml.Linq
-
 ''' <summary>Issue 8: database and Excel sources, remote and embedded runs, catalog setup and bulk upload.</summary>
 Public Class CloudTests
     Inherits ProgramFolder

@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-
 ''' <summary>
 ''' The program reads its profiles from its own folder, the test output folder here. Each test
 ''' writes the settings files it needs there and everything it leaves is removed afterwards. The

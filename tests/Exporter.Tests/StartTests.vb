@@ -1,6 +1,3 @@
-Imports System.IO.Compression
-Imports System.Text
-
 ''' <summary>Issue 6: the program from its own start, the FTP source and the licence-checked upload.</summary>
 Public Class StartTests
     Inherits ProgramFolder

@@ -1,5 +1,3 @@
-Imports ExporterEditor
-
 Public Class EditTests
     <Fact>
     Public Sub SaveAndApplyAll_WriteTheTabsTableToEveryProfile()

@@ -1,5 +1,3 @@
-Imports ExporterEditor
-
 Public Class ProfileTests
     Private Shared Function Source(name As String, pick As Func(Of frmSource, RadioButton), type As String) As Action(Of Form)
         Return Sub(d)

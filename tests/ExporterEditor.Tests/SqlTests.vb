@@ -1,6 +1,3 @@
-Imports System.Data.Odbc
-Imports ExporterEditor
-
 Public Class SqlTests
     <Fact>
     Public Sub OdbcSource_SavesPreviewsWithParametersAndExports()

@@ -1,6 +1,3 @@
-Imports ExporterEditor
-Imports System.Reflection
-
 ' Drives frmMain as a user would: the program folder holds the settings files the test writes,
 ' hidden buttons are clicked through their Click event, and the dialogs the handlers open are
 ' answered by Answers.

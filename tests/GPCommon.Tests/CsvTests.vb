@@ -1,5 +1,3 @@
-Imports System.IO
-
 Public Class CsvTests
     <Fact>
     Public Sub ReadUTF8FileDelim_FiltersAndSortsQuotedRows()

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Net.Sockets
-
 Public Class FtpTests
     ''' <summary>Debian's python3-pyftpdlib on 127.0.0.1, user "up" / "pw", writable root.</summary>
     Private Shared Function StartFtp(root As String, port As Integer) As Process

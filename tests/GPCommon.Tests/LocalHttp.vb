@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-
 ''' <summary>An HTTP listener on 127.0.0.1 that keeps each request and answers with the given function.</summary>
 Friend Class LocalHttp
     Implements IDisposable

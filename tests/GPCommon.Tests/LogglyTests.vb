@@ -1,6 +1,3 @@
-Imports System.IO
-Imports Newtonsoft.Json.Linq
-
 Public Class LogglyTests
     <Fact>
     Public Sub SendLog_WritesEachEventUnlessDisabled()

@@ -1,7 +1,3 @@
-Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-
 Public Class MailTests
     ''' <summary>A one-message SMTP server on 127.0.0.1; the task gives the DATA it received.</summary>
     Private Shared Function ReceiveOneMail(listener As TcpListener) As Task(Of String)

@@ -1,5 +1,3 @@
-Imports System.IO
-
 Public Class SettingsTests
     ' The code joins file names to BaseDirectory without a separator; under the test runner's
     ' AppDomain that folder has no trailing slash, so the files are named the same way here.

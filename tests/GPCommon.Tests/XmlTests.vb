@@ -1,6 +1,3 @@
-Imports System.IO
-Imports System.Xml
-
 Public Class XmlTests
     <Fact>
     Public Sub XmlConvertor_TurnsRepeatedElementsIntoRows()

@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-
 ''' <summary>The company file, settings and program folder the tests write.</summary>
 Public Module Company
     Public Const Records As String = "<QBCompany>" &

@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>Job 4 (ProcessHandler as 006 uses it), job 5 (the tray icon) and the rules the exports rest on.</summary>
 Public Class HandlerTests
     Implements IDisposable

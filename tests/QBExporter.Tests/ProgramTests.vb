@@ -1,5 +1,3 @@
-Imports System.Net
-
 ''' <summary>Jobs 1-3: QBExporter.exe started the way a user starts it, in a program folder the test writes.</summary>
 Public Class ProgramTests
     Implements IDisposable

@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>Drives QBEditor as a user does: shown, tabs selected, buttons clicked, message boxes read and closed.</summary>
 Public Module Ui
     Public ReadOnly BaseDir As String = AppDomain.CurrentDomain.BaseDirectory

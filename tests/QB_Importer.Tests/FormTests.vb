@@ -1,5 +1,3 @@
-Imports System.Reflection
-
 ''' <summary>Job 7: the two forms nothing in the program opens, shown by the test.</summary>
 Public Class FormTests
 
@@ -14,7 +12,7 @@ Public Class FormTests
         File.WriteAllText(tree, "<QBCompany/>")
         Process.Start("cp", """" & tree & """ """ & qbw & """").WaitForExit()
         Dim shown As New List(Of String)
-        Dim closer As New Timer With {.Interval = 100}
+        Dim closer As New System.Windows.Forms.Timer With {.Interval = 100}
         AddHandler closer.Tick, Sub()
                                     For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
                                         shown.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))

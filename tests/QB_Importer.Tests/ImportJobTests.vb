@@ -1,6 +1,3 @@
-Imports System.Threading
-Imports System.Net
-
 ''' <summary>Jobs 1-6: QBImporter.exe started as a user starts it, on files the test writes.</summary>
 Public Class ImportJobTests
     Inherits ImporterRun

@@ -1,7 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Threading
-
 ''' <summary>
 ''' A program folder with QBImporter.exe and what a run needs (settings, mapping files, a company
 ''' file, a data folder), written by the test; Run starts the program the way a user does.

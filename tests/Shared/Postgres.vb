@@ -1,18 +1,16 @@
-Imports System.Net
-Imports System.Net.Sockets
-
 ' A throwaway PostgreSQL server (Debian's postgresql package) on 127.0.0.1 and a free port, reached
 ' through unixODBC with the "PostgreSQL Unicode" driver that odbc-postgresql registers.
+' Shared by the Exporter and ExporterEditor tests.
 Public Class Postgres
     Implements IDisposable
     Private ReadOnly bin As String = Directory.GetDirectories("/usr/lib/postgresql").Max() & "/bin/"
-    Private ReadOnly root As String = Path.Combine(Path.GetTempPath(), "ee_pg_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly root As String = Path.Combine(Path.GetTempPath(), "pg_" & Guid.NewGuid().ToString("N"))
     Public ReadOnly ConnectionString As String
 
     Public Sub New()
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         l.Start()
-        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        Dim port As Integer = CType(l.LocalEndpoint, Net.IPEndPoint).Port
         l.Stop()
         Directory.CreateDirectory(root)
         ' initdb refuses to run as root: the server then runs as the package's postgres user
@@ -20,6 +18,13 @@ Public Class Postgres
         Run(bin & "initdb", "-A trust -U postgres -D " & root & "/data")
         Run(bin & "pg_ctl", "-w -D " & root & "/data -l " & root & "/log -o ""-p " & port & " -k " & root & " -c listen_addresses=127.0.0.1"" start")
         ConnectionString = "Driver={PostgreSQL Unicode};Server=127.0.0.1;Port=" & port & ";Database=postgres;Uid=postgres;"
+    End Sub
+
+    Public Sub Execute(ByVal sql As String)
+        Using c As New Odbc.OdbcConnection(ConnectionString), cmd As New Odbc.OdbcCommand(sql, c)
+            c.Open()
+            cmd.ExecuteNonQuery()
+        End Using
     End Sub
 
     Private Sub Run(exe As String, args As String)
