@@ -66,6 +66,23 @@ Public Class StepTests
     End Sub
 
     <Fact>
+    Public Sub Step2_AFileTheHostCannotOpenShowsItsErrorAndKeepsNextLocked()
+        Dim notACompany As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".qbw")
+        File.WriteAllText(notACompany, "not a company file")
+        Dim step2 As frmMain_2 = Steps.frmMain_2
+        step2.Show()
+        Find(Of TextBox)(step2, "txtCompany").Text = notACompany
+        Expect("Yes")
+        Expect("OK")
+        Click(step2, "btnApproveExp")
+
+        Assert.True(Until(Function() Said.Count = 2))
+        Assert.StartsWith("HRESULT = ", Said(1)) ' the host's error, as the handler words it
+        Assert.False(Find(Of PictureBox)(step2, "picApproveRead").Visible)
+        Assert.False(Find(Of Button)(step2, "btnNext").Enabled)
+    End Sub
+
+    <Fact>
     Public Sub Step3_StartsOnSalesOrderAndQueuesTheChosenTypeAsTheImportersCode()
         Dim step3 As frmMain_3 = Steps.frmMain_3
         step3.Show()
