@@ -16,10 +16,6 @@ Public Class frmMain_5
         Me.ClientSize = New Size(280, 100)
     End Sub
 
-    Private Sub frmMain_5_Load(sender As Object, e As EventArgs) Handles Me.Load
-        WriteWizardLog("started 5th form")
-    End Sub
-
     Private Sub btnFinish_Click(sender As Object, e As EventArgs) Handles btnFinish.Click
         Me.Close()
     End Sub
