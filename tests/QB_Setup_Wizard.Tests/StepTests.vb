@@ -1,5 +1,3 @@
-Imports QB_Setup_Wizard
-
 ' One test a step, through the forms' own handlers, the way the wizard joins them.
 Public Class StepTests
     Implements IDisposable

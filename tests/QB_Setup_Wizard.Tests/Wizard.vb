@@ -1,7 +1,3 @@
-Imports System.Configuration
-Imports System.Threading
-Imports QB_Setup_Wizard
-
 ' Runs the wizard's forms on the test thread the way a user drives them: the web stand-in on the
 ' App.config port, a message pump, and a timer that answers the wizard's dialogs (MsgBox, MessageBox,
 ' InputBox) by clicking the button a test expects.
@@ -15,7 +11,7 @@ Module Wizard
 
     ' A fresh start for a test: stand-in up with an empty request log, the module's state cleared.
     Sub Begin()
-        SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         If Server Is Nothing Then
             ' In a test host (not in the program), Mono's System.Web swaps in an empty appSettings on
             ' its first use (the wizard's HttpUtility calls): the App.config keys are put back into it.
@@ -70,7 +66,7 @@ Module Wizard
         Dim limit As Date = Now.AddSeconds(seconds)
         Do Until condition() OrElse Now > limit
             Application.DoEvents()
-            Thread.Sleep(20)
+            Threading.Thread.Sleep(20)
         Loop
         Return condition()
     End Function
