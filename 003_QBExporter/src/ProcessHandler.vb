@@ -216,38 +216,8 @@ Public Class ProcessHandler
 
     Public Function GetLots() As DataTable
         'General Summary Report Query
-        Dim xdocResult As New XmlDocument
-        Dim rgNodes As XmlNodeList
-        Dim tblResults As New DataTable
-
-        Dim tblColumns As New Collection
-
         Dim respXML As String = QBXMLQuery("GeneralSummaryReportQueryRq", "lots")
-        xdocResult.LoadXml(respXML)
-
-        ' Read like the aging report: ColDesc titles by colID (colID 1 is the row label), one row
-        ' per DataRow, the RowData value as ItemName.
-        rgNodes = xdocResult.GetElementsByTagName("ColDesc")
-        For Each xnCol As XmlNode In rgNodes
-            If xnCol.Attributes.GetNamedItem("colID").InnerText <> "1" Then
-                tblColumns.Add(xnCol.ChildNodes.Item(0).Attributes.GetNamedItem("value").InnerText, xnCol.Attributes.GetNamedItem("colID").InnerText)
-            End If
-        Next
-
-        rgNodes = xdocResult.GetElementsByTagName("DataRow")
-        For Each xnRow As XmlNode In rgNodes
-            Dim tmpRow As DataRow = tblResults.Rows.Add
-            For Each xnCol As XmlNode In xnRow.ChildNodes
-                If xnCol.Name = "RowData" Then
-                    AddColumnOrValue(tmpRow, tblColumns, "ItemName", xnCol.Attributes.GetNamedItem("value").InnerText)
-                End If
-                If xnCol.Name = "ColData" AndAlso xnCol.Attributes.GetNamedItem("colID").InnerText <> "1" Then
-                    AddColumnOrValue(tmpRow, tblColumns, tblColumns(xnCol.Attributes.GetNamedItem("colID").InnerText), xnCol.Attributes.GetNamedItem("value").InnerText)
-                End If
-            Next
-        Next
-
-        Return tblResults
+        Return ReadSummaryReport(respXML, "ItemName")
     End Function
 
 
@@ -651,13 +621,18 @@ Public Class ProcessHandler
 
     Public Function GetAgingSummary() As DataTable
         'Aging Report Query
+        Dim respXML As String = QBXMLQuery("AgingReportQueryRq", "ARAgingSummary")
+        Return ReadSummaryReport(respXML, "CustomerName")
+    End Function
+
+    ' A summary report's rows (aging, lots): one row per DataRow, its RowData value in the rowLabel column.
+    Private Function ReadSummaryReport(ByVal respXML As String, ByVal rowLabel As String) As DataTable
         Dim xdocResult As New XmlDocument
         Dim rgNodes As XmlNodeList
         Dim tblResults As New DataTable
 
         Dim tblColumns As New Collection
 
-        Dim respXML As String = QBXMLQuery("AgingReportQueryRq", "ARAgingSummary")
         xdocResult.LoadXml(respXML)
 
         rgNodes = xdocResult.GetElementsByTagName("ColDesc")
@@ -671,13 +646,13 @@ Public Class ProcessHandler
         Next
 
         ' Only DataRow elements are read, so text, subtotal and total rows of the report are not
-        ' exported. The customer name comes from the RowData attribute, not from column 1.
+        ' exported. The row label (the customer name) comes from the RowData attribute, not from column 1.
         rgNodes = xdocResult.GetElementsByTagName("DataRow")
         For Each xnRow As XmlNode In rgNodes
             Dim tmpRow As DataRow = tblResults.Rows.Add
             For Each xnCol As XmlNode In xnRow.ChildNodes
                 If xnCol.Name = "RowData" Then
-                    AddColumnOrValue(tmpRow, tblColumns, "CustomerName", xnCol.Attributes.GetNamedItem("value").InnerText)
+                    AddColumnOrValue(tmpRow, tblColumns, rowLabel, xnCol.Attributes.GetNamedItem("value").InnerText)
                 End If
                 If xnCol.Name = "ColData" Then
                     If xnCol.Attributes.GetNamedItem("colID").InnerText <> "1" Then
