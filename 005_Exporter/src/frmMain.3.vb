@@ -134,6 +134,9 @@ Partial Public Class frmMain
             dsChanger.ReadXml(strPath & "\changer.xml")
             pExportObjectMapping = dsChanger.Tables.Item(CurrentFile)
             pExportObjectMapping.Columns.Add("bellatro", GetType(String), "wrnty")
+            ' GetMappedSourceByTarget reads target and source: wrnty, and the column name after the change.
+            pExportObjectMapping.Columns.Add("target", GetType(String), "wrnty")
+            pExportObjectMapping.Columns.Add("source", GetType(String), "new")
         Else
             pExportObjectMapping = pExportObjecMapping
         End If

@@ -392,11 +392,11 @@ Partial Public Class frmMain
                     InvokeProcessStatus(processStatus, logText)
 
 
-                    ' Web service runs always write the transformed CSV and never upload the raw
-                    ' file.
+                    ' Web service runs never upload the raw file. A remote desktop run leaves the CSV
+                    ' to ExportData, which saves curTable and sends it to the server.
                     If RunFromWebService Then
 
-                        DataTable2CSV_Change(curTable, NewDelimeter)
+                        If Not IsRunOnDesktopRemotely Then DataTable2CSV_Change(curTable, NewDelimeter)
 
                     ElseIf bFilter Or isToAddExpressions Or bToChange Or bConcatenate Or bDuplicate _
                                 Or bFormat Or bReplace Or chrRemove <> "" Or isJoin Or isSQL Or isODBC _

@@ -42,6 +42,17 @@ Public Class CloudTests
         Assert.Contains("""Key"": ""MainCategory""", CStr(sent(2)("Body")))
         Assert.Contains("Finished creating filter successfully.", lastRun.logText)
         Assert.Contains("Finished setting mapping successfully.", lastRun.logText)
+
+        ' Without a MainCategory row every item is "General", and its filters come from the columns
+        ' that changer.xml maps to stock and price, under their changed names.
+        Save("changer.xml", Table("t", "old,new,wrnty", "code", "code", "ItemExternalID", "stock", "qty", "InStockQuantity", "price", "cost", "Price"))
+        Assert.Equal(3, Export("code,stock,price|1,4,25|2,30,5", "datatype", "items", "change", "1", "create_categories", "1", "create_filters", "1",
+                               "categoriesurl", web.BaseUrl & "exporter/categories", "filtersurl", web.BaseUrl & "exporter/filters").Length)
+        lastRun.RunSavedFilters()
+        sent = Requests()
+        Assert.Contains("""General""", CStr(sent(sent.Count - 2)("Body")))
+        Dim general = Newtonsoft.Json.Linq.JObject.Parse(CStr(sent.Last()("Body")))("filters")
+        Assert.Equal({"SHOW ALL", "Less than 10 in Stock", "Over 10 in Stock", "Low Price Items(<20)", "Higher Price Items(>=20)"}, general.Select(Function(f) CStr(f("FilterName"))))
     End Sub
 
     <Fact>
@@ -92,6 +103,17 @@ Public Class CloudTests
         Assert.Equal("77", posted.Element("TaskLogId").Value)
         Assert.Equal("c1", posted.Element("ClientId").Value)
         Assert.Empty(Directory.GetFiles(Folder, "task1_*.csv"))
+
+        ' With process_exporter_online 0 the profile's steps run here, and the file sent back shows them.
+        config.Tables("settings_table").Rows.Add("process_exporter_online", "0")
+        config.Tables("settings_table").Rows.Add("replace", "1")
+        config.Tables.Remove("replace_table")
+        config.Tables.Add(Table("replace_table", "col,old,new", "day", "-03-", "-04-"))
+        config.WriteXml(Path.Combine(Temp, "task2.xml"), XmlWriteMode.WriteSchema)
+        Assert.Equal(0, RunProgram("$$$" & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(Path.Combine(Temp, "task2.xml")))))
+        posted = XElement.Parse(CStr(Requests().Last()("Body")))
+        Assert.Equal("ExportResponse_Success", posted.Element("Result").Value)
+        Assert.Equal("id,day,price|1,2024/04/05,3.50|", posted.Element("FileContent").Value.Replace(vbCrLf, "|").Replace(vbLf, "|").TrimStart(ChrW(&HFEFF)))
     End Sub
 
     <Fact>
