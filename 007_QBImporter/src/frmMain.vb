@@ -88,6 +88,8 @@ Partial Public Class frmMain
             Next
         End If
         SmtpMail.Send(Mail)
+        ' Under Mono, Mail.Dispose leaves the attached files open: the attachments are released first.
+        Mail.Attachments.Dispose()
         Mail.Dispose()
     End Sub
 
@@ -313,6 +315,7 @@ Partial Public Class frmMain
                                 Dim dsActivities1 As New DataSet
                                 dsActivities1.ReadXml(fi.FullName)
                                 Dim tblActivities1 As DataTable = dsActivities1.Tables(0)
+                                InternalID = If(tblActivities1.Columns.Contains("BellatroID"), "BellatroID", "InternalID")
                                 Dim tblMapping As DataTable = dsActivities.Tables(0)
                                 allOk = AddNewPayment(tblActivities1, tblMapping)
                                 AddProcessDate(dsActivities1, fi.FullName)

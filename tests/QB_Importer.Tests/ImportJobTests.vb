@@ -98,13 +98,18 @@ Public Class ImportJobTests
     End Sub
 
     <Fact>
-    Public Sub Job3_ActvFile_AddsAPayment()
+    Public Sub Job3_ActvFiles_AddAPaymentEach_OnceAlsoWithAnInternalIDColumn()
         Settings()
         PaymentFile()
+        WriteTable(Path.Combine(Inbox, "ACTV_2.xml"), "act", {"InternalID", "Ref", "Customer", "PayDate", "Amount"}, {"P-2", "PAY8", "Ann", "2024-04-03", "7"})
         Run()
-        Dim pay As XElement = Company().Element("ReceivePaymentRet")
+        Run()
+        Dim pays As List(Of XElement) = Company().Elements("ReceivePaymentRet").OrderBy(Function(p) p.Element("RefNumber").Value).ToList()
+        Assert.Equal({"PAY7", "PAY8"}, pays.Select(Function(p) p.Element("RefNumber").Value))
+        Dim pay As XElement = pays(0)
         Assert.Equal({"PAY7", "Ann", "2024-04-02", "42.50", "true"}, {pay.Element("RefNumber").Value, pay.Element("CustomerRef").Element("FullName").Value, pay.Element("TxnDate").Value, pay.Element("TotalAmount").Value, pay.Element("IsAutoApply").Value})
-        Assert.Equal({"ACTV_1.xml"}, Moved("processed"))
+        Assert.Equal({"ACTV_1.xml", "ACTV_2.xml"}, Moved("processed"))
+        Assert.IsType(Of Date)(FirstRow(Path.Combine(App, "processed", "ACTV_2.xml"))("ProcessDate"))
     End Sub
 
     <Fact>
@@ -112,11 +117,14 @@ Public Class ImportJobTests
         ' The host gives this application read-only access, so it rejects every add.
         File.WriteAllText(CompanyFile, "<QBCompany><IntegratedAppRet><AppName>Zendanor_QB_Importer</AppName><IsReadOnly>true</IsReadOnly></IntegratedAppRet></QBCompany>")
         Dim mail As New MailCatcher
-        Dim script As String = Path.Combine(Dir, "onfail.sh")
+        ' failed_exe is not set: its default path in the program folder is started.
+        Dim script As String = Path.Combine(Directory.CreateDirectory(Path.Combine(App, "logger")).FullName, "SRLogManager.exe")
         File.WriteAllText(script, "#!/bin/sh" & vbLf & "touch """ & Path.Combine(Dir, "failed_exe_ran") & """" & vbLf)
         Process.Start("chmod", "+x " & script).WaitForExit()
+        ' MainSettings.xml as the first run writes it; the failure adds failed_exe after the mail.
+        Run()
         Settings("email_onerror", "1", "smtp_from", "qb@example.org", "smtp_to", "ops@example.org", "smtp_server", "127.0.0.1", "smtp_port", mail.Port.ToString(), "smtp_ssl", "0",
-                 "smtp_user", GPCommon.CryptoHandler.Encrypt("mailuser", Key), "smtp_pass", GPCommon.CryptoHandler.Encrypt("s3cret", Key), "failed_exe", script)
+                 "smtp_user", GPCommon.CryptoHandler.Encrypt("mailuser", Key), "smtp_pass", GPCommon.CryptoHandler.Encrypt("s3cret", Key))
         For Each f As String In {"headers", "items", "accounts"}
             Mapping(f)
         Next
@@ -130,6 +138,9 @@ Public Class ImportJobTests
         Assert.Contains("Subject: Zendanor update to QuickBooks failed. Activity file: ACTV_1.xml", mail.Data)
         Assert.Contains("filename=ACTV_1.xml", mail.Data)
         Assert.True(SpinWait.SpinUntil(Function() File.Exists(Path.Combine(Dir, "failed_exe_ran")), 10000), "failed_exe did not run")
+        Dim kept As New DataSet
+        kept.ReadXml(Path.Combine(App, "MainSettings.xml"))
+        Assert.Equal({"127.0.0.1", "\logger\SRLogManager.exe"}, {"smtp_server", "failed_exe"}.Select(Function(k) kept.Tables(0).Select("key = '" & k & "'").Single()("value").ToString()))
     End Sub
 
     <Fact>

@@ -20,9 +20,21 @@ Public MustInherit Class ImporterRun
         File.WriteAllText(CompanyFile, "<QBCompany><CustomerRet><ListID>30-1</ListID><EditSequence>100</EditSequence><Name>Ann</Name><FullName>Ann</FullName><Phone>111</Phone></CustomerRet></QBCompany>")
     End Sub
 
-    ''' <summary>MainSettings.xml: the data folder, the company file and a short close timer, then kv.</summary>
+    ''' <summary>MainSettings.xml: the data folder, the company file and a short close timer, then kv; set in the file a run wrote, if there is one.</summary>
     Protected Sub Settings(ParamArray kv As String())
-        WriteTable(Path.Combine(App, "MainSettings.xml"), "settings", {"key", "value"}, {"folder", Inbox, "companyfile", CompanyFile, "timerinterval", "300"}.Concat(kv).ToArray())
+        Dim file As String = Path.Combine(App, "MainSettings.xml")
+        Dim pairs As String() = {"folder", Inbox, "companyfile", CompanyFile, "timerinterval", "300"}.Concat(kv).ToArray()
+        If Not IO.File.Exists(file) Then
+            WriteTable(file, "settings", {"key", "value"}, pairs)
+            Return
+        End If
+        Dim ds As New DataSet
+        ds.ReadXml(file)
+        For i As Integer = 0 To pairs.Length - 1 Step 2
+            Dim row As DataRow = ds.Tables(0).Select("key = '" & pairs(i) & "'").FirstOrDefault()
+            If row Is Nothing Then ds.Tables(0).Rows.Add(pairs(i), pairs(i + 1)) Else row("value") = pairs(i + 1)
+        Next
+        ds.WriteXml(file, XmlWriteMode.WriteSchema)
     End Sub
 
     ''' <summary>A mapping file (source expression, target) in the program folder.</summary>
