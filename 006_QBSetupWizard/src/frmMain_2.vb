@@ -92,7 +92,7 @@ Public Class frmMain_2
         If (OpenFileDialog1.ShowDialog() = DialogResult.OK) Then
             txtCompany.Text = OpenFileDialog1.FileName
             strcompanyFile = txtCompany.Text
-            SharedSettingsDictionary.Add("companyfile", strcompanyFile)
+            SharedSettingsDictionary("companyfile") = strcompanyFile
         End If
         ' If the dialog is cancelled, this logs whatever strcompanyFile already held.
         WriteWizardLog("selected company file: " + strcompanyFile)

@@ -64,12 +64,14 @@ Public Class StepTests
     End Sub
 
     <Fact>
-    Public Sub Step2_AFileTheHostCannotOpenShowsItsErrorAndKeepsNextLocked()
+    Public Sub Step2_AFileTheHostCannotOpenShowsItsErrorAndKeepsNextLocked_UntilTheRightFileIsChosen()
         Dim notACompany As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".qbw")
         File.WriteAllText(notACompany, "not a company file")
         Dim step2 As frmMain_2 = Steps.frmMain_2
         step2.Show()
-        Find(Of TextBox)(step2, "txtCompany").Text = notACompany
+        Expect("Open", notACompany)
+        Click(step2, "btnOpenFile")
+        Said.Clear()
         Expect("Yes")
         Expect("OK")
         Click(step2, "btnApproveExp")
@@ -78,6 +80,17 @@ Public Class StepTests
         Assert.StartsWith("HRESULT = ", Said(1)) ' the host's error, as the handler words it
         Assert.False(Find(Of PictureBox)(step2, "picApproveRead").Visible)
         Assert.False(Find(Of Button)(step2, "btnNext").Enabled)
+
+        ' The file chosen next replaces the first: its approvals unlock Next, and its path is sent.
+        Dim company As String = NewCompanyFile()
+        Expect("Open", company)
+        Click(step2, "btnOpenFile")
+        Expect("Yes")
+        Click(step2, "btnApproveExp")
+        Assert.True(Until(Function() Find(Of PictureBox)(step2, "picApproveRead").Visible))
+        Click(step2, "btnApproveImp")
+        Assert.True(Until(Function() Find(Of Button)(step2, "btnNext").Enabled))
+        Assert.Contains("{\""companyfile\"":\""" & company & "\""}", Requests())
     End Sub
 
     <Fact>

@@ -1,6 +1,6 @@
 ' Runs the wizard's forms on the test thread the way a user drives them: the web stand-in on the
 ' App.config port, a message pump, and a timer that answers the wizard's dialogs (MsgBox, MessageBox,
-' InputBox) by clicking the button a test expects.
+' InputBox, a file dialog) by clicking the button a test expects.
 Module Wizard
     Public Server As WebService.Server
     Private standInUrl As String = "http://127.0.0.1:8765/" ' as App.config names it
@@ -52,7 +52,7 @@ Module Wizard
             Dim text = dialog.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             For Each c As Control In dialog.Controls
                 If TypeOf c Is Label Then Said.Add(c.Text)
-                If TypeOf c Is TextBox Then c.Text = answer(1)
+                If TypeOf c Is TextBox OrElse TypeOf c Is ComboBox AndAlso c.Text = "" Then c.Text = answer(1) ' a file dialog's name box
             Next
             If text IsNot Nothing Then Said.Add(CStr(text.GetValue(dialog)))
             For Each c As Control In dialog.Controls
