@@ -77,7 +77,8 @@ Public MustInherit Class ProgramFolder
     ' Writes the source (unless it names a file), runs profile "t" with the given settings and returns the output's lines.
     Protected Function Export(ByVal source As String, ByVal ParamArray keyValues() As String) As String()
         ' The output name holds the time to the second: an earlier export of the test goes first.
-        Array.ForEach(Directory.GetFiles(Path.GetDirectoryName(InHost("o_*_t.csv")), "o_*_t.csv"), AddressOf File.Delete)
+        Dim previous As String = InHost("o_*_t.csv")
+        Array.ForEach(Directory.GetFiles(Path.GetDirectoryName(previous), Path.GetFileName(previous)), AddressOf File.Delete)
         Assert.True(Run(source, keyValues), lastRun.logText)
         Return File.ReadAllLines(Output(InHost("o_*_t.csv")))
     End Function
