@@ -966,7 +966,7 @@ Public Class ProcessHandler
                     If tmpCol.Contains(colName) Then
                         If Not colCounter.ContainsKey(colName) Then
                             colCounter.Add(colName, 1)
-                            AddChildNodesColumn(xnCol, tmpRow, tblColumns, colName)
+                            AddChildNodesColumn(xnCol, tmpRow, tblColumns, colName + "_1")
                         Else
                             If colCounter(colName) <= maxColRepeatNum Then
                                 colCounter(colName) = colCounter(colName) + 1

@@ -116,7 +116,7 @@ Public Class frmMain
                 Dim strFirstArgument As String = ""
 
                 ' Online mode runs exactly one export, chosen by data_type. An unknown code starts
-                ' nothing, and then the shutdown timer is never enabled.
+                ' nothing, and the shutdown timer then ends the app.
                 Select Case qbProcess.GetSettings("data_type", "")
 
                     Case "110" : strFirstArgument = "items"
@@ -132,6 +132,8 @@ Public Class frmMain
                 If strFirstArgument <> "" Then
                     exportArray(0) = strFirstArgument
                     backProcess.RunWorkerAsync()
+                Else
+                    tmrShutdown.Enabled = True
                 End If
 
             End If

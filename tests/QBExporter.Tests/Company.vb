@@ -8,7 +8,8 @@ Public Module Company
         "<PriceLevelRet><ListID>20-1</ListID><Name>Wholesale</Name><PriceLevelType>PerItem</PriceLevelType>" &
         "<PriceLevelPerItemRet><ItemRef><ListID>11-1</ListID><FullName>Bolt</FullName></ItemRef><CustomPrice>0.40</CustomPrice></PriceLevelPerItemRet></PriceLevelRet>" &
         "<PriceLevelRet><ListID>21-1</ListID><Name>Plus</Name><PriceLevelType>FixedPercentage</PriceLevelType><PriceLevelFixedPercentage>10.00</PriceLevelFixedPercentage></PriceLevelRet>" &
-        "<CustomerRet><ListID>30-1</ListID><Name>Ann Lee</Name><FullName>Ann Lee</FullName><Phone>555-1000</Phone><Phone>555-1001</Phone><Balance>120.00</Balance></CustomerRet>" &
+        "<CustomerRet><ListID>30-1</ListID><Name>Ann Lee</Name><FullName>Ann Lee</FullName>" &
+        "<ShipToAddress><Name>Home</Name><Addr1>1 Main St</Addr1></ShipToAddress><ShipToAddress><Name>Shop</Name><Addr1>2 Side St</Addr1></ShipToAddress><Phone>555-1000</Phone><Phone>555-1001</Phone><Balance>120.00</Balance></CustomerRet>" &
         "<InvoiceRet><TxnID>40-1</TxnID><RefNumber>1001</RefNumber><CustomerRef><ListID>30-1</ListID><FullName>Ann Lee</FullName></CustomerRef><IsPaid>false</IsPaid>" &
         "<InvoiceLineRet><TxnLineID>41-1</TxnLineID><ItemRef><ListID>10-1</ListID><FullName>Labor</FullName></ItemRef><Quantity>2</Quantity><Amount>80.00</Amount></InvoiceLineRet>" &
         "<InvoiceLineRet><TxnLineID>42-1</TxnLineID><ItemRef><ListID>11-1</ListID><FullName>Bolt</FullName></ItemRef><Quantity>80</Quantity><Amount>40.00</Amount></InvoiceLineRet></InvoiceRet>" &

@@ -54,12 +54,14 @@ Public Class ProgramTests
         AssertEnds(Run("items", "customers", "lots"))
         Assert.Equal({"lots.csv", "qbaging.csv", "qbcusts.csv", "qbfixprices.csv", "qbitemprices.csv", "qbitems.csv"}, Directory.GetFiles(out).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal))
         Assert.Equal("items customers lots", File.ReadAllLines(Path.Combine(dir, "followup.txt"))(0))
-        Assert.Equal({"ListID;Name;FullName;Phone;Phone_1;Balance", "30-1;Ann Lee;Ann Lee;555-1000;555-1001;120.00"}, ReadCsv(Path.Combine(out, "qbcusts.csv")))
+        ' Repeated leaves and repeated aggregates alike: the first keeps the plain name, the next gets _1.
+        Assert.Equal({"ListID;Name;FullName;ShipToAddress_Name;ShipToAddress_Addr1;ShipToAddress_1_Name;ShipToAddress_1_Addr1;Phone;Phone_1;Balance",
+                      "30-1;Ann Lee;Ann Lee;Home;1 Main St;Shop;2 Side St;555-1000;555-1001;120.00"}, ReadCsv(Path.Combine(out, "qbcusts.csv")))
     End Sub
 
-    Private Function Online(url As String, Optional companyFile As String = Nothing) As String
+    Private Function Online(url As String, Optional companyFile As String = Nothing, Optional dataType As String = "114") As String
         Dim ds As New DataSet
-        ds.Tables.Add(Table("settings_table", "companyfile", If(companyFile, company), "directory", out, "timerinterval", "500", "encoding-out", "utf-8", "data_type", "114", "tasklogid", "TL-7", "clientid", "CID-9", "signalr_export_response_url", url))
+        ds.Tables.Add(Table("settings_table", "companyfile", If(companyFile, company), "directory", out, "timerinterval", "500", "encoding-out", "utf-8", "data_type", dataType, "tasklogid", "TL-7", "clientid", "CID-9", "signalr_export_response_url", url))
         Dim file As String = Path.Combine(dir, "online.xml")
         ds.WriteXml(file)
         Return "$$$" & Convert.ToBase64String(Text.Encoding.UTF8.GetBytes(file))
@@ -92,7 +94,7 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub Job3_OnlineMode_AFailedExportPostsFailureAndAFailedSendStillEnds()
+    Public Sub Job3_OnlineMode_AFailedExportPostsFailureAndAFailedSendOrUnknownDataTypeStillEnds()
         Dim port As Integer = FreePort()
         Dim listener As New HttpListener
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
@@ -104,6 +106,8 @@ Public Class ProgramTests
         Assert.Contains("HRESULT = -2147220456", xr.Element("LogDetails").Value)
         ' Nobody listens now: the send fails and the program still ends instead of rerunning the export.
         AssertEnds(Run(Online("http://127.0.0.1:" & port & "/results/export")))
+        ' A data_type with no export: nothing runs and the program still ends.
+        AssertEnds(Run(Online("http://127.0.0.1:" & port & "/results/export", dataType:="117")))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
