@@ -349,63 +349,66 @@ Public Class ProcessHandler
         End If
 
 
-        Dim sDelim As String = ""
-        Dim sbHeaders As New System.Text.StringBuilder
-        For Each column As DataColumn In table.Columns
-            sbHeaders.Append(sDelim).Append(column.ColumnName)
-            sDelim = Chr(deli)
-        Next column
-        writer.WriteLine(sbHeaders.ToString())
+        Try
+            Dim sDelim As String = ""
+            Dim sbHeaders As New System.Text.StringBuilder
+            For Each column As DataColumn In table.Columns
+                sbHeaders.Append(sDelim).Append(column.ColumnName)
+                sDelim = Chr(deli)
+            Next column
+            writer.WriteLine(sbHeaders.ToString())
 
-        For Each row As DataRow In table.Rows
-            Try
+            For Each row As DataRow In table.Rows
+                Try
 
-                sDelim = ""
-                Dim sbRows As New System.Text.StringBuilder
-                For Each col As DataColumn In table.Columns
-                    Dim sFieldValue As String = ""
-                    ' DBNull appears when the column was added after this row was filled or the
-                    ' row lacked that element. It is written as an empty field.
-                    If (Not IsDBNull(row(col.ColumnName))) Then
-                        sFieldValue = CType(row(col.ColumnName), String)
-                    Else
-                        sFieldValue = ""
-                    End If
+                    sDelim = ""
+                    Dim sbRows As New System.Text.StringBuilder
+                    For Each col As DataColumn In table.Columns
+                        Dim sFieldValue As String = ""
+                        ' DBNull appears when the column was added after this row was filled or the
+                        ' row lacked that element. It is written as an empty field.
+                        If (Not IsDBNull(row(col.ColumnName))) Then
+                            sFieldValue = CType(row(col.ColumnName), String)
+                        Else
+                            sFieldValue = ""
+                        End If
 
-                    ' Line breaks are removed rather than quoted, so every record stays on one
-                    ' physical line. CRLF pairs go first, then any lone CR or LF.
-                    If sFieldValue.IndexOf(System.Environment.NewLine) > -1 Then
-                        sFieldValue = sFieldValue.Replace(System.Environment.NewLine, "")
-                    End If
-                    If sFieldValue.IndexOf(Chr(10)) > -1 Or sFieldValue.IndexOf(Chr(13)) > -1 Then
-                        sFieldValue = sFieldValue.Replace(vbLf, "").Replace(vbCr, "")
-                    End If
+                        ' Line breaks are removed rather than quoted, so every record stays on one
+                        ' physical line. CRLF pairs go first, then any lone CR or LF.
+                        If sFieldValue.IndexOf(System.Environment.NewLine) > -1 Then
+                            sFieldValue = sFieldValue.Replace(System.Environment.NewLine, "")
+                        End If
+                        If sFieldValue.IndexOf(Chr(10)) > -1 Or sFieldValue.IndexOf(Chr(13)) > -1 Then
+                            sFieldValue = sFieldValue.Replace(vbLf, "").Replace(vbCr, "")
+                        End If
 
-                    ' A quote forces quoting and is doubled, so He said "hi" becomes "He said
-                    ' ""hi""". That branch also covers values holding the delimiter. Values with
-                    ' neither are written bare.
-                    If sFieldValue.IndexOf(""""c) > -1 Then
-                        sFieldValue = sFieldValue.Replace("""", """""")
-                        sFieldValue = """" + sFieldValue + """"
+                        ' A quote forces quoting and is doubled, so He said "hi" becomes "He said
+                        ' ""hi""". That branch also covers values holding the delimiter. Values with
+                        ' neither are written bare.
+                        If sFieldValue.IndexOf(""""c) > -1 Then
+                            sFieldValue = sFieldValue.Replace("""", """""")
+                            sFieldValue = """" + sFieldValue + """"
 
-                    ElseIf sFieldValue.IndexOf(Chr(deli)) > -1 Then
-                        sFieldValue = """" + sFieldValue + """"
-                    End If
-                    sbRows.Append(sDelim).Append(sFieldValue)
-                    sDelim = Chr(deli)
-                Next col
-                writer.WriteLine(sbRows.ToString())
+                        ElseIf sFieldValue.IndexOf(Chr(deli)) > -1 Then
+                            sFieldValue = """" + sFieldValue + """"
+                        End If
+                        sbRows.Append(sDelim).Append(sFieldValue)
+                        sDelim = Chr(deli)
+                    Next col
+                    writer.WriteLine(sbRows.ToString())
 
-            Catch ex As Exception
-                Dim vals As String = ""
-                For Each val As Object In row.ItemArray
-                    vals += vbCrLf + val.ToString
-                Next val
-                Throw New Exception("exception while writing row" + vbCrLf + vals)
-            End Try
+                Catch ex As Exception
+                    Dim vals As String = ""
+                    For Each val As Object In row.ItemArray
+                        vals += vbCrLf + val.ToString
+                    Next val
+                    Throw New Exception("exception while writing row" + vbCrLf + vals)
+                End Try
 
-        Next row
-        If Not writer Is Nothing Then writer.Close()
+            Next row
+        Finally
+            If Not writer Is Nothing Then writer.Close()
+        End Try
 
         Return filename
     End Function
