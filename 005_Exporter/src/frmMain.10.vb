@@ -47,7 +47,8 @@ Partial Public Class frmMain
             For Each drOrg As DataRow In curTable.Rows
 
                 Dim arrGroups As String() = sGroups.Split(",")
-                Dim arr(arrGroups.Length - 1) As String
+                ' Object keys: rows holding null in a group column form one group.
+                Dim arr(arrGroups.Length - 1) As Object
                 Dim sFilter As String = ""
                 Dim sTemp As String = ""
 
@@ -322,11 +323,14 @@ Partial Public Class frmMain
                                 Catch ex As Exception
                                     WriteErrorLog(ex.ToString())
                                     ' Retries the parse and format under en-US, then restores the
-                                    ' thread culture.
+                                    ' thread culture, also when the retry fails.
                                     Dim ci As CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
                                     Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
-                                    value = CDate(value).ToString(sFormatDate)
-                                    Threading.Thread.CurrentThread.CurrentCulture = ci
+                                    Try
+                                        value = CDate(value).ToString(sFormatDate)
+                                    Finally
+                                        Threading.Thread.CurrentThread.CurrentCulture = ci
+                                    End Try
 
                                 End Try
                             ElseIf strFormat <> "" Then
@@ -347,8 +351,11 @@ Partial Public Class frmMain
                                     Dim ci As CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
                                     Threading.Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
 
-                                    value = CDbl(value).ToString(strFormat, CultureInfo.InvariantCulture)
-                                    Threading.Thread.CurrentThread.CurrentCulture = ci
+                                    Try
+                                        value = CDbl(value).ToString(strFormat, CultureInfo.InvariantCulture)
+                                    Finally
+                                        Threading.Thread.CurrentThread.CurrentCulture = ci
+                                    End Try
                                 Else
                                     value = CDbl(value).ToString(strFormat, CultureInfo.InvariantCulture)
                                 End If
@@ -381,7 +388,7 @@ Partial Public Class frmMain
         If GetSettings("sqlparams") = "1" Then
             WriteInfoLog("parsing sql parameters....")
             Dim dsSqlParams As New DataSet
-            dsSqlParams.ReadXml(strPath & "sqlparams.xml")
+            dsSqlParams.ReadXml(strPath & "\sqlparams.xml")
 
             Dim dtSqlParams As DataTable = dsSqlParams.Tables(CurrentFile)
 

@@ -415,7 +415,12 @@ Partial Public Class frmMain
                             WriteInfoLog("writing new csv .....")
                             If GetSettings("write_xml", "") = "1" Then
                                 ' The XML is written to the "staticfile" path under the
-                                ' application folder.
+                                ' application folder. A table in no DataSet, as a file
+                                ' load or the filter leaves it, is put in one first.
+                                If curTable.DataSet Is Nothing Then
+                                    Dim dsXml As New DataSet
+                                    dsXml.Tables.Add(curTable)
+                                End If
                                 curTable.DataSet.WriteXml(AppDomain.CurrentDomain.BaseDirectory & staticfile)
                             Else
 

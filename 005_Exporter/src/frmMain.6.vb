@@ -352,7 +352,7 @@ Partial Public Class frmMain
                 Next
 
                 ' The adapter is pointed at the file again and reconfigured before each further
-                ' batch; later batches get no date, expression or join columns of their own.
+                ' batch; each batch gets the date, expression and join columns the first one got.
                 gpAdapter1.SetDataSource(CType(filename, String), selectedEncoding)
 
                 If GetSettings("fixed_cols", "").Replace(vbCrLf, "").Trim <> "" Then
@@ -402,6 +402,18 @@ Partial Public Class frmMain
 
 
                 dttemp = gpAdapter1.GetDataTable()
+                If GetSettings("add_nowdate", "").Trim = "1" Then
+                    AddNowDate(dttemp)
+                End If
+                If GetSettings("case-sensitive", "") = "1" Then
+                    dttemp.CaseSensitive = True
+                End If
+                If GetSettings("expfirst", "") = "1" Then
+                    AddExpColumns(dttemp, True)
+                End If
+                If bJoin Then
+                    JoinDataTables(dttemp, pJoinTable, Nothing)
+                End If
 
             End While
         Else

@@ -294,7 +294,8 @@ Partial Public Class frmMain
         rowJoin("colsJoin") = ""
       End If
 
-      If rowJoin("colsJoin") <> "" Then
+      ' A missing colsJoin (null) joins all columns, as "" does.
+      If rowJoin("colsJoin").ToString() <> "" Then
         strColsJoin = rowJoin("colsJoin").Replace(vbCrLf, "").Trim.Split(",")
       Else
         strColsJoin = Nothing

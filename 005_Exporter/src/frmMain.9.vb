@@ -45,7 +45,8 @@ Partial Public Class frmMain
                 ' value made only of digits can therefore never be matched literally.
                 If IsNumeric(oldStr) Then oldStr = Chr(oldStr)
                 If IsNumeric(newStr) Then newStr = Chr(newStr)
-                If Not IsDBNull(row(strColumn)) Then
+                ' An empty old value matches nothing.
+                If Not IsDBNull(row(strColumn)) And oldStr <> "" Then
                     If CStr(row(strColumn)).IndexOf(oldStr) > -1 Then
                         row(strColumn) = CStr(row(strColumn)).Replace(oldStr, newStr)
                     End If
@@ -306,7 +307,8 @@ Partial Public Class frmMain
             For Each row As DataRow In curTable.Rows
                 'find
                 Dim cols() As String = keyCols.Split(",")
-                Dim keys(cols.Length - 1) As String
+                ' Object keys: a null key is found among the rows holding null.
+                Dim keys(cols.Length - 1) As Object
                 For ctr As Integer = 0 To cols.Length - 1
                     keys(ctr) = row(cols(ctr))
                 Next
@@ -393,7 +395,8 @@ Partial Public Class frmMain
 
             For Each row As DataRow In curTable.Rows
                 Dim arrGroupBy() As String = sGroupByCols.Split(",")
-                Dim arrKeys(arrGroupBy.Length - 1) As String
+                ' Object keys: rows holding null in a group column form one group.
+                Dim arrKeys(arrGroupBy.Length - 1) As Object
                 For ctr As Integer = 0 To arrGroupBy.Length - 1
                     arrKeys(ctr) = row(arrGroupBy(ctr))
                 Next

@@ -8,7 +8,7 @@ Public Class CloudTests
             db.Execute("create table items(id int, grp varchar(5), name varchar(20)); insert into items values (1,'A','one'),(2,'B','two'),(3,'A','three');" &
                        "create table stock(item int, store varchar(5), qty int); insert into stock values (1,'s1',4),(1,'s2',6),(3,'s1',1)")
             Save("sql.xml", Table("t", "statement,connection,client_type", "select id, name from items where grp = '$$$g$$$' order by id", db.ConnectionString, "ODBC"))
-            Save(InHost("sqlparams.xml"), Table("t", "parameter,value", "g", "A"))
+            Save("sqlparams.xml", Table("t", "parameter,value", "g", "A"))
             Assert.Equal({"id,name", "1,one", "3,three"}, Export("", "is_sql_source", "1", "sqlparams", "1", "commandtimeout", "30"))
 
             Save("pivot.xml", Table("t", "file,sql,key,functions,pivotcolumn,pivotvalue", "", "select item, store, qty from stock", "item=id", "Sum", "store", "qty"))

@@ -31,6 +31,16 @@ Public Class TransformTests
     End Sub
 
     <Fact>
+    Public Sub Join_InEveryBulkBatch_WithTheDate_AndARowWithoutColsJoinJoinsAllColumns()
+        Save("join.xml", Table("t", "file,colsJoin,key", TempFile("j.csv", "id,price|1,10|3,30|5,50"), "price", "id=id"))
+        Dim today As String = Date.Now.ToShortDateString()
+        Assert.Equal({"id,NowDateCol,price", "1," & today & ",10", "2," & today & ",", "3," & today & ",30", "4," & today & ",", "5," & today & ",50"},
+                     Export("id|1|2|3|4|5", "rowbulks", "2", "add_nowdate", "1", "join", "1"))
+        Save("join.xml", Table("t", "file,colsJoin,key", TempFile("j.csv"), "price", "id=id", TempFile("j2.csv", "id,size,color|1,L,red"), Nothing, "id=id"))
+        Assert.Equal({"id,price,id_2,size,color", "1,10,1,L,red", "2,,,,"}, Export("id|1|2", "join", "1"))
+    End Sub
+
+    <Fact>
     Public Sub Join_SelectMode_FillsPlaceholdersFromTheRow_AndAFailingFilterMatchesNothing()
         Save("join.xml", Table("t", "file,colsJoin,key,advanced", TempFile("j.csv", "id,price|1,10|3,30"), "price", "id = $$$id$$$", "1"))
         Assert.Equal({"id,name,price", "1,one,10", ",none,", "3,three,30"}, Export("id,name|1,one|,none|3,three", "join", "1"))
@@ -57,7 +67,7 @@ Public Class TransformTests
 
     <Fact>
     Public Sub Replace_InFileOrder_NumbersAsCharacterCodes()
-        Save("replace.xml", Table("t", "col,old,new", "name", "a", "o", "name", "32", "_"))
+        Save("replace.xml", Table("t", "col,old,new", "name", "a", "o", "name", Nothing, "x", "name", "32", "_"))
         Assert.Equal({"id,name", "1,bonono", "2,o_b"}, Export("id,name|1,banana|2,a b", "replace", "1"))
     End Sub
 
@@ -68,6 +78,13 @@ Public Class TransformTests
         Assert.Equal({"id,grp,amount,amt10,num,code,autonum_groupby,func_new_col", "1,A,5,50,1,A-1,P1,7", "2,B,3,30,2,B-2,P1,3", "3,A,2,20,3,A-3,P2,7"},
                      Export("id,grp,amount|1,A,5|2,B,3|3,A,2", "expfirst", "1", "exp", "1", "auto", "num", "autonum_groupby", "grp", "auto_prefix", "P",
                             "func_groupby_cols", "grp", "func_col", "amount", "group_func", "Sum"))
+    End Sub
+
+    <Fact>
+    Public Sub Grouping_AndRemoveDuplicates_TakeNullKeysAsOneGroup()
+        Assert.Equal({"name,n,id,autonum_groupby,func_new_col,duplicates", "a,1,1,1,4,Y", "b,2,,1,6,Y", "e,5,2,1,5,"},
+                     Export("name,n,id|a,1,1|b,2|c,3,1|d,4|e,5,2", "autonum_groupby", "id", "func_groupby_cols", "id", "func_col", "n", "group_func", "Sum",
+                            "remove_duplicates", "id"))
     End Sub
 
     <Fact>
@@ -83,6 +100,27 @@ Public Class TransformTests
         Save("format.xml", Table("t", "col,format-num,format-date,case", "price", "0.00", "", "", "day", "", "dd/MM/yyyy", "", "name", "", "", "up"))
         Assert.Equal({"id,price,day,name", "1,12.50,05/03/2024,ABC", "2,7.00,31/12/2024,DEF"},
                      Export("id,price,day,name|1,0012.5,2024-03-05,Abc|2,7,2024-12-31,dEF", "format", "1", "format_invariant_culture", "1"))
+    End Sub
+
+    <Fact>
+    Public Sub Format_ThatFailsOnAValue_LeavesTheThreadCultureAsItWas()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Try
+            ' A number that does not parse under format_invariant_culture, then a date that parses under neither culture.
+            Save("format.xml", Table("t", "col,format-num,format-date,case", "price", "0.00", "", "", "day", "", "yyyy-MM-dd", ""))
+            Assert.Equal({"price,day", "x,2024-03-05"}, Export("price,day|x,05/03/2024", "format", "1", "format_invariant_culture", "1"))
+            Save("format.xml", Table("t", "col,format-num,format-date,case", "bad", "", "yyyy-MM-dd", "", "day", "", "yyyy-MM-dd", ""))
+            Assert.Equal({"bad,day", "x,2024-03-05"}, Export("bad,day|x,05/03/2024", "format", "1"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WriteXml_WritesTheFilteredTable()
+        Assert.True(Run("id,name|1,a|2,b", "write_xml", "1", "staticfile", "t.xml", "filter", "id <> '2'"), lastRun.logText)
+        Assert.Equal({"a"}, XElement.Load(InHost("t.xml")).Elements().Select(Function(e) e.Element("name").Value))
     End Sub
 
     <Fact>
