@@ -290,10 +290,9 @@ Partial Public Class frmMain
                     End If
                 End If
 
-                ' FilterCol is created only in the branch above, so it can still be Nothing here.
-                If FilterCol Is Nothing Then
-                    FilterCol = New Collection
-                End If
+                ' A new FilterCol, as in the branch above, so that an earlier run's filters are not
+                ' posted again.
+                FilterCol = New Collection
 
                 ' All the general filters go out together in one request object.
                 FilterCol.Add(objCreateFilter)

@@ -269,22 +269,18 @@ Partial Public Class frmMain
                         sbLineKeyVal.Append(columnSep)
                     End If
                     If Not mainkeycol = "" Then
-                        ' The converted value is stored back in the row, so the table changes and
-                        ' the main line below reads the converted value. A DBNull key makes CStr
+                        ' The converted value goes to the key/value line only: the main line
+                        ' below converts the row's own value once. A DBNull key makes CStr
                         ' throw.
-                        row(mainkeycol) = GetValidCsvValue(CStr(row(mainkeycol)), qualifier, sepChar)
-
-                        sbLineKeyVal.Append(row(mainkeycol))
+                        sbLineKeyVal.Append(GetValidCsvValue(CStr(row(mainkeycol)), qualifier, sepChar))
                         sbLineKeyVal.Append(columnSep)
                     End If
                     If Not secondArykeycol = "" Then
-                        row(secondArykeycol) = GetValidCsvValue(CStr(row(secondArykeycol)), qualifier, sepChar)
-                        sbLineKeyVal.Append(row(secondArykeycol))
+                        sbLineKeyVal.Append(GetValidCsvValue(CStr(row(secondArykeycol)), qualifier, sepChar))
                         sbLineKeyVal.Append(columnSep)
                     End If
                     If Not hiddencol = "" Then
-                        row(hiddencol) = GetValidCsvValue(CStr(row(hiddencol)), qualifier, sepChar)
-                        sbLineKeyVal.Append(row(hiddencol))
+                        sbLineKeyVal.Append(GetValidCsvValue(CStr(row(hiddencol)), qualifier, sepChar))
                         sbLineKeyVal.Append(columnSep)
                     End If
                     ' Reset for each row so the first pair gets no leading separator; the setting
@@ -381,7 +377,8 @@ Partial Public Class frmMain
                             If col.ColumnName <> tableID And col.ColumnName <> mainkeycol And col.ColumnName <> secondArykeycol And col.ColumnName <> hiddencol Then
 
                                 Dim colName1 As String = GetValidCsvValue(col.ColumnName, qualifier, sepChar)
-                                Dim objValue1 As String = GetValidCsvValue(objValue, qualifier, sepChar)
+                                ' objValue is already quoted and escaped above.
+                                Dim objValue1 As String = objValue
 
                                 If (Not col.ColumnName = mainkeycol And Not col.ColumnName = secondArykeycol And Not col.ColumnName = hiddencol) Then
                                     sbLineKeyVal.Append(keyValSeparator)
@@ -449,10 +446,11 @@ Partial Public Class frmMain
         End If
 
         ' With a key/value file, that file replaces the data file as the one uploaded and
-        ' returned, and pWebServiceFileName is changed to it.
+        ' returned, and pWebServiceFileName is changed to it. A local run names it as it named the
+        ' data file, under strPath.
         If (Not strPathValues = "") Then
             pWebServiceFileName = strPathValues
-            valToReplace = strPathValues
+            valToReplace = If(RunFromWebService, strPathValues, Path.Combine(Path.GetDirectoryName(valToReplace), "key_val_" & Path.GetFileName(valToReplace)))
         End If
 
         If (Not IsDoNotSend) Then
@@ -672,42 +670,47 @@ Partial Public Class frmMain
         ftpConn.Password = GetSettings("pass", "").Replace(vbCrLf, "").Trim()
         ftpConn.Connect()
 
-        WriteInfoLog("connected to... " + ftpConn.ServerAddress + "  user: " + ftpConn.UserName)
+        ' The session is closed whether the upload succeeds or fails.
+        Try
+            WriteInfoLog("connected to... " + ftpConn.ServerAddress + "  user: " + ftpConn.UserName)
 
-        ' Without ftp_in_folder, the folder is the text after the last "/" in the ftp setting:
-        ' "in" in the example above.
-        If (ftpFolder = "") Then
-            ftpConn.ChangeWorkingDirectory(ftpFile.Substring(ftpFile.LastIndexOf("/") + 1, ftpFile.Length - ftpFile.LastIndexOf("/") - 1))
-            WriteInfoLog("changing folder to... " + ftpFile.Substring(ftpFile.LastIndexOf("/") + 1, ftpFile.Length - ftpFile.LastIndexOf("/") - 1))
-        Else
-            ftpConn.ChangeWorkingDirectory(ftpFolder)
-            WriteInfoLog("changing folder to... " + ftpFolder)
-        End If
+            ' Without ftp_in_folder, the folder is the text after the last "/" in the ftp setting:
+            ' "in" in the example above.
+            If (ftpFolder = "") Then
+                ftpConn.ChangeWorkingDirectory(ftpFile.Substring(ftpFile.LastIndexOf("/") + 1, ftpFile.Length - ftpFile.LastIndexOf("/") - 1))
+                WriteInfoLog("changing folder to... " + ftpFile.Substring(ftpFile.LastIndexOf("/") + 1, ftpFile.Length - ftpFile.LastIndexOf("/") - 1))
+            Else
+                ftpConn.ChangeWorkingDirectory(ftpFolder)
+                WriteInfoLog("changing folder to... " + ftpFolder)
+            End If
 
-        ' Binary mode sends the bytes unchanged, which zip files and non-ASCII encodings need.
-        ftpConn.TransferType = EnterpriseDT.Net.Ftp.FTPTransferType.BINARY
+            ' Binary mode sends the bytes unchanged, which zip files and non-ASCII encodings need.
+            ftpConn.TransferType = EnterpriseDT.Net.Ftp.FTPTransferType.BINARY
 
-        Dim localFilePath As String
-        ' Upload-only and server runs pass a full path; otherwise localFile is taken relative to
-        ' strPath.
-        If (isOnlyUpload Or RunFromWebService) Then
-            localFilePath = localFile
-        Else
-            localFilePath = (strPath + localFile)
-        End If
+            Dim localFilePath As String
+            ' Upload-only and server runs pass a full path; otherwise localFile is taken relative to
+            ' strPath.
+            If (isOnlyUpload Or RunFromWebService) Then
+                localFilePath = localFile
+            Else
+                localFilePath = (strPath + localFile)
+            End If
 
-        WriteInfoLog("ftp file name: " + fname)
-        WriteInfoLog("full ftp path: " + ftpFile + "/" + fname)
-        WriteInfoLog("local file path: " + localFilePath)
+            WriteInfoLog("ftp file name: " + fname)
+            WriteInfoLog("full ftp path: " + ftpFile + "/" + fname)
+            WriteInfoLog("local file path: " + localFilePath)
 
-        ' write_timeout must hold a number; CInt of the empty default throws.
-        ftpConn.Timeout = CInt(GetSettings("write_timeout", ""))
-        ftpConn.UploadFile(localFilePath, fname)
+            ' write_timeout must hold a number; CInt of the empty default throws.
+            ftpConn.Timeout = CInt(GetSettings("write_timeout", ""))
+            ftpConn.UploadFile(localFilePath, fname)
 
-        InvokeProcessStatus(statusCodes.SendingData, logText)
-        WriteInfoLog(ftpConn.LastValidReply.ReplyText)
-        WriteInfoLog("finished uploading file.")
-        Return fname
+            InvokeProcessStatus(statusCodes.SendingData, logText)
+            WriteInfoLog(ftpConn.LastValidReply.ReplyText)
+            WriteInfoLog("finished uploading file.")
+            Return fname
+        Finally
+            ftpConn.Close()
+        End Try
     End Function
 
 

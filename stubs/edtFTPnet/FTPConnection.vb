@@ -43,6 +43,10 @@ Namespace EnterpriseDT.Net.Ftp
             Run(WebRequestMethods.Ftp.PrintWorkingDirectory, "", Nothing, Nothing)
         End Sub
 
+        ''' <summary>Ends the session. Each call here is its own request with KeepAlive off, so no connection is left to close.</summary>
+        Public Sub Close()
+        End Sub
+
         ''' <summary>A folder starting with "/" replaces the current one, any other is entered below it.</summary>
         Public Sub ChangeWorkingDirectory(ByVal dir As String)
             If dir Is Nothing OrElse dir = "" Then Return

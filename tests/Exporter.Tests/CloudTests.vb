@@ -47,9 +47,13 @@ Public Class CloudTests
         ' that changer.xml maps to stock and price, under their changed names.
         Save("changer.xml", Table("t", "old,new,wrnty", "code", "code", "ItemExternalID", "stock", "qty", "InStockQuantity", "price", "cost", "Price"))
         Assert.Equal(3, Export("code,stock,price|1,4,25|2,30,5", "datatype", "items", "change", "1", "create_categories", "1", "create_filters", "1",
-                               "categoriesurl", web.BaseUrl & "exporter/categories", "filtersurl", web.BaseUrl & "exporter/filters").Length)
+                               "categoriesurl", web.BaseUrl & "exporter/categories", "filtersurl", web.BaseUrl & "exporter/filters", "keepsource", "1").Length)
+        ' A second run on the same form: only its own filters are posted.
+        Assert.True(lastRun.ProcessCurrentFile())
+        Dim earlier As Integer = Requests().Count
         lastRun.RunSavedFilters()
         sent = Requests()
+        Assert.Single(sent.Skip(earlier))
         Assert.Contains("""General""", CStr(sent(sent.Count - 2)("Body")))
         Dim general = Newtonsoft.Json.Linq.JObject.Parse(CStr(sent.Last()("Body")))("filters")
         Assert.Equal({"SHOW ALL", "Less than 10 in Stock", "Over 10 in Stock", "Low Price Items(<20)", "Higher Price Items(>=20)"}, general.Select(Function(f) CStr(f("FilterName"))))
@@ -77,6 +81,18 @@ Public Class CloudTests
         Using zip As ZipArchive = ZipFile.OpenRead(Output(AtStart("*_items_*.zip")))
             Assert.Single(zip.Entries)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub KeyValFile_HoldsEachValueEscapedOnce_AndIsWhatTheNewApiUploads()
+        Save("GeneralSettings.xml", Profile("general", "timerinterval", "300"))
+        Save("MainSettings.xml", Profile("kv", "source", TempFile("kv.csv", "id,name|""1,x"",""a,b""|2,c"), "newdelim", "44", "prefix", "o_",
+                                         "filename", "kv.csv", "write_key_val_file", "1", "key_val_main_key_col", "id", "datatype", "items",
+                                         "is_new_api", "1", "new_api_base_uri", web.BaseUrl & "sdk/"))
+        Assert.Equal(0, RunProgram("kv"))
+        Assert.Equal({"id,name", """1,x"",""a,b""", "2,c"}, File.ReadAllLines(Output(AtStart("o_*_kv.csv"))))
+        Dim post = Requests().Single(Function(r) CStr(r("Method")) = "POST")
+        Assert.Equal("MainKey,Values|""1,x"",name~""a,b""|2,name~c|", CStr(post("Body")).Replace(vbCr, "").Replace(vbLf, "|").TrimStart(ChrW(&HFEFF)))
     End Sub
 
     Private Shared Function Mapping(ByVal ParamArray values() As String) As DataTable
