@@ -408,15 +408,21 @@ Partial Public Class frmMain
             ' converted to an integer.
             sqlComm.CommandTimeout = IIf(GetSettings("commandtimeout") = "", 300, GetSettings("commandtimeout"))
             sqlComm.Connection.Open()
-            dtRead.Load(sqlComm.ExecuteReader)
-            sqlComm.Connection.Close()
+            Try
+                dtRead.Load(sqlComm.ExecuteReader)
+            Finally
+                sqlComm.Connection.Close()
+            End Try
         Else
             ' ODBC, also for a pivot's sql in a job that reads a file.
             Dim odbcComm As New OdbcCommand(sqlCommand, New OdbcConnection(connectionString))
             odbcComm.CommandTimeout = IIf(GetSettings("commandtimeout") = "", 300, GetSettings("commandtimeout"))
             odbcComm.Connection.Open()
-            dtRead.Load(odbcComm.ExecuteReader)
-            odbcComm.Connection.Close()
+            Try
+                dtRead.Load(odbcComm.ExecuteReader)
+            Finally
+                odbcComm.Connection.Close()
+            End Try
 
         End If
 

@@ -370,9 +370,9 @@ Partial Public Class frmMain
                 'no file to download
                 Return ""
             Else
-                ' Other FTP errors are only logged, and the function returns Nothing instead of
-                ' throwing.
+                ' Other FTP errors are logged and thrown like any other download failure.
                 WriteDebugLog("Error while downloading file from FTP. " & ftpExcp.ToString)
+                Throw New Exception("Error while downloading file from FTP.", ftpExcp)
             End If
         Catch ex As Exception
             Throw New Exception("Error while downloading file from FTP.", ex)
