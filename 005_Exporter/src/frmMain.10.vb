@@ -547,39 +547,39 @@ Partial Public Class frmMain
 
                         End If
                     End If
-                    If sReturnValue = "" And File.Exists(strPath & "\" & sGeneralSettingsFileName) Then
-                        If dsGeneral Is Nothing Then
-                            dsGeneral = New DataSet
-                            dsGeneral.ReadXml(strPath & "\" & sGeneralSettingsFileName)
-                            ' GeneralSettings.xml is shared, so its first table is used whatever
-                            ' CurrentFile is.
-                            dtGeneral = dsGeneral.Tables(0)
-                            dvGeneral = New DataView(dtGeneral, "", "key", DataViewRowState.CurrentRows)
+                End If
+                If sReturnValue = "" And File.Exists(strPath & "\" & sGeneralSettingsFileName) Then
+                    If dsGeneral Is Nothing Then
+                        dsGeneral = New DataSet
+                        dsGeneral.ReadXml(strPath & "\" & sGeneralSettingsFileName)
+                        ' GeneralSettings.xml is shared, so its first table is used whatever
+                        ' CurrentFile is.
+                        dtGeneral = dsGeneral.Tables(0)
+                        dvGeneral = New DataView(dtGeneral, "", "key", DataViewRowState.CurrentRows)
 
-                            Dim i As Integer
-                            i = dvGeneral.Find(sKey)
+                        Dim i As Integer
+                        i = dvGeneral.Find(sKey)
 
-                            If i > -1 Then
+                        If i > -1 Then
+                            sReturnValue = dvGeneral.Item(i).Item("value").Replace(vbCrLf, "").Trim()
+                        End If
+
+
+                    Else
+                        Dim i As Integer
+                        i = dvGeneral.Find(sKey)
+                        If i > -1 Then
+                            If Not IsDBNull(dvGeneral.Item(i).Item("value")) Then
                                 sReturnValue = dvGeneral.Item(i).Item("value").Replace(vbCrLf, "").Trim()
-                            End If
-
-
-                        Else
-                            Dim i As Integer
-                            i = dvGeneral.Find(sKey)
-                            If i > -1 Then
-                                If Not IsDBNull(dvGeneral.Item(i).Item("value")) Then
-                                    sReturnValue = dvGeneral.Item(i).Item("value").Replace(vbCrLf, "").Trim()
-                                Else
-                                    sReturnValue = ""
-
-                                End If
+                            Else
+                                sReturnValue = ""
 
                             End If
 
                         End If
 
                     End If
+
                 End If
             End If
 

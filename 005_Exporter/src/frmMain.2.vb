@@ -260,10 +260,10 @@ Partial Public Class frmMain
         If min2wait4upload = "" Then min2wait4upload = "5"
         Dim numOfMinutesToWait As Integer = 60 * CInt(min2wait4upload)
 
-        ' With the default of 5 minutes the limit is 300, so the loop runs 151 times, sleeping one
+        ' With the default of 5 minutes the limit is 300, so the loop runs 301 times, sleeping one
         ' second before each status request. If no final status arrives, it ends without an error
         ' and FinishedUploading stays False.
-        For waitingTime As Integer = 0 To numOfMinutesToWait Step 2
+        For waitingTime As Integer = 0 To numOfMinutesToWait Step 1
             Thread.Sleep(1000)
             WriteInfoLog("querying upload data job status..")
             uploadResponseString = SendJson(HttpUtility.UrlPathEncode(pUploadStatusURL & "?jobID=" & JSONUploadResponse.jobID), "", "GET")

@@ -420,6 +420,9 @@ Partial Public Class frmMain
     ''' </summary>
     Public Sub AddInnerKeyVal(ByRef innerArray() As JsonSetMaping.KeyValInnerArray, ByVal sKey As String, ByVal sValue As String)
         Dim collKeys As New Collection
+        For Each objAdded As JsonSetMaping.KeyValInnerArray In innerArray
+            If objAdded IsNot Nothing AndAlso Not collKeys.Contains(objAdded.Key) Then collKeys.Add(objAdded.Key, objAdded.Key)
+        Next
         Dim bIsUniqueKey As Boolean = False
         If collKeys.Contains(sKey) = False Or sKey = "PriceLevel" Or sKey = "Property" Or sKey = "Attribute" Or sKey = "Boolean" Or sKey = "SalesRepCode" Then
             bIsUniqueKey = True

@@ -400,6 +400,8 @@ Partial Public Class frmMain
             If ex.Message.Contains("could not be found") Then
                 ExcelFileName = AppDomain.CurrentDomain.BaseDirectory & ExcelFileName
                 wkBk = xlApp.Workbooks.Open(ExcelFileName)
+            Else
+                Throw
             End If
         End Try
 
