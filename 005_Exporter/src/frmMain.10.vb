@@ -415,15 +415,21 @@ Partial Public Class frmMain
             ' converted to an integer.
             sqlComm.CommandTimeout = IIf(GetSettings("commandtimeout") = "", 300, GetSettings("commandtimeout"))
             sqlComm.Connection.Open()
-            dtRead.Load(sqlComm.ExecuteReader)
-            sqlComm.Connection.Close()
+            Try
+                dtRead.Load(sqlComm.ExecuteReader)
+            Finally
+                sqlComm.Connection.Close()
+            End Try
         Else
             ' ODBC, also for a pivot's sql in a job that reads a file.
             Dim odbcComm As New OdbcCommand(sqlCommand, New OdbcConnection(connectionString))
             odbcComm.CommandTimeout = IIf(GetSettings("commandtimeout") = "", 300, GetSettings("commandtimeout"))
             odbcComm.Connection.Open()
-            dtRead.Load(odbcComm.ExecuteReader)
-            odbcComm.Connection.Close()
+            Try
+                dtRead.Load(odbcComm.ExecuteReader)
+            Finally
+                odbcComm.Connection.Close()
+            End Try
 
         End If
 
@@ -548,39 +554,39 @@ Partial Public Class frmMain
 
                         End If
                     End If
-                    If sReturnValue = "" And File.Exists(strPath & "\" & sGeneralSettingsFileName) Then
-                        If dsGeneral Is Nothing Then
-                            dsGeneral = New DataSet
-                            dsGeneral.ReadXml(strPath & "\" & sGeneralSettingsFileName)
-                            ' GeneralSettings.xml is shared, so its first table is used whatever
-                            ' CurrentFile is.
-                            dtGeneral = dsGeneral.Tables(0)
-                            dvGeneral = New DataView(dtGeneral, "", "key", DataViewRowState.CurrentRows)
+                End If
+                If sReturnValue = "" And File.Exists(strPath & "\" & sGeneralSettingsFileName) Then
+                    If dsGeneral Is Nothing Then
+                        dsGeneral = New DataSet
+                        dsGeneral.ReadXml(strPath & "\" & sGeneralSettingsFileName)
+                        ' GeneralSettings.xml is shared, so its first table is used whatever
+                        ' CurrentFile is.
+                        dtGeneral = dsGeneral.Tables(0)
+                        dvGeneral = New DataView(dtGeneral, "", "key", DataViewRowState.CurrentRows)
 
-                            Dim i As Integer
-                            i = dvGeneral.Find(sKey)
+                        Dim i As Integer
+                        i = dvGeneral.Find(sKey)
 
-                            If i > -1 Then
+                        If i > -1 Then
+                            sReturnValue = dvGeneral.Item(i).Item("value").Replace(vbCrLf, "").Trim()
+                        End If
+
+
+                    Else
+                        Dim i As Integer
+                        i = dvGeneral.Find(sKey)
+                        If i > -1 Then
+                            If Not IsDBNull(dvGeneral.Item(i).Item("value")) Then
                                 sReturnValue = dvGeneral.Item(i).Item("value").Replace(vbCrLf, "").Trim()
-                            End If
-
-
-                        Else
-                            Dim i As Integer
-                            i = dvGeneral.Find(sKey)
-                            If i > -1 Then
-                                If Not IsDBNull(dvGeneral.Item(i).Item("value")) Then
-                                    sReturnValue = dvGeneral.Item(i).Item("value").Replace(vbCrLf, "").Trim()
-                                Else
-                                    sReturnValue = ""
-
-                                End If
+                            Else
+                                sReturnValue = ""
 
                             End If
 
                         End If
 
                     End If
+
                 End If
             End If
 
