@@ -318,19 +318,22 @@ Partial Public Class frmMain
     End Function
 
     Private Function DeleteFromFtp() As String
+        Dim ftp As EnterpriseDT.Net.Ftp.FTPConnection = Nothing
         Try
-            Dim ftp As EnterpriseDT.Net.Ftp.FTPConnection = ConnectToFtp()
+            ftp = ConnectToFtp()
             Dim FileNm As String = GetSettings("ftp_source_file_name", "")
             ftp.DeleteFile(FileNm)
             Return FileNm
         Catch ex As Exception
             Throw New Exception("Error while deleting file from FTP", ex)
+        Finally
+            If ftp IsNot Nothing Then ftp.Close()
         End Try
     End Function
 
     Private Function ConnectToFtp() As EnterpriseDT.Net.Ftp.FTPConnection
+        Dim ftp As EnterpriseDT.Net.Ftp.FTPConnection = New EnterpriseDT.Net.Ftp.FTPConnection
         Try
-            Dim ftp As EnterpriseDT.Net.Ftp.FTPConnection = New EnterpriseDT.Net.Ftp.FTPConnection
             ftp.ServerAddress = GetSettings("ftp_source_server", "")
             WriteDebugLog("ftp_source_server: " + GetSettings("ftp_source_server", ""))
             WriteDebugLog("ftp_source_user: " + GetSettings("ftp_source_user", ""))
@@ -349,13 +352,16 @@ Partial Public Class frmMain
             ftp.Timeout = GetSettings("ftp_source_timeout", "120000")
             Return ftp
         Catch ex As Exception
+            ' A connection that opened before the failure is closed.
+            ftp.Close()
             Throw New Exception("Error while connecting to FTP", ex)
         End Try
     End Function
 
     Private Function DownloadFromFtp() As String
+        Dim ftp As EnterpriseDT.Net.Ftp.FTPConnection = Nothing
         Try
-            Dim ftp As EnterpriseDT.Net.Ftp.FTPConnection = ConnectToFtp()
+            ftp = ConnectToFtp()
             ' The file is saved under its FTP name in the application directory, replacing any
             ' file already there.
             Dim FileNm As String = AppDomain.CurrentDomain.BaseDirectory & GetSettings("ftp_source_file_name", "")
@@ -376,6 +382,8 @@ Partial Public Class frmMain
             End If
         Catch ex As Exception
             Throw New Exception("Error while downloading file from FTP.", ex)
+        Finally
+            If ftp IsNot Nothing Then ftp.Close()
         End Try
     End Function
 
