@@ -221,7 +221,8 @@ Partial Public Class frmMain
             ' Clearing allOk lets the caller see that at least one account failed, while the
             ' remaining accounts are still processed.
             allOk = False
-            WriteInfoLog("Error updating customer details of: " & tmpXml.SelectNodes("//Account/Prop_Name")(0).InnerText & vbCrLf & ex.ToString)
+            ' The name may be the missing element that failed above, so it is read without throwing here.
+            WriteInfoLog("Error updating customer details of: " & tmpXml.SelectSingleNode("//Account/Prop_Name")?.InnerText & vbCrLf & ex.ToString)
             WriteErrorLog(ex.ToString)
         End Try
     End Sub

@@ -37,11 +37,14 @@ Public Class ImportJobTests
         Settings("accountxml", "1")
         File.WriteAllText(Path.Combine(Inbox, "Account_x1.xml"), "<Account><Prop_Name>Cid</Prop_Name><Prop_Street>Main 1</Prop_Street><Prop_City>Rome</Prop_City><Prop_Email>c@example.org</Prop_Email></Account>")
         File.WriteAllText(Path.Combine(Inbox, "Account_x2.xml"), "<Account><Prop_Name>Ann</Prop_Name><Prop_Comments>vip</Prop_Comments></Account>")
+        ' An account with no name fails and is moved to failed\.
+        File.WriteAllText(Path.Combine(Inbox, "Account_x3.xml"), "<Account><Prop_City>Rome</Prop_City></Account>")
         Run()
         Dim customers As Dictionary(Of String, XElement) = Company().Elements("CustomerRet").ToDictionary(Function(c) c.Element("Name").Value)
         Assert.Equal({"Main 1", "Rome", "c@example.org"}, {customers("Cid").Element("BillAddress").Element("Addr1").Value, customers("Cid").Element("ShipAddress").Element("City").Value, customers("Cid").Element("Email").Value})
         Assert.Equal("vip", customers("Ann").Element("Notes").Value)
         Assert.Equal({"Account_x1.xml", "Account_x2.xml"}, Moved("processed"))
+        Assert.Equal({"Account_x3.xml"}, Moved("failed"))
         Assert.IsType(Of Date)(FirstRow(Path.Combine(App, "processed", "Account_x1.xml"))("ProcessDate"))
     End Sub
 
