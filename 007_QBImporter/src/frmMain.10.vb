@@ -22,9 +22,9 @@ Partial Public Class frmMain
     ''' </summary>
     Private Function AddNewPayment(ByVal dtData As DataTable, ByVal dtMappingFields As DataTable) As Boolean
         allOk = True
-        ' Stays True unless a CustomerListID mapping comes before CustomerFullName and is empty;
-        ' only then is FullName set. A FullName row listed before the ListID row is never applied.
-        Dim deleteTargetObject As Boolean = True
+        ' Turns True when a CustomerListID mapping yields a value; a CustomerFullName row after it
+        ' then leaves FullName unset.
+        Dim deleteTargetObject As Boolean = False
         ' Only the first row is used; an empty table throws here.
         Dim dr As DataRow = dtData.Rows(0)
 
@@ -51,6 +51,7 @@ Partial Public Class frmMain
                     Case "CustomerListID"
                         If (expressionVal <> "") Then
                             reqeustPayment.CustomerRef.ListID.SetValue(expressionVal)
+                            deleteTargetObject = True
                         Else
                             deleteTargetObject = False
                         End If

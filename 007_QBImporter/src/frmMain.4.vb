@@ -10,7 +10,7 @@ Partial Public Class frmMain
     ''' </summary>
     Private Function AddNewSalesOrder(ByVal dtItems As DataTable, ByVal dtHeaders As DataTable, ByVal dtItemsFields As DataTable) As Boolean
         Dim bStatus As Boolean
-        Dim bNewCust As Boolean = True
+        Dim bNewCust As Boolean = False
         ' An empty dtItems throws here, so callers must pass at least one row.
         Dim rowItem As DataRow = dtItems.Rows(0)
         Dim strTargetColumn As String = ""
@@ -35,12 +35,12 @@ Partial Public Class frmMain
                         If strPutValue <> "" Then
                             SalesOrderAdd.RefNumber.SetValue(strPutValue)
                         End If
-                    ' An empty ListID clears bNewCust, and only then does CustomerFullName set the
-                    ' name below. The CustomerListID mapping row must therefore come before
-                    ' CustomerFullName, or the name is never put on the order.
+                    ' A ListID sets bNewCust, and CustomerFullName then leaves the name out. With
+                    ' no ListID, or the name mapped before it, the name is put on the order.
                     Case "CustomerListID"
                         If strPutValue <> "" Then
                             SalesOrderAdd.CustomerRef.ListID.SetValue(strPutValue)
+                            bNewCust = True
                         Else
                             bNewCust = False
                         End If

@@ -214,7 +214,7 @@ Partial Public Class frmMain
 
         Dim sField As String = ""
         Dim sValue As String
-        Dim bCreditCreated As Boolean = True
+        Dim bCreditCreated As Boolean = False
         rowCredit = dtItems.Rows(0)
 
         sValue = ""
@@ -239,11 +239,11 @@ Partial Public Class frmMain
                         If sValue <> "" Then
                             estimateAdd.RefNumber.SetValue(sValue)
                         End If
-                    ' Mapping order matters. CustomerListID must come before CustomerFullName, or
-                    ' the full name is never used as a fallback.
+                    ' The full name is the fallback when no ListID came before it.
                     Case "CustomerListID"
                         If sValue <> "" Then
                             estimateAdd.CustomerRef.ListID.SetValue(sValue)
+                            bCreditCreated = True
                         Else
                             bCreditCreated = False
                         End If

@@ -4,7 +4,7 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
     Private Function AddNewCreditMemo(ByVal dtItems As DataTable, ByVal dtHeaders As DataTable, ByVal dtItemsFields As DataTable) As Boolean
-        Dim bRowAdded As Boolean = True
+        Dim bRowAdded As Boolean = False
         ' Header values are all taken from the first item row, so an empty dtItems throws here.
         ' Later rows only supply line fields.
         Dim row As DataRow = dtItems.Rows(0)
@@ -24,14 +24,14 @@ Partial Public Class frmMain
                     Case "CustomerListID"
                         If value <> "" Then
                             CreditMemoAdd.CustomerRef.ListID.SetValue(value)
+                            bRowAdded = True
                         Else
                             bRowAdded = False
                         End If
                     Case "CustomerFullName"
                         If value <> "" Then
-                            ' FullName is set only when the CustomerListID mapping came earlier in
-                            ' dtHeaders with an empty value. If CustomerFullName comes first in
-                            ' the mapping, bRowAdded is still True and the name is never set.
+                            ' FullName is set unless a CustomerListID value came earlier in
+                            ' dtHeaders.
                             If bRowAdded = False Then
                                 CreditMemoAdd.CustomerRef.FullName.SetValue(value)
                             End If

@@ -31,7 +31,7 @@ Partial Public Class frmMain
                                    ByVal dtItemsFields As DataTable) As Boolean
 
         'indicator of customer being on file
-        Dim bFound As Boolean = True
+        Dim bFound As Boolean = False
 
         ' Header values are read from the first line item row, so every row in dtItems must carry
         ' the same header data. An empty dtItems throws here before anything is sent.
@@ -61,10 +61,9 @@ Partial Public Class frmMain
                     Case "RefNumber"
                         If Value <> "" Then objInvoice.RefNumber.SetValue(Value)
                     Case "CustomerListID"
-                        ' bFound is cleared only when CustomerListID maps to an empty value. The
-                        ' CustomerFullName mapping row must come after this one. Otherwise bFound
-                        ' is still True and the name is never set.
-                        If Value <> "" Then objInvoice.CustomerRef.ListID.SetValue(Value) Else bFound = False
+                        ' bFound is set when CustomerListID maps to a value; a CustomerFullName
+                        ' mapping row after this one then leaves the name out.
+                        If Value <> "" Then objInvoice.CustomerRef.ListID.SetValue(Value) : bFound = True Else bFound = False
                     Case "CustomerFullName"
                         If Value <> "" Then 'alternate customer list value - by name
                             If Not bFound Then objInvoice.CustomerRef.FullName.SetValue(Value) 'no list id

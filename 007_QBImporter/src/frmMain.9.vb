@@ -14,10 +14,9 @@ Partial Public Class frmMain
     ''' HandleTransactionRespone.
     ''' </summary>
     Private Function AddNewSalesReceipt(ByVal dtItems As DataTable, ByVal dtHeaders As DataTable, ByVal dtItemsFields As DataTable) As Boolean
-        ' Starts True and turns False only when a CustomerListID mapping yields an empty value. So
-        ' the full name is used only if that mapping row comes before CustomerFullName in
-        ' dtHeaders. Without a CustomerListID mapping, the full name is never set.
-        Dim boolNewCustomer As Boolean = True
+        ' Turns True when a CustomerListID mapping yields a value. The full name is used unless
+        ' that mapping row comes before CustomerFullName in dtHeaders.
+        Dim boolNewCustomer As Boolean = False
         Dim CurrentRow As DataRow
         CurrentRow = dtItems.Rows(0)
         WriteInfoLog("preparing headers ....." & vbNewLine)
@@ -45,6 +44,7 @@ Partial Public Class frmMain
                     Case "CustomerListID"
                         If Not expressionValue = ("") Then
                             SalesReceiptAdd.CustomerRef.ListID.SetValue(expressionValue)
+                            boolNewCustomer = True
                             'If a customer ListID exists then calling CustomerFullName would throw an exception because it is harder 
                             'to find a customer using full name. So, list ID is given preference if it has a value.
                         Else

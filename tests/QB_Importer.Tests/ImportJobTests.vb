@@ -83,6 +83,28 @@ Public Class ImportJobTests
         Assert.Equal({"R100=T-1", "R200=T-2"}, IdRows("trn_wrntyid.xml").OrderBy(Function(r) r))
     End Sub
 
+    <Theory>
+    <InlineData("Sales Order", "SalesOrder")>
+    <InlineData("Estimate", "Estimate")>
+    <InlineData("Credit Memo", "CreditMemo")>
+    <InlineData("Invoice", "Invoice")>
+    <InlineData("Sales Receipt", "SalesReceipt")>
+    <InlineData("Payment", "ReceivePayment")>
+    Public Sub Job2_ACustomerFullNameMappedBeforeOrWithoutAListID_IsTheCustomer(docType As String, record As String)
+        Settings()
+        Dim map As String() = {"Ref", "RefNumber", "Customer", "CustomerFullName", "''", "CustomerListID"}
+        If docType = "Payment" Then
+            Mapping("activities", map)
+            WriteTable(Path.Combine(Inbox, "ACTV_1.xml"), "act", {"BellatroID", "Ref", "Customer"}, {"P-1", "PAY7", "Ann"})
+        Else
+            WriteTable(Path.Combine(App, "headers.xml"), "headers", {"source", "target"}, map.Take(4).ToArray(), Table("doctype", {"name"}, {docType}))
+            Mapping("items", "Item", "ItemName")
+            WriteTable(Path.Combine(Inbox, "TRN1.xml"), "trn_table", {"BellatroID", "Ref", "Customer", "Item"}, {"T-1", "R100", "Ann", "Widget"})
+        End If
+        Run()
+        Assert.Equal("Ann", Company().Element(record & "Ret").Element("CustomerRef").Element("FullName").Value)
+    End Sub
+
     <Fact>
     Public Sub Job2_AFileAlreadyImported_IsMovedWithoutBeingSentAgain()
         Settings()
