@@ -134,6 +134,9 @@ L0:
         Catch ex As Exception
             MsgBox(ex.Message)
         Finally
+            ' Each click opens its own connection; its session and the connection end here.
+            If booConnected Then qbSessionManager.EndSession() : booConnected = False
+            If qbSessionManager IsNot Nothing Then qbSessionManager.CloseConnection()
         End Try
     End Sub
 End Class

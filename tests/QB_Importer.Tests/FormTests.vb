@@ -26,6 +26,11 @@ Public Class FormTests
                 CType(f.Controls("Button1"), Button).PerformClick()
                 closer.Stop()
             End Using
+            ' The click ended its session: another application can open the file single-user.
+            Dim other As New QBSDK.Session
+            other.OpenConnection("", "Other app")
+            other.BeginSession(qbw, QBSDK.OpenMode.SingleUser)
+            other.CloseConnection()
         Finally
             Process.Start("rm", "-r C: """ & qbw & """").WaitForExit()
         End Try
