@@ -158,6 +158,9 @@ Partial Public Class frmMain
                 ' Overwrites an archived file of the same name.
                 System.IO.File.Copy(sFile, GetFilePath(GetSettings("processed", "\processed")) + "\" + System.IO.Path.GetFileName(sFile), True)
             Catch ex As Exception
+                ' Without its backup the file is not deleted: it stays in the folder.
+                WriteErrorLog("Error writing backup file: " + sFile + vbNewLine + ex.ToString)
+                Return
             End Try
 
             WriteInfoLog("deleting file ....." + sFile)

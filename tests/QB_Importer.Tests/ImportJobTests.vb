@@ -117,6 +117,18 @@ Public Class ImportJobTests
         Assert.Equal({"TRN1.xml", "TRN1again.xml"}, Moved("processed"))
     End Sub
 
+    <Fact>
+    Public Sub Job2_AFileWhoseBackupCannotBeWritten_StaysInTheFolder()
+        Settings()
+        TransactionMapping("Invoice")
+        TransactionFile("TRN1.xml", "T-1", "R100")
+        ' The backup goes to a full disk.
+        Process.Start("ln", "-s /dev/full " & Directory.CreateDirectory(Path.Combine(App, "processed")).FullName & "/TRN1.xml").WaitForExit()
+        Run()
+        Assert.Single(Company().Elements("InvoiceRet"))
+        Assert.True(File.Exists(Path.Combine(Inbox, "TRN1.xml")), "the file is lost")
+    End Sub
+
     Private Sub PaymentFile()
         Mapping("activities", "Ref", "RefNumber", "''", "CustomerListID", "Customer", "CustomerFullName", "PayDate", "TxnDate", "Amount", "TotalAmount")
         WriteTable(Path.Combine(Inbox, "ACTV_1.xml"), "act", {"BellatroID", "Ref", "Customer", "PayDate", "Amount"}, {"P-1", "PAY7", "Ann", "2024-04-02", "42.5"})
