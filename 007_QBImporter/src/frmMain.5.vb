@@ -86,22 +86,22 @@ Partial Public Class frmMain
                 Try
                 ' for invoices and estimates
                     Dim xmlReturn As New XmlDocument()
-                    ' Order matters here. The ID file is written only after all six tags are read,
-                    ' and a missing tag ends the block before the write.
+                    ' The ID file is written after the six tags are read. The amount tags are not in
+                    ' every reply (a payment has no Subtotal), so a missing one reads as "".
                     xmlReturn.LoadXml(msgSetResponse.ToXMLString)
                     sTxnNumber = xmlReturn.SelectNodes("//RefNumber").Item(0).InnerText
                     sTxnID = xmlReturn.SelectNodes("//TxnID").Item(0).InnerText
-                    sTotal = xmlReturn.SelectNodes("//Subtotal").Item(0).InnerText
-                    sGrandTotal = xmlReturn.SelectNodes("//TotalAmount").Item(0).InnerText
-                    sTaxAmount = xmlReturn.SelectNodes("//SalesTaxTotal").Item(0).InnerText
-                    sTaxPercentage = xmlReturn.SelectNodes("//SalesTaxPercentage").Item(0).InnerText
+                    sTotal = xmlReturn.SelectNodes("//Subtotal").Item(0)?.InnerText & ""
+                    sGrandTotal = xmlReturn.SelectNodes("//TotalAmount").Item(0)?.InnerText & ""
+                    sTaxAmount = xmlReturn.SelectNodes("//SalesTaxTotal").Item(0)?.InnerText & ""
+                    sTaxPercentage = xmlReturn.SelectNodes("//SalesTaxPercentage").Item(0)?.InnerText & ""
 
                     WriteInfoLog("Transaction comitted! TxnNum: " & sTxnNumber)
 
                     ' Transactions are keyed by RefNumber, not TxnID, in their own mapping file.
                     SaveWrntyIdFile(sTxnNumber, strWrntyId, "trn_wrntyidfile", "\trn_wrntyid.xml")
                 Catch ex As Exception
-
+                    WriteErrorLog("Transaction committed, but its ID was not saved: " & ex.ToString)
                 End Try
             ElseIf strWrntyId <> "" Then
                 'if added customer add to the wrnty id file

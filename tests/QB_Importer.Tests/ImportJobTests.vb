@@ -147,6 +147,8 @@ Public Class ImportJobTests
         Assert.Equal({"PAY7", "Ann", "2024-04-02", "42.50", "true"}, {pay.Element("RefNumber").Value, pay.Element("CustomerRef").Element("FullName").Value, pay.Element("TxnDate").Value, pay.Element("TotalAmount").Value, pay.Element("IsAutoApply").Value})
         Assert.Equal({"ACTV_1.xml", "ACTV_2.xml"}, Moved("processed"))
         Assert.IsType(Of Date)(FirstRow(Path.Combine(App, "processed", "ACTV_2.xml"))("ProcessDate"))
+        ' A payment reply has no Subtotal; the ids are kept all the same.
+        Assert.Equal({"PAY7=P-1", "PAY8=P-2"}, IdRows("trn_wrntyid.xml").OrderBy(Function(r) r))
     End Sub
 
     <Fact>
