@@ -86,22 +86,22 @@ Partial Public Class frmMain
                 Try
                 ' for invoices and estimates
                     Dim xmlReturn As New XmlDocument()
-                    ' Order matters here. The ID file is written only after all six tags are read,
-                    ' and a missing tag ends the block before the write.
+                    ' The ID file is written after the six tags are read. The amount tags are not in
+                    ' every reply (a payment has no Subtotal), so a missing one reads as "".
                     xmlReturn.LoadXml(msgSetResponse.ToXMLString)
                     sTxnNumber = xmlReturn.SelectNodes("//RefNumber").Item(0).InnerText
                     sTxnID = xmlReturn.SelectNodes("//TxnID").Item(0).InnerText
-                    sTotal = xmlReturn.SelectNodes("//Subtotal").Item(0).InnerText
-                    sGrandTotal = xmlReturn.SelectNodes("//TotalAmount").Item(0).InnerText
-                    sTaxAmount = xmlReturn.SelectNodes("//SalesTaxTotal").Item(0).InnerText
-                    sTaxPercentage = xmlReturn.SelectNodes("//SalesTaxPercentage").Item(0).InnerText
+                    sTotal = xmlReturn.SelectNodes("//Subtotal").Item(0)?.InnerText & ""
+                    sGrandTotal = xmlReturn.SelectNodes("//TotalAmount").Item(0)?.InnerText & ""
+                    sTaxAmount = xmlReturn.SelectNodes("//SalesTaxTotal").Item(0)?.InnerText & ""
+                    sTaxPercentage = xmlReturn.SelectNodes("//SalesTaxPercentage").Item(0)?.InnerText & ""
 
                     WriteInfoLog("Transaction comitted! TxnNum: " & sTxnNumber)
 
                     ' Transactions are keyed by RefNumber, not TxnID, in their own mapping file.
                     SaveWrntyIdFile(sTxnNumber, strWrntyId, "trn_wrntyidfile", "\trn_wrntyid.xml")
                 Catch ex As Exception
-
+                    WriteErrorLog("Transaction committed, but its ID was not saved: " & ex.ToString)
                 End Try
             ElseIf strWrntyId <> "" Then
                 'if added customer add to the wrnty id file
@@ -214,7 +214,7 @@ Partial Public Class frmMain
 
         Dim sField As String = ""
         Dim sValue As String
-        Dim bCreditCreated As Boolean = True
+        Dim bCreditCreated As Boolean = False
         rowCredit = dtItems.Rows(0)
 
         sValue = ""
@@ -239,11 +239,11 @@ Partial Public Class frmMain
                         If sValue <> "" Then
                             estimateAdd.RefNumber.SetValue(sValue)
                         End If
-                    ' Mapping order matters. CustomerListID must come before CustomerFullName, or
-                    ' the full name is never used as a fallback.
+                    ' The full name is the fallback when no ListID came before it.
                     Case "CustomerListID"
                         If sValue <> "" Then
                             estimateAdd.CustomerRef.ListID.SetValue(sValue)
+                            bCreditCreated = True
                         Else
                             bCreditCreated = False
                         End If

@@ -37,11 +37,14 @@ Public Class ImportJobTests
         Settings("accountxml", "1")
         File.WriteAllText(Path.Combine(Inbox, "Account_x1.xml"), "<Account><Prop_Name>Cid</Prop_Name><Prop_Street>Main 1</Prop_Street><Prop_City>Rome</Prop_City><Prop_Email>c@example.org</Prop_Email></Account>")
         File.WriteAllText(Path.Combine(Inbox, "Account_x2.xml"), "<Account><Prop_Name>Ann</Prop_Name><Prop_Comments>vip</Prop_Comments></Account>")
+        ' An account with no name fails and is moved to failed\.
+        File.WriteAllText(Path.Combine(Inbox, "Account_x3.xml"), "<Account><Prop_City>Rome</Prop_City></Account>")
         Run()
         Dim customers As Dictionary(Of String, XElement) = Company().Elements("CustomerRet").ToDictionary(Function(c) c.Element("Name").Value)
         Assert.Equal({"Main 1", "Rome", "c@example.org"}, {customers("Cid").Element("BillAddress").Element("Addr1").Value, customers("Cid").Element("ShipAddress").Element("City").Value, customers("Cid").Element("Email").Value})
         Assert.Equal("vip", customers("Ann").Element("Notes").Value)
         Assert.Equal({"Account_x1.xml", "Account_x2.xml"}, Moved("processed"))
+        Assert.Equal({"Account_x3.xml"}, Moved("failed"))
         Assert.IsType(Of Date)(FirstRow(Path.Combine(App, "processed", "Account_x1.xml"))("ProcessDate"))
     End Sub
 
@@ -80,6 +83,28 @@ Public Class ImportJobTests
         Assert.Equal({"R100=T-1", "R200=T-2"}, IdRows("trn_wrntyid.xml").OrderBy(Function(r) r))
     End Sub
 
+    <Theory>
+    <InlineData("Sales Order", "SalesOrder")>
+    <InlineData("Estimate", "Estimate")>
+    <InlineData("Credit Memo", "CreditMemo")>
+    <InlineData("Invoice", "Invoice")>
+    <InlineData("Sales Receipt", "SalesReceipt")>
+    <InlineData("Payment", "ReceivePayment")>
+    Public Sub Job2_ACustomerFullNameMappedBeforeOrWithoutAListID_IsTheCustomer(docType As String, record As String)
+        Settings()
+        Dim map As String() = {"Ref", "RefNumber", "Customer", "CustomerFullName", "''", "CustomerListID"}
+        If docType = "Payment" Then
+            Mapping("activities", map)
+            WriteTable(Path.Combine(Inbox, "ACTV_1.xml"), "act", {"BellatroID", "Ref", "Customer"}, {"P-1", "PAY7", "Ann"})
+        Else
+            WriteTable(Path.Combine(App, "headers.xml"), "headers", {"source", "target"}, map.Take(4).ToArray(), Table("doctype", {"name"}, {docType}))
+            Mapping("items", "Item", "ItemName")
+            WriteTable(Path.Combine(Inbox, "TRN1.xml"), "trn_table", {"BellatroID", "Ref", "Customer", "Item"}, {"T-1", "R100", "Ann", "Widget"})
+        End If
+        Run()
+        Assert.Equal("Ann", Company().Element(record & "Ret").Element("CustomerRef").Element("FullName").Value)
+    End Sub
+
     <Fact>
     Public Sub Job2_AFileAlreadyImported_IsMovedWithoutBeingSentAgain()
         Settings()
@@ -90,6 +115,18 @@ Public Class ImportJobTests
         Run()
         Assert.Single(Company().Elements("InvoiceRet"))
         Assert.Equal({"TRN1.xml", "TRN1again.xml"}, Moved("processed"))
+    End Sub
+
+    <Fact>
+    Public Sub Job2_AFileWhoseBackupCannotBeWritten_StaysInTheFolder()
+        Settings()
+        TransactionMapping("Invoice")
+        TransactionFile("TRN1.xml", "T-1", "R100")
+        ' The backup goes to a full disk.
+        Process.Start("ln", "-s /dev/full " & Directory.CreateDirectory(Path.Combine(App, "processed")).FullName & "/TRN1.xml").WaitForExit()
+        Run()
+        Assert.Single(Company().Elements("InvoiceRet"))
+        Assert.True(File.Exists(Path.Combine(Inbox, "TRN1.xml")), "the file is lost")
     End Sub
 
     Private Sub PaymentFile()
@@ -110,6 +147,8 @@ Public Class ImportJobTests
         Assert.Equal({"PAY7", "Ann", "2024-04-02", "42.50", "true"}, {pay.Element("RefNumber").Value, pay.Element("CustomerRef").Element("FullName").Value, pay.Element("TxnDate").Value, pay.Element("TotalAmount").Value, pay.Element("IsAutoApply").Value})
         Assert.Equal({"ACTV_1.xml", "ACTV_2.xml"}, Moved("processed"))
         Assert.IsType(Of Date)(FirstRow(Path.Combine(App, "processed", "ACTV_2.xml"))("ProcessDate"))
+        ' A payment reply has no Subtotal; the ids are kept all the same.
+        Assert.Equal({"PAY7=P-1", "PAY8=P-2"}, IdRows("trn_wrntyid.xml").OrderBy(Function(r) r))
     End Sub
 
     <Fact>
