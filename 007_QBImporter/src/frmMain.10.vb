@@ -228,12 +228,12 @@ Partial Public Class frmMain
 
     Private Function GetSource(ByVal dt As DataTable, ByVal target As String) As String
         Dim sSourceName As String = ""
-        Dim dv As New System.Data.DataView(dt, "", "source", DataViewRowState.CurrentRows)
-        ' dvSettings must be sorted on the column holding target, or Find throws. Returns "" when
-        ' no match exists.
-        Dim nIndex As Integer = dvSettings.Find(target)
+        Dim dv As New System.Data.DataView(dt, "", "target", DataViewRowState.CurrentRows)
+        ' The mapping is sorted on target, so Find looks the target up. Returns "" when no match
+        ' exists.
+        Dim nIndex As Integer = dv.Find(target)
         If nIndex > -1 Then
-            sSourceName = dvSettings(nIndex)("value").Replace(Chr(13) + Chr(10), "").Trim
+            sSourceName = dv(nIndex)("source").Replace(Chr(13) + Chr(10), "").Trim
         End If
 
         Return sSourceName
@@ -260,12 +260,13 @@ Partial Public Class frmMain
 
 
         qbSessionManager.OpenConnection2(cAppID, cAppName, eConnType)
+        ' ALWAYS set this if true before returning from the function 
+        ' or else you'll never close your session!!! It is set once the connection is open, so a
+        ' failed BeginSession still has its connection closed.
+        booConnected = True
 
         ' Start a session with QuickBooks
         qbSessionManager.BeginSession(GetSettings("companyfile", ""), ENOpenMode.omDontCare)
-        ' ALWAYS set this if true before returning from the function 
-        ' or else you'll never close your session!!!
-        booConnected = True
 
         ' Create a request set so we can send the request
         msgSetRequest = GetLatestMsgSetRequest(qbSessionManager)

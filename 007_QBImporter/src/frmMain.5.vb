@@ -52,6 +52,7 @@ Partial Public Class frmMain
 
                             WriteDebugLog("writing custom field. name: " & sCustom & "  value: " & ColValue)
                             msgSetResponse = qbSessionManager.DoRequests(msgSetRequest)
+                            If msgSetResponse.ResponseList.GetAt(0).StatusSeverity = "Error" Then WriteErrorLog("Error updating custom field " & sCustom & " ,Reason: " & msgSetResponse.ToXMLString)
                         End If
                     End If
                 Catch ex As Exception

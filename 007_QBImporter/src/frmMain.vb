@@ -635,7 +635,7 @@ Partial Public Class frmMain
 
         If File.Exists(GetFilePath(GetSettings("failed_exe", "\logger\SRLogManager.exe"))) Then
             Try
-                System.Diagnostics.Process.Start(GetFilePath(GetSettings("failed_exe", "")))
+                System.Diagnostics.Process.Start(GetFilePath(GetSettings("failed_exe", "\logger\SRLogManager.exe")))
             Catch ex As Exception
                 WriteErrorLog(ex.ToString)
             End Try
