@@ -18,7 +18,8 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Builds one ReceivePaymentAdd request from the first data row and sends it. A failing field
-    ''' is logged and skipped, and the request is still sent.
+    ''' is logged and skipped, and the request is still sent; a value that fails to convert, such
+    ''' as the amount or date, fails the payment unsent.
     ''' </summary>
     Private Function AddNewPayment(ByVal dtData As DataTable, ByVal dtMappingFields As DataTable) As Boolean
         allOk = True
@@ -85,7 +86,7 @@ Partial Public Class frmMain
 
                     Case "TotalAmount"
                         If (expressionVal <> "") Then
-                            reqeustPayment.TotalAmount.SetValue(CType(expressionVal, Double))
+                            reqeustPayment.TotalAmount.SetValue(Convert.ToDouble(expressionVal, System.Globalization.CultureInfo.InvariantCulture))
                         End If
 
 
@@ -106,6 +107,7 @@ Partial Public Class frmMain
 
             Catch ex As Exception
                 WriteErrorLog("Error updating " + drMapping("target") + vbNewLine + ex.ToString)
+                If TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException Then Return False
             End Try
         Next
 

@@ -9,7 +9,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Looks up a customer by the Prop_Name text. If one is found, it updates the address, contact,
     ''' notes and resale number. Otherwise it adds a new customer with the same fields plus the
-    ''' name. Any uncaught failure clears allOk and is logged.
+    ''' name. A rejected request or any uncaught failure clears allOk and is logged.
     ''' </summary>
     Private Sub AddUpdateCustomer(ByVal tmpXml As XmlDocument)
         Dim lCustomerQuery As QBFC13Lib.ICustomerQuery
@@ -217,6 +217,8 @@ Partial Public Class frmMain
                 End Try
                 msgSetResponse = qbSessionManager.DoRequests(msgSetRequest)
             End If
+            ' A modification or add the host rejects fails the account, like any error below.
+            If Not HandleTransactionRespone("Customer") Then allOk = False
         Catch ex As Exception
             ' Clearing allOk lets the caller see that at least one account failed, while the
             ' remaining accounts are still processed.

@@ -27,7 +27,7 @@ Partial Public Class frmMain
         For Each dtRow As DataRow In dtHeaders.Rows
             strPutValue = getExpressionValue(dtRow("source"), rowItem)
             ' A failing header field is logged and skipped, and the rest of the header still
-            ' builds and is sent.
+            ' builds and is sent; a value that fails to convert fails the order unsent.
             Try
                 strTargetColumn = dtRow("target")
                 Select Case strTargetColumn
@@ -196,6 +196,7 @@ Partial Public Class frmMain
 
             Catch ex As Exception
                 WriteErrorLog("Error updating " & strTargetColumn & vbCrLf & ex.ToString)
+                If TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException Then Return False
             End Try
 
 
@@ -229,11 +230,10 @@ Partial Public Class frmMain
                             Dim strSalesOrderPrice As Decimal = Convert.ToDouble(strPutValue, System.Globalization.CultureInfo.InvariantCulture)
                             SalesOrderLineAdd.SalesOrderLineAdd.ORRatePriceLevel.Rate.SetValue(strSalesOrderPrice)
                         End If
-                    ' Quantity and Amount are passed as strings and converted implicitly, which
-                    ' follows the current culture rather than the invariant one used for Price.
+                    ' Quantity and Amount are parsed with the invariant culture too.
                     Case "Quantity"
                         If strPutValue <> "" Then
-                            SalesOrderLineAdd.SalesOrderLineAdd.Quantity.SetValue(strPutValue)
+                            SalesOrderLineAdd.SalesOrderLineAdd.Quantity.SetValue(Convert.ToDouble(strPutValue, System.Globalization.CultureInfo.InvariantCulture))
                         End If
                     Case "Description"
                         If strPutValue <> "" Then
@@ -241,7 +241,7 @@ Partial Public Class frmMain
                         End If
                     Case "Amount"
                         If strPutValue <> "" Then
-                            SalesOrderLineAdd.SalesOrderLineAdd.Amount.SetValue(strPutValue)
+                            SalesOrderLineAdd.SalesOrderLineAdd.Amount.SetValue(Convert.ToDouble(strPutValue, System.Globalization.CultureInfo.InvariantCulture))
                         End If
                     Case "UnitOfMeasure"
                         If strPutValue <> "" Then
@@ -305,7 +305,7 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Writes each header "custom_" mapping to the transaction sTxnID as its own DataExtMod
-    ''' request, skipping empty values.
+    ''' request, skipping empty values. A rejected field clears allOk.
     ''' </summary>
     Private Sub UpdateTxnCustomFields(ByVal rowHeader As DataRow, ByVal dtMappingHeaders As DataTable)
         ' In VB a Nothing sTxnID also equals "", so it returns here too.
@@ -337,6 +337,12 @@ Partial Public Class frmMain
                         DataExtMod.DataExtValue.SetValue(strPutValue)
                         WriteDebugLog("writing custom field. name: " & CustomFieldName & "  value: " & strPutValue)
                         msgSetResponse = qbSessionManager.DoRequests(msgSetRequest)
+                        ' A field the host rejects, e.g. one it does not define, fails the file.
+                        If msgSetResponse.ResponseList.GetAt(0).StatusSeverity = "Error" Then
+                            allOk = False
+                            Call SetFailedReason()
+                            WriteErrorLog("Error updating custom field " & CustomFieldName & " ,Reason: " & msgSetResponse.ToXMLString)
+                        End If
                     End If
                 End If
             Catch ex As Exception

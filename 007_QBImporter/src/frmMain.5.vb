@@ -231,8 +231,9 @@ Partial Public Class frmMain
         For Each rowHeader As DataRow In dtHeaders.Rows
             sValue = getExpressionValue(rowHeader("source"), rowCredit)
 
-            ' Each header field has its own Try, so a bad value such as an unparsable date is
-            ' logged and skipped while the other fields are still set.
+            ' Each header field has its own Try, so a failing field is logged and skipped while the
+            ' other fields are still set; a value that fails to convert, such as an unparsable date,
+            ' fails the estimate unsent.
             Try
                 sField = rowHeader("target")
                 Select Case sField
@@ -393,6 +394,7 @@ Partial Public Class frmMain
                 End Select
             Catch ex As Exception
                 WriteErrorLog("Error updating " & sField & vbCrLf & ex.ToString)
+                If TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException Then Return False
             End Try
         Next
 
@@ -419,8 +421,7 @@ Partial Public Class frmMain
                         If sValue <> "" Then
                             Dim dAmount As Decimal
                             ' Invariant culture means "12.50" always parses as 12.5 whatever the
-                            ' machine locale is. Quantity and Amount use CDbl, which follows the
-                            ' current culture.
+                            ' machine locale is; so do Quantity and Amount.
                             dAmount = New Decimal(Convert.ToDouble(sValue.ToString(), System.Globalization.CultureInfo.InvariantCulture))
 
                             estimateLineAdd.EstimateLineAdd.ORRate.Rate.SetValue(dAmount)
@@ -449,7 +450,7 @@ Partial Public Class frmMain
                         End If
                     Case "Quantity"
                         If sValue <> "" Then
-                            estimateLineAdd.EstimateLineAdd.Quantity.SetValue(CDbl(sValue))
+                            estimateLineAdd.EstimateLineAdd.Quantity.SetValue(Convert.ToDouble(sValue, System.Globalization.CultureInfo.InvariantCulture))
                         End If
                     Case "Description"
                         If sValue <> "" Then
@@ -458,7 +459,7 @@ Partial Public Class frmMain
 
                     Case "Amount"
                         If sValue <> "" Then
-                            estimateLineAdd.EstimateLineAdd.Amount.SetValue(CDbl(sValue))
+                            estimateLineAdd.EstimateLineAdd.Amount.SetValue(Convert.ToDouble(sValue, System.Globalization.CultureInfo.InvariantCulture))
                         End If
 
                     Case "UnitOfMeasure"

@@ -58,7 +58,7 @@ Partial Public Class frmMain
                     Case "DiscPercent"
                         If value <> "" Then
                             Dim DiscountLineAdd As QBFC13Lib.IDiscountLineAdd = CreditMemoAdd.DiscountLineAdd
-                            DiscountLineAdd.ORDiscountLineAdd.RatePercent.SetValue(CDbl(value))
+                            DiscountLineAdd.ORDiscountLineAdd.RatePercent.SetValue(Convert.ToDouble(value, System.Globalization.CultureInfo.InvariantCulture))
                         End If
                     Case "SalesRep"
                         If value <> "" Then
@@ -192,9 +192,11 @@ Partial Public Class frmMain
                 End Select
 
             Catch ex As Exception
-                ' A bad header value, such as an unparsable date or a Nothing reaching Trim, is
-                ' logged and skipped. The memo is still sent without that field.
+                ' A bad header value, such as a Nothing reaching Trim, is logged and skipped. The
+                ' memo is still sent without that field, unless the value failed to convert, such
+                ' as an unparsable date: that fails the memo unsent.
                 WriteErrorLog("Error updating " + dr("target") + vbNewLine + ex.ToString)
+                If TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException Then Return False
             End Try
         Next
 
@@ -219,14 +221,13 @@ Partial Public Class frmMain
                     Case "Price"
                         If value <> "" Then
                             ' Price is parsed with the invariant culture, so "12.50" always means
-                            ' twelve and a half. Quantity and Amount use CDbl, which follows the
-                            ' current culture.
+                            ' twelve and a half; so do Quantity and Amount.
                             Dim dblamount As Decimal = Convert.ToDouble(value.ToString, System.Globalization.CultureInfo.InvariantCulture)
                             CreditMemoLineAdd.CreditMemoLineAdd.ORRatePriceLevel.Rate.SetValue(CDbl(dblamount))
                         End If
                     Case "Quantity"
                         If value <> "" Then
-                            CreditMemoLineAdd.CreditMemoLineAdd.Quantity.SetValue(CDbl(value))
+                            CreditMemoLineAdd.CreditMemoLineAdd.Quantity.SetValue(Convert.ToDouble(value, System.Globalization.CultureInfo.InvariantCulture))
                         End If
                     Case "Description"
                         If value <> "" Then
@@ -234,7 +235,7 @@ Partial Public Class frmMain
                         End If
                     Case "Amount"
                         If value <> "" Then
-                            CreditMemoLineAdd.CreditMemoLineAdd.Amount.SetValue(CDbl(value))
+                            CreditMemoLineAdd.CreditMemoLineAdd.Amount.SetValue(Convert.ToDouble(value, System.Globalization.CultureInfo.InvariantCulture))
                         End If
                     Case "UnitOfMeasure"
                         If value <> "" Then

@@ -54,7 +54,8 @@ Partial Public Class frmMain
             strTargetField = drF("target")
 
             ' A failing header field is logged and skipped, and the remaining fields are still
-            ' applied. Line items below have no such guard, so their errors leave this method.
+            ' applied; a value that fails to convert fails the invoice unsent. Line items below
+            ' have no such guard, so their errors leave this method.
             Try
                 Select Case strTargetField
 
@@ -87,7 +88,7 @@ Partial Public Class frmMain
                             ' The discount line is only created when a percent is mapped, so
                             ' invoices without one carry no discount line.
                             addDis = objInvoice.DiscountLineAdd
-                            addDis.ORDiscountLineAdd.RatePercent.SetValue(Value)
+                            addDis.ORDiscountLineAdd.RatePercent.SetValue(Convert.ToDouble(Value, System.Globalization.CultureInfo.InvariantCulture))
                         End If
                     Case "SalesRep"
                         If Value <> "" Then objInvoice.SalesRepRef.FullName.SetValue(Value)
@@ -171,6 +172,7 @@ Partial Public Class frmMain
                 End Select
             Catch ex As Exception
                 WriteErrorLog("Error updating " & strTargetField & vbNewLine & ex.ToString())
+                If TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException Then Return False
             End Try
 
         Next
@@ -197,16 +199,17 @@ Partial Public Class frmMain
                     Case "Price"
                         If Value <> "" Then
                             ' Price is parsed with the invariant culture, so "12.50" is 12.5 on
-                            ' any locale. A comma decimal such as "12,50" does not parse as 12.5.
+                            ' any locale, as are Quantity and Amount. A comma decimal such as
+                            ' "12,50" does not parse as 12.5.
                             Dim d As Decimal = Convert.ToDouble(Value, System.Globalization.CultureInfo.InvariantCulture)
                             oInvoiceLine.InvoiceLineAdd.ORRatePriceLevel.Rate.SetValue(Convert.ToDouble(d))
                         End If
                     Case "Quantity"
-                        If Value <> "" Then oInvoiceLine.InvoiceLineAdd.Quantity.SetValue(Value)
+                        If Value <> "" Then oInvoiceLine.InvoiceLineAdd.Quantity.SetValue(Convert.ToDouble(Value, System.Globalization.CultureInfo.InvariantCulture))
                     Case "Description"
                         If Value <> "" Then oInvoiceLine.InvoiceLineAdd.Desc.SetValue(Value)
                     Case "Amount"
-                        If Value <> "" Then oInvoiceLine.InvoiceLineAdd.Amount.SetValue(Value)
+                        If Value <> "" Then oInvoiceLine.InvoiceLineAdd.Amount.SetValue(Convert.ToDouble(Value, System.Globalization.CultureInfo.InvariantCulture))
                     Case "UnitOfMeasure"
                         If Value <> "" Then oInvoiceLine.InvoiceLineAdd.UnitOfMeasure.SetValue(Value)
                     Case "Other1"

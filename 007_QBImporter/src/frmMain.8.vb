@@ -30,7 +30,7 @@ Partial Public Class frmMain
             target = CStr(header.Item("target"))
 
             ' A header value that fails to convert, such as bad date text for CDate, is logged and
-            ' skipped, and the transfer is still sent without it.
+            ' fails the transfer, which is then not sent.
             Try
                 Select Case target
                     Case "RefNumber"
@@ -48,6 +48,7 @@ Partial Public Class frmMain
                 End Select
             Catch ex As Exception
                 WriteErrorLog("Error updating " & target & vbCrLf & ex.ToString)
+                If TypeOf ex Is InvalidCastException OrElse TypeOf ex Is FormatException Then Return False
             End Try
         Next
 
@@ -58,7 +59,7 @@ Partial Public Class frmMain
             For Each lineField As DataRow In dtItemsFields.Rows
                 expression = getExpressionValue(CStr(lineField.Item("source")), Row)
                 target = CStr(lineField.Item("target"))
-                ' Line values have no Try, so text CDbl cannot convert throws out before
+                ' Line values have no Try, so a quantity that does not parse throws out before
                 ' DoRequests and nothing is sent.
                 Select Case target
                     Case "ItemListID"
@@ -66,7 +67,7 @@ Partial Public Class frmMain
                     Case "ItemName"
                         If Not expression = "" Then lineAdd.ItemRef.FullName.SetValue(expression)
                     Case "QuantityToTransfer"
-                        If Not expression = "" Then lineAdd.QuantityToTransfer.SetValue(CDbl(expression))
+                        If Not expression = "" Then lineAdd.QuantityToTransfer.SetValue(Convert.ToDouble(expression, System.Globalization.CultureInfo.InvariantCulture))
                     Case "FromInventorySiteLocationRef"
                         If Not expression = "" Then lineAdd.FromInventorySiteLocationRef.ListID.SetValue(expression)
                     Case "ToInventorySiteLocationRef"

@@ -34,8 +34,8 @@ Partial Public Class frmMain
         For Each dr As DataRow In dtHeaders.Rows
             Dim expressionValue As String = getExpressionValue(dr("source"), CurrentRow)
 
-            ' Each header field has its own Try. A failed CDate or CDbl conversion is logged, and
-            ' the receipt is still sent without that field.
+            ' Each header field has its own Try. A failed date or number conversion is logged and
+            ' fails the receipt unsent; any other failing field is logged and skipped.
             Try
                 Select Case dr("target")
                     Case "RefNumber"
@@ -78,7 +78,7 @@ Partial Public Class frmMain
                         If Not expressionValue = ("") Then
                             Dim oRDiscountLineAdd As IDiscountLineAdd
                             oRDiscountLineAdd = SalesReceiptAdd.DiscountLineAdd
-                            oRDiscountLineAdd.ORDiscountLineAdd.RatePercent.SetValue(CDbl(expressionValue))
+                            oRDiscountLineAdd.ORDiscountLineAdd.RatePercent.SetValue(Convert.ToDouble(expressionValue, System.Globalization.CultureInfo.InvariantCulture))
                         End If
                     Case "SalesRep"
                         If Not expressionValue = ("") Then
@@ -226,6 +226,7 @@ Partial Public Class frmMain
 
             Catch exc As Exception
                 WriteErrorLog("Error updating " + dr("target") + vbNewLine + exc.ToString)
+                If TypeOf exc Is InvalidCastException OrElse TypeOf exc Is FormatException Then Return False
             End Try
         Next
 
@@ -236,7 +237,7 @@ Partial Public Class frmMain
             WriteInfoLog("inserting line...")
             'map each field from the items fields mapping table
             For Each dr2 As DataRow In dtItemsFields.Rows
-                ' Line fields have no Try. A value CDbl or Convert cannot parse throws out of the
+                ' Line fields have no Try. A value Convert cannot parse throws out of the
                 ' function before anything is sent.
                 Dim expressionValue As String = getExpressionValue(dr2("source"), dr)
                 Select Case dr2("target")
@@ -251,14 +252,13 @@ Partial Public Class frmMain
                     Case "Price"
                         If Not expressionValue = ("") Then
                             ' Price is parsed with the invariant culture, so "12.50" gives 12.5
-                            ' whatever the machine locale. Quantity and Amount go through CDbl,
-                            ' which follows the current culture.
+                            ' whatever the machine locale; so are Quantity and Amount.
                             Dim price As Decimal = CDec(Convert.ToDouble(expressionValue, System.Globalization.CultureInfo.InvariantCulture))
                             rowItemAdd.SalesReceiptLineAdd.ORRatePriceLevel.Rate.SetValue(Convert.ToDouble(price))
                         End If
                     Case "Quantity"
                         If Not expressionValue = ("") Then
-                            rowItemAdd.SalesReceiptLineAdd.Quantity.SetValue(CDbl(expressionValue))
+                            rowItemAdd.SalesReceiptLineAdd.Quantity.SetValue(Convert.ToDouble(expressionValue, System.Globalization.CultureInfo.InvariantCulture))
                         End If
                     Case "Description"
                         If Not expressionValue = ("") Then
@@ -266,7 +266,7 @@ Partial Public Class frmMain
                         End If
                     Case "Amount"
                         If Not expressionValue = ("") Then
-                            rowItemAdd.SalesReceiptLineAdd.Amount.SetValue(CDbl(expressionValue))
+                            rowItemAdd.SalesReceiptLineAdd.Amount.SetValue(Convert.ToDouble(expressionValue, System.Globalization.CultureInfo.InvariantCulture))
                         End If
                     Case "UnitOfMeasure"
                         If Not expressionValue = ("") Then

@@ -33,7 +33,8 @@
 '      Amount, Subtotal/SalesTaxTotal/SalesTaxPercentage/TotalAmount).  <X>ModRq/<X>Mod -> changes
 '      the record named by ListID/TxnID (EditSequence must match, else 3200; unknown id 500).
 '      DataExtModRq -> sets DataExtRet on the record (TxnDataExtType+TxnID or ListDataExtType+
-'      ListObjRef).  onError stopOnError / continueOnError / rollbackOnError.
+'      ListObjRef) when a <DataExtDefRet> of the file defines its DataExtName, else 3120.
+'      onError stopOnError / continueOnError / rollbackOnError.
 '    Request elements named OR<Upper>... (QBFC choice wrappers) are unwrapped; emit plain qbXML
 '    otherwise (no QBFC-only wrappers such as CustomerListFilter).
 '  MsgSetBuilder      QBFC request side: New(major, minor, maxMajor), OnError ("stopOnError", ...),
@@ -519,6 +520,7 @@ Public Class CompanyFile
     Private Function ModDataExt(rq As XmlElement) As XmlElement
         Dim m As XmlElement = TryCast(rq.SelectSingleNode("DataExtMod"), XmlElement)
         If m Is Nothing Then Throw New HostError(3000, "The request holds no DataExtMod element.")
+        If Not Records("DataExtDefRet").Exists(Function(d) Text(d, "DataExtName") = Text(m, "DataExtName")) Then Throw New HostError(3120, "The data extension """ & Text(m, "DataExtName") & """ is not defined.")
         Dim rec As XmlElement
         If Text(m, "TxnDataExtType") IsNot Nothing Then
             rec = FindRecord(Text(m, "TxnDataExtType") & "Ret", "TxnID", Text(m, "TxnID"))

@@ -11,9 +11,14 @@ Public Class ImportJobTests
         Mapping("items", "Item", "ItemName", "Qty", "Quantity", "Qty", "QuantityToTransfer", "Price", "Price", "Price", "Rate", "Size", "custom_Size")
     End Sub
 
-    Private Sub TransactionFile(name As String, id As String, ref As String)
+    Private Sub TransactionFile(name As String, id As String, ref As String, Optional txnDate As String = "2024-03-01")
         WriteTable(Path.Combine(Inbox, name), "trn_table", {"BellatroID", "Ref", "Customer", "TxnDate", "Disc", "Color", "Item", "Qty", "Price", "Size"},
-                   {id, ref, "Ann", "2024-03-01", "10", "red", "Widget", "2", "12.5", "L", id, ref, "Ann", "2024-03-01", "10", "red", "Gadget", "1", "5", "S"})
+                   {id, ref, "Ann", txnDate, "10", "red", "Widget", "1.5", "12.5", "L", id, ref, "Ann", txnDate, "10", "red", "Gadget", "1", "5", "S"})
+    End Sub
+
+    ''' <summary>The host gives this application read-only access, so it rejects every add and modification.</summary>
+    Private Sub ReadOnlyHost()
+        File.WriteAllText(CompanyFile, File.ReadAllText(CompanyFile).Replace("<QBCompany>", "<QBCompany><IntegratedAppRet><AppName>Zendanor_QB_Importer</AppName><IsReadOnly>true</IsReadOnly></IntegratedAppRet>"))
     End Sub
 
     <Fact>
@@ -45,6 +50,17 @@ Public Class ImportJobTests
         Assert.IsType(Of Date)(FirstRow(Path.Combine(App, "processed", "Account_x1.xml"))("ProcessDate"))
     End Sub
 
+    <Fact>
+    Public Sub Job1_RawAccountXml_AnAddOrModificationTheHostRejects_FailsTheFile()
+        ReadOnlyHost()
+        Settings("accountxml", "1")
+        File.WriteAllText(Path.Combine(Inbox, "Account_x1.xml"), "<Account><Prop_Name>Cid</Prop_Name></Account>")
+        File.WriteAllText(Path.Combine(Inbox, "Account_x2.xml"), "<Account><Prop_Name>Ann</Prop_Name><Prop_Comments>vip</Prop_Comments></Account>")
+        Run()
+        Assert.Equal({"Account_x1.xml", "Account_x2.xml"}, Moved("failed"))
+        Assert.Contains("3260", FirstRow(Path.Combine(App, "failed", "Account_x1.xml"))("ErrorMessage").ToString())
+    End Sub
+
     <Theory>
     <InlineData("Sales Order", "SalesOrder")>
     <InlineData("Estimate", "Estimate")>
@@ -53,6 +69,8 @@ Public Class ImportJobTests
     <InlineData("Sales Receipt", "SalesReceipt")>
     <InlineData("Transfer Inventory", "TransferInventory")>
     Public Sub Job2_TransactionFiles_AreAddedWithHeaderLinesAndCustomFields(docType As String, record As String)
+        ' A comma-decimal locale: the file's dot decimals keep their value.
+        Locale = "de_DE.UTF-8"
         Settings()
         TransactionMapping(docType)
         TransactionFile("TRN1.xml", "T-1", "R100")
@@ -64,9 +82,9 @@ Public Class ImportJobTests
             Dim lines As List(Of XElement) = t.Elements(record & "LineRet").ToList()
             Assert.Equal({"Widget", "Gadget"}, lines.Select(Function(l) l.Element("ItemRef").Element("FullName").Value))
             If record = "TransferInventory" Then
-                Assert.Equal({"S1", "2.00"}, {t.Element("FromInventorySiteRef").Element("ListID").Value, lines(0).Element("QuantityToTransfer").Value})
+                Assert.Equal({"S1", "1.50"}, {t.Element("FromInventorySiteRef").Element("ListID").Value, lines(0).Element("QuantityToTransfer").Value})
             Else
-                Assert.Equal({"Ann", "2024-03-01", "25.00", "L"}, {t.Element("CustomerRef").Element("FullName").Value, t.Element("TxnDate").Value, lines(0).Element("Amount").Value, lines(0).Element("DataExt").Element("DataExtValue").Value})
+                Assert.Equal({"Ann", "2024-03-01", "18.75", "L"}, {t.Element("CustomerRef").Element("FullName").Value, t.Element("TxnDate").Value, lines(0).Element("Amount").Value, lines(0).Element("DataExt").Element("DataExtValue").Value})
                 ' The line custom field once per line, also for the second file of the run.
                 Assert.Single(lines(1).Elements("DataExt"))
             End If
@@ -78,6 +96,33 @@ Public Class ImportJobTests
         Assert.Equal({"R100", txns(0).Element("Subtotal").Value}, {done("ErpID"), done("TotalSum")})
         Assert.IsType(Of Date)(done("ProcessDate"))
         Assert.Equal({"R100=T-1", "R200=T-2"}, IdRows("trn_wrntyid.xml").OrderBy(Function(r) r))
+    End Sub
+
+    <Theory>
+    <InlineData("Sales Order")>
+    <InlineData("Estimate")>
+    <InlineData("Credit Memo")>
+    <InlineData("Invoice")>
+    <InlineData("Sales Receipt")>
+    <InlineData("Transfer Inventory")>
+    Public Sub Job2_AHeaderValueThatDoesNotConvert_FailsTheFileUnsent(docType As String)
+        Settings()
+        TransactionMapping(docType)
+        TransactionFile("TRN1.xml", "T-1", "R100", "2024-13-45")
+        Run()
+        Assert.Empty(Company().Descendants("TxnID"))
+        Assert.Equal({"TRN1.xml"}, Moved("failed"))
+    End Sub
+
+    <Fact>
+    Public Sub Job2_AHeaderCustomFieldTheHostRejects_FailsTheFile()
+        Settings()
+        WriteTable(Path.Combine(App, "headers.xml"), "headers", {"source", "target"}, {"Ref", "RefNumber", "Color", "custom_Shade"}, Table("doctype", {"name"}, {"Invoice"}))
+        Mapping("items", "Item", "ItemName")
+        TransactionFile("TRN1.xml", "T-1", "R100")
+        Run()
+        Assert.Equal({"TRN1.xml"}, Moved("failed"))
+        Assert.Contains("Shade", FirstRow(Path.Combine(App, "failed", "TRN1.xml"), "trn_table")("ErrorMessage").ToString())
     End Sub
 
     <Fact>
@@ -92,13 +137,15 @@ Public Class ImportJobTests
         Assert.Equal({"TRN1.xml", "TRN1again.xml"}, Moved("processed"))
     End Sub
 
-    Private Sub PaymentFile()
+    Private Sub PaymentFile(Optional amount As String = "42.5")
         Mapping("activities", "Ref", "RefNumber", "''", "CustomerListID", "Customer", "CustomerFullName", "PayDate", "TxnDate", "Amount", "TotalAmount")
-        WriteTable(Path.Combine(Inbox, "ACTV_1.xml"), "act", {"BellatroID", "Ref", "Customer", "PayDate", "Amount"}, {"P-1", "PAY7", "Ann", "2024-04-02", "42.5"})
+        WriteTable(Path.Combine(Inbox, "ACTV_1.xml"), "act", {"BellatroID", "Ref", "Customer", "PayDate", "Amount"}, {"P-1", "PAY7", "Ann", "2024-04-02", amount})
     End Sub
 
     <Fact>
     Public Sub Job3_ActvFiles_AddAPaymentEach_OnceAlsoWithAnInternalIDColumn()
+        ' A comma-decimal locale: the amount 42.5 keeps its value.
+        Locale = "de_DE.UTF-8"
         Settings()
         PaymentFile()
         WriteTable(Path.Combine(Inbox, "ACTV_2.xml"), "act", {"InternalID", "Ref", "Customer", "PayDate", "Amount"}, {"P-2", "PAY8", "Ann", "2024-04-03", "7"})
@@ -113,9 +160,17 @@ Public Class ImportJobTests
     End Sub
 
     <Fact>
+    Public Sub Job3_AnAmountThatDoesNotParse_FailsThePaymentUnsent()
+        Settings()
+        PaymentFile("42.5x")
+        Run()
+        Assert.Empty(Company().Elements("ReceivePaymentRet"))
+        Assert.Equal({"ACTV_1.xml"}, Moved("failed"))
+    End Sub
+
+    <Fact>
     Public Sub Job4_ARejectedPayment_GoesToFailedIsMailedAndStartsFailedExe()
-        ' The host gives this application read-only access, so it rejects every add.
-        File.WriteAllText(CompanyFile, "<QBCompany><IntegratedAppRet><AppName>Zendanor_QB_Importer</AppName><IsReadOnly>true</IsReadOnly></IntegratedAppRet></QBCompany>")
+        ReadOnlyHost()
         Dim mail As New MailCatcher
         ' failed_exe is not set: its default path in the program folder is started.
         Dim script As String = Path.Combine(Directory.CreateDirectory(Path.Combine(App, "logger")).FullName, "SRLogManager.exe")

@@ -9,6 +9,8 @@ Public MustInherit Class ImporterRun
     Protected ReadOnly Inbox As String = Path.Combine(Dir, "in")
     Protected ReadOnly CompanyFile As String = Path.Combine(Dir, "company.xml")
     Private ReadOnly errors As New Text.StringBuilder
+    ''' <summary>The locale a run gets (LC_ALL), when set.</summary>
+    Protected Locale As String
 
     Protected Sub New()
         Directory.CreateDirectory(App)
@@ -17,7 +19,8 @@ Public MustInherit Class ImporterRun
             Dim name As String = Path.GetFileName(f)
             If name.StartsWith("QBImporter.exe") OrElse {"QBSDK.dll", "GPCommon.dll", "log4net.dll"}.Contains(name) OrElse name.StartsWith("System.") Then File.Copy(f, Path.Combine(App, name))
         Next
-        File.WriteAllText(CompanyFile, "<QBCompany><CustomerRet><ListID>30-1</ListID><EditSequence>100</EditSequence><Name>Ann</Name><FullName>Ann</FullName><Phone>111</Phone></CustomerRet></QBCompany>")
+        File.WriteAllText(CompanyFile, "<QBCompany><CustomerRet><ListID>30-1</ListID><EditSequence>100</EditSequence><Name>Ann</Name><FullName>Ann</FullName><Phone>111</Phone></CustomerRet>" &
+                          "<DataExtDefRet><OwnerID>0</OwnerID><DataExtName>Color</DataExtName><DataExtType>STR255TYPE</DataExtType></DataExtDefRet></QBCompany>")
     End Sub
 
     ''' <summary>MainSettings.xml: the data folder, the company file and a short close timer, then kv; set in the file a run wrote, if there is one.</summary>
@@ -66,6 +69,7 @@ Public MustInherit Class ImporterRun
         psi.UseShellExecute = False
         psi.WorkingDirectory = App
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        If Locale IsNot Nothing Then psi.EnvironmentVariables("LC_ALL") = Locale
         psi.RedirectStandardError = True
         Dim p As Process = Process.Start(psi)
         AddHandler p.ErrorDataReceived, Sub(sender, e)
