@@ -736,7 +736,7 @@ Public Class Main
         Else
             'check if file name same as task name exist
             ExportedFile = TaskName.Trim.Replace(" ", "")
-            ExportedFile = GetSharedClientFilesFolder(SettingsTable) + "\" + TaskName + ".csv"
+            ExportedFile = GetSharedClientFilesFolder(SettingsTable) + "\" + ExportedFile + ".csv"
         End If
 
         If File.Exists(ExportedFile) Then

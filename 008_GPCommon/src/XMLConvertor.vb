@@ -268,7 +268,9 @@ Public Class XmlConvertor
         ' Builds ancestor_child names up to the row element. <Order><Addr><City> gives Addr_City.
         While (xmlNodeSingle.ParentNode IsNot Nothing)
             If xmlNodeSingle.ParentNode.Name = RowsElement Then
-                ' if parent is repeating element then mean column name is just columnName
+                ' if parent is repeating element then mean column name is just columnName; text held
+                ' by the row element itself is named after it
+                If columnName = "" Then columnName = RowsElement
                 Exit While
             ElseIf columnName <> "" Then
                 columnName = xmlNodeSingle.ParentNode.Name.Trim + "_" + columnName.Trim

@@ -24,8 +24,9 @@ Public Class frmClients
 
   Private Sub btnSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSearch.Click
 
-    ' Single quotes are doubled so a name like O'Neil stays valid inside the RowFilter expression.
-    tblClients.DefaultView.RowFilter = "name like '%" & Me.txtSearch.Text.Trim.Replace("'", "''") & "%'"
+    ' Single quotes are doubled so a name like O'Neil stays valid inside the RowFilter expression, and
+    ' the LIKE wildcards * and % and the brackets are bracketed so they match as plain characters.
+    tblClients.DefaultView.RowFilter = "name like '%" & System.Text.RegularExpressions.Regex.Replace(Me.txtSearch.Text.Trim.Replace("'", "''"), "[\[\]*%]", "[$0]") & "%'"
     ' The list is bound to a copy, so it keeps this result until All rebinds the filtered view.
     Dim tblAllClients As DataTable = tblClients.DefaultView.ToTable()
 

@@ -7,6 +7,7 @@ Public Class FrmClientsTests
         clients.Rows.Add("3", "Zeta Foods")
         clients.Rows.Add("7", "Acme Ltd")
         clients.Rows.Add("9", "Acme Trading")
+        clients.Rows.Add("12", "Deli [50%*]")
         Using form As New GPCommon.frmClients()
             form.Show()
             form.InitSource(clients)
@@ -16,10 +17,13 @@ Public Class FrmClientsTests
             form.Controls("txtSearch").Text = " trad "
             CType(form.Controls("btnSearch"), Button).PerformClick()
             Assert.Equal(1, list.Items.Count)
+            form.Controls("txtSearch").Text = "[50%*"
+            CType(form.Controls("btnSearch"), Button).PerformClick()
+            Assert.Equal("Deli [50%*]", list.GetItemText(list.Items.Cast(Of Object)().Single()))
             CType(form.Controls("btnAll"), Button).PerformClick()
-            Assert.Equal(3, list.Items.Count)
+            Assert.Equal(4, list.Items.Count)
 
-            list.SelectedIndex = 2
+            list.SelectedIndex = 3
             CType(form.Controls("btnSelect"), Button).PerformClick()
             Assert.Equal(3, form.SelectedClientID)
             Assert.Equal("Zeta Foods", form.SelectedClientName)

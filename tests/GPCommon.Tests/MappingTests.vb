@@ -74,10 +74,12 @@ Public Class MappingTests
     <Fact>
     Public Sub MappingLookups_TakeTheSourceOrTheDefault()
         Dim data As DataRow = Source().Rows(1)
-        Dim mapping As DataTable = GPCommon.Main.GetOldSourceValueTable(NewMapping(
+        Dim rows As DataTable = NewMapping(
             {"", "Name", "num", "", "", "name_col"},
             {"Phone", "", "", "", "", ""},
-            {"", "Country", "", "", "IL", ""}))
+            {"", "Country", "", "", "IL", ""})
+        Dim mapping As DataTable = GPCommon.Main.GetOldSourceValueTable(rows)
+        Assert.Equal({"Phone", ""}, GPCommon.Main.GetMappingSourceTarget(rows).Rows(1).ItemArray.Select(Function(v) v.ToString()))
         Assert.Equal({"Name", "num", "", "", "name_col"}, {0, 1, 2, 3, 5}.Select(Function(i) mapping.Rows(0)(i).ToString()))
         Assert.Equal({"Phone", "1"}, {mapping.Rows(1)("target").ToString(), mapping.Rows(1)("is_custom").ToString()})
         Assert.Equal({"IL", "1"}, {mapping.Rows(2)("source").ToString(), mapping.Rows(2)("is_const").ToString()})
