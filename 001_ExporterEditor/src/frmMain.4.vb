@@ -71,7 +71,7 @@ Partial Public Class frmMain
                     dvGeneral = New DataView(dtGeneral, "", "key", DataViewRowState.CurrentRows)
                     idx = dvGeneral.Find(sKey)
 
-                    If idx > -1 Then
+                    If idx > -1 AndAlso Not IsDBNull(dvGeneral(idx)("value")) Then
                         sValue = dvGeneral(idx)("value").Replace(vbCrLf, "").Trim
                     End If
 
@@ -527,8 +527,11 @@ Partial Public Class frmMain
             For Each fileName As String In colDataset.Keys
                 Dim tempDs As DataSet = colDataset(fileName)
                 ' The profile's table is renamed in every settings file before the combo and
-                ' FileSettings.xml are updated.
-                tempDs.Tables(cmboSettings.SelectedItem.ToString).TableName = str
+                ' FileSettings.xml are updated. A file without a table for this profile is still
+                ' re-saved, as on delete.
+                If tempDs.Tables.Contains(cmboSettings.SelectedItem.ToString) Then
+                    tempDs.Tables(cmboSettings.SelectedItem.ToString).TableName = str
+                End If
                 SaveDataSet(tempDs, fileName, False)
 
             Next

@@ -75,4 +75,18 @@ Public Class ProfileTests
         Assert.Contains("<name>Customers</name>", File.ReadAllText(Dir & "FileSettings.xml"))
         f.Close()
     End Sub
+
+    <Fact>
+    Public Sub Rename_PassesOverAFileWithoutTheProfile()
+        Reset("Orders", "Customers")
+        File.WriteAllText(Dir & "union.xml", "<union><Orders><file>a.csv</file></Orders></union>")
+        Dim f As frmMain = Start()
+        Assert.Equal("Customers", f.cmboSettings.SelectedItem)
+        Click(f.btnChangeName, Typed("Suppliers"))
+        Assert.Equal({"Orders", "Suppliers"}, f.cmboSettings.Items.Cast(Of String))
+        Assert.All(SettingFiles.Skip(2).Except({"union"}), Sub(n) Assert.NotNull(Table(n, "Suppliers")))
+        Assert.NotNull(Table("union", "Orders"))
+        Assert.Contains("<name>Suppliers</name>", File.ReadAllText(Dir & "FileSettings.xml"))
+        f.Close()
+    End Sub
 End Class
