@@ -5,6 +5,7 @@ Imports System.Xml
 
 Public Class QBEditor
     Dim booConnected As Boolean
+    Dim booConnectionOpen As Boolean
     Private qbSessionManager As QBSessionManager
     Private msgSetRequest As IMsgSetRequest
     Private msgSetResponse As IMsgSetResponse
@@ -157,8 +158,6 @@ Public Class QBEditor
         cmbTargetLines.Items.Add("Description")
         cmbTargetLines.Items.Add("Amount")
         cmbTargetLines.Items.Add("UnitOfMeasure")
-        cmbTargetLines.Items.Add("ItemListID")
-        cmbTargetLines.Items.Add("Quantity")
         cmbTargetLines.Items.Add("Other1")
         cmbTargetLines.Items.Add("Other2")
         cmbTargetLines.Items.Add("WareHouseListID")
@@ -323,7 +322,8 @@ Public Class QBEditor
         Try
 
             ' Connect throws rather than returning False, so failures reach the Catch. Finally
-            ' still runs, and it only tears down if a session was begun.
+            ' still runs, and it ends only a session that was begun and closes only a connection
+            ' that was opened.
             If Connect() Then
 
                 msgSetRequest.ClearRequests()
@@ -365,9 +365,10 @@ Public Class QBEditor
         connectionType = ENConnectionType.ctLocalQBD
 
         qbSessionManager.OpenConnection2(cAppID, cAppName, connectionType)
+        booConnectionOpen = True
         qbSessionManager.BeginSession(GetSettings("companyfile"), ENOpenMode.omDontCare)
-        ' Set only after BeginSession succeeds, so EndSessionCloseConnection skips teardown when
-        ' opening failed before this point.
+        ' Set only after BeginSession succeeds, so EndSessionCloseConnection ends a session only
+        ' when one was begun; an open connection is closed even when BeginSession failed.
         booConnected = True
         If GetSettings("version") <> "" Then
 
@@ -402,10 +403,15 @@ ErrorHandler:
     Public Sub EndSessionCloseConnection()
         On Error GoTo ErrorHandler
 
-        ' The session is ended before the connection it belongs to is closed.
+        ' The session is ended before the connection it belongs to is closed. Each flag is
+        ' cleared, so a later test that fails early ends and closes nothing twice.
         If booConnected = True Then
             qbSessionManager.EndSession()
+            booConnected = False
+        End If
+        If booConnectionOpen = True Then
             qbSessionManager.CloseConnection()
+            booConnectionOpen = False
         End If
 
         Exit Sub
@@ -572,7 +578,6 @@ ErrorHandler:
         cmbTargerAccounts.Items.Add("ShipAddress.Addr1")
         cmbTargerAccounts.Items.Add("ShipAddress.Addr2")
         cmbTargerAccounts.Items.Add("ShipAddress.Addr3")
-        cmbTargerAccounts.Items.Add("ShipAddress.Addr4")
         cmbTargerAccounts.Items.Add("ShipAddress.Addr4")
         cmbTargerAccounts.Items.Add("ShipAddress.Country")
         cmbTargerAccounts.Items.Add("ShipAddress.State")
