@@ -6,6 +6,7 @@ Imports System.Configuration
 ''' </summary>
 Public Class frmMain_2
     Public strResult As String
+    Dim strResultImport As String 'The import (WRITE) approval's own result: the two workers may run at once
     Dim isApprovedRead As Boolean
     Dim isApprovedWrite As Boolean
     Dim qbHandlerExport As New QBExporter.ProcessHandler
@@ -77,8 +78,9 @@ Public Class frmMain_2
             qbHandlerExport.CompanyFile = txtCompany.Text
             picProgress.Visible = True
             ' The handler is configured before this call because DoWork reads it on a worker
-            ' thread. A second click while the worker is still busy makes RunWorkerAsync throw
-            ' InvalidOperationException.
+            ' thread. The button stays disabled while the worker is busy, as a second
+            ' RunWorkerAsync would throw InvalidOperationException.
+            btnApproveExp.Enabled = False
             BackgroundWorker1.RunWorkerAsync()
         End If
     End Sub
@@ -100,7 +102,7 @@ Public Class frmMain_2
 
     Private Sub btnApproveImp_Click(sender As Object, e As EventArgs) Handles btnApproveImp.Click
         WriteWizardLog("starting approval for data import into QB")
-        strResult = ""
+        strResultImport = ""
         If txtCompany.Text <> "" Then
             If Not IO.File.Exists(txtCompany.Text) Then
                 WriteWizardLog("Could not find company False " + txtCompany.Text)
@@ -123,6 +125,7 @@ Public Class frmMain_2
             qbHandlerImport.cAppName = ConfigurationSettings.AppSettings("QB_Import_AppName")
             qbHandlerImport.CompanyFile = txtCompany.Text
             picProgress2.Visible = True
+            btnApproveImp.Enabled = False
             BackgroundWorker2.RunWorkerAsync()
         End If
     End Sub
@@ -157,6 +160,7 @@ Public Class frmMain_2
     ''' Runs on the UI thread after DoWork finishes.
     ''' </summary>
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
+        btnApproveExp.Enabled = True
         If strResult = "" Then
             picProgress.Visible = False
             picApproveRead.Visible = True
@@ -197,7 +201,7 @@ Public Class frmMain_2
               " message: " + res.Message)
 
         Catch ex As Exception
-            strResult = ex.Message
+            strResultImport = ex.Message
             WriteErrorLog(ex.ToString())
         Finally
             qbHandlerImport.EndSessionCloseConnection()
@@ -209,10 +213,16 @@ Public Class frmMain_2
     ''' shown to the user, and write approval still counts.
     ''' </summary>
     Private Sub BackgroundWorker2_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker2.RunWorkerCompleted
-        If strResult = "" Then
+        btnApproveImp.Enabled = True
+        If strResultImport = "" Then
             Dim dic As New Dictionary(Of String, String)
             dic.Add("companyfile", txtCompany.Text.Trim())
-            Dim res As PostResult = SaveSettingsToCloud(dic)
+            Dim res As PostResult
+            Try
+                res = SaveSettingsToCloud(dic)
+            Catch ex As Exception
+                res = New PostResult With {.Success = False, .Message = ex.Message}
+            End Try
             If res.Success = False Then
                 ShowMessage("Could not save setttings to server. reason: " + res.Message)
             End If
@@ -225,12 +235,17 @@ Public Class frmMain_2
             End If
         Else
             picProgress2.Visible = False
-            If strResult.ToLower().IndexOf("could not start quickbooks") > -1 Then
+            If strResultImport.ToLower().IndexOf("could not start quickbooks") > -1 Then
                 Dim dic As New Dictionary(Of String, String)
                 dic.Add("companyfile", txtCompany.Text.Trim())
                 ' On the write side's User Access Control path, the company file goes to the
                 ' cloud, not to the local XML file.
-                Dim res As PostResult = SaveSettingsToCloud(dic)
+                Dim res As PostResult
+                Try
+                    res = SaveSettingsToCloud(dic)
+                Catch ex As Exception
+                    res = New PostResult With {.Success = False, .Message = ex.Message}
+                End Try
                 If res.Success = False Then
                     ShowMessage("Could not save setttings to server. reason: " + res.Message)
                 End If
@@ -238,11 +253,11 @@ Public Class frmMain_2
                 ShowMessage("You are using Windows User Access Control." + vbCrLf + vbCrLf _
                     + "Threfore , in order to enable the plugin access to QuickBooks ,the wizard will now close itself." + vbCrLf + vbCrLf _
                     + "You need to run the wizard again from your Desktop Shortcut or Programs menu.")
-                SendNotification("Auto-Message from QB Wizard , User Acceess Control Error " + vbCrLf + strResult)
+                SendNotification("Auto-Message from QB Wizard , User Acceess Control Error " + vbCrLf + strResultImport)
                 End
             Else
-                ShowMessage(strResult)
-                SendNotification("Auto-Message from QB Wizard" + strResult)
+                ShowMessage(strResultImport)
+                SendNotification("Auto-Message from QB Wizard" + strResultImport)
             End If
         End If
     End Sub

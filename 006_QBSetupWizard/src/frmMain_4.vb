@@ -177,6 +177,9 @@ Public Class frmMain_4
             lblError.Text = "Error while uploading data. Please contact support."
             Exit Sub
         End If
+        ' A failed export from QuickBooks ends in ErrorStop (-1), which is no bar value: the wizard stays on
+        ' this step with the error that ProgressChanged showed.
+        If qbHandlerExport.processStatus = ProcessHandler.statusCodes.ErrorStop Then Exit Sub
         ProgressBarSub.Value = qbHandlerExport.processStatus
         ' The form is hidden, not closed, so FormClosing does not ask the user to confirm exit.
         Me.Visible = False

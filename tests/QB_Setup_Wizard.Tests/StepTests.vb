@@ -50,8 +50,11 @@ Public Class StepTests
         step2.Show()
         Find(Of TextBox)(step2, "txtCompany").Text = company
         Expect("Yes")
+        Expect("Yes") ' would answer a second confirmation, which must not come
         Click(step2, "btnApproveExp")
+        Click(step2, "btnApproveExp") ' while its approval runs: nothing asked, nothing started again
         Assert.True(Until(Function() Find(Of PictureBox)(step2, "picApproveRead").Visible))
+        Assert.Single(Said)
         Assert.False(Find(Of Button)(step2, "btnNext").Enabled)
         Click(step2, "btnApproveImp")
         Assert.True(Until(Function() Find(Of Button)(step2, "btnNext").Enabled))
@@ -65,8 +68,7 @@ Public Class StepTests
 
     <Fact>
     Public Sub Step2_AFileTheHostCannotOpenShowsItsErrorAndKeepsNextLocked_UntilTheRightFileIsChosen()
-        Dim notACompany As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".qbw")
-        File.WriteAllText(notACompany, "not a company file")
+        Dim notACompany As String = NotACompanyFile()
         Dim step2 As frmMain_2 = Steps.frmMain_2
         step2.Show()
         Expect("Open", notACompany)
@@ -91,6 +93,45 @@ Public Class StepTests
         Click(step2, "btnApproveImp")
         Assert.True(Until(Function() Find(Of Button)(step2, "btnNext").Enabled))
         Assert.Contains("{\""companyfile\"":\""" & company & "\""}", Requests())
+    End Sub
+
+    <Fact>
+    Public Sub Step2_ApprovalsRunningAtOnceEachReportTheirOwnResult()
+        Dim company As String = NewCompanyFile()
+        Dim step2 As frmMain_2 = Steps.frmMain_2
+        step2.Show()
+        Dim file As TextBox = Find(Of TextBox)(step2, "txtCompany")
+        file.Text = company
+        Expect("Yes")
+        Click(step2, "btnApproveImp")
+        Assert.True(Until(Function() Find(Of PictureBox)(step2, "picApprovedWrite").Visible))
+
+        file.Text = NotACompanyFile()
+        Click(step2, "btnApproveExp")
+        Threading.Thread.Sleep(2000) ' READ has failed; its result waits for the message loop
+        file.Text = company
+        Expect("OK")
+        Click(step2, "btnApproveImp")
+
+        Assert.True(Until(Function() Said.Count = 2 AndAlso Find(Of Button)(step2, "btnApproveExp").Enabled AndAlso Find(Of Button)(step2, "btnApproveImp").Enabled))
+        Assert.StartsWith("HRESULT = ", Said(1))
+        Assert.False(Find(Of PictureBox)(step2, "picApproveRead").Visible)
+        Assert.False(Find(Of Button)(step2, "btnNext").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub Step2_WriteApprovalStillCountsWhenTheCloudCannotTakeTheCompanyFile()
+        Server.Stop()
+        Server = Nothing
+        Dim step2 As frmMain_2 = Steps.frmMain_2
+        step2.Show()
+        Find(Of TextBox)(step2, "txtCompany").Text = NewCompanyFile()
+        Expect("Yes")
+        Expect("OK")
+        Click(step2, "btnApproveImp")
+
+        Assert.True(Until(Function() Find(Of PictureBox)(step2, "picApprovedWrite").Visible))
+        Assert.StartsWith("Could not save setttings to server. reason: ", Said(1))
     End Sub
 
     <Fact>
@@ -140,6 +181,20 @@ Public Class StepTests
 
         Assert.True(Until(Function() Not step4.backProcess.IsBusy))
         Assert.Equal("Error while uploading data. Please contact support.", Find(Of Label)(step4, "lblError").Text)
+        Assert.True(step4.Visible)
+        Assert.False(Steps.frmMain_5.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub Step4_StaysWithTheHostsErrorWhenItCannotOpenTheCompanyFile()
+        strcompanyFile = NotACompanyFile()
+        Dim step4 As frmMain_4 = Steps.frmMain_4
+        Dim completed As Boolean
+        AddHandler step4.backProcess.RunWorkerCompleted, Sub() completed = True ' after the wizard's own handler returns
+        step4.Show()
+
+        Assert.True(Until(Function() completed))
+        Assert.Equal("Error while exporting from QB. Please contact support.", Find(Of Label)(step4, "lblError").Text)
         Assert.True(step4.Visible)
         Assert.False(Steps.frmMain_5.Visible)
     End Sub

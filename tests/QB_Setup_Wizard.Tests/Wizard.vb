@@ -85,6 +85,13 @@ Module Wizard
         Return file
     End Function
 
+    ' A .qbw file that the host stand-in cannot open.
+    Function NotACompanyFile() As String
+        Dim file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".qbw")
+        IO.File.WriteAllText(file, "not a company file")
+        Return file
+    End Function
+
     Function Requests() As String
         Return If(File.Exists(Server.RequestLog), File.ReadAllText(Server.RequestLog), "")
     End Function
