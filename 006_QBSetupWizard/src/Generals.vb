@@ -275,7 +275,7 @@ Module modMain
 
 
     Public Function EmailAddressChecker(ByVal emailAddress As String) As Boolean
-        Dim pattern As String = "^[a-zA-Z0-9]([\w\.+-]*[a-zA-Z0-9])?@[a-zA-Z0-9][\w\.-]*[a-zA-Z0-9]\.[a-zA-Z][a-zA-Z\.]*[a-zA-Z]$"
+        Dim pattern As String = "^[a-zA-Z][\w\.-]*[a-zA-Z0-9]@[a-zA-Z0-9][\w\.-]*[a-zA-Z0-9]\.[a-zA-Z][a-zA-Z\.]*[a-zA-Z]$"
         If Regex.IsMatch(emailAddress, pattern) Then
             Return True
         Else
