@@ -55,8 +55,7 @@ Partial Public Class frmMain
             valToReplace = GetSettings("prefix", "") + DateTime.Now.ToString("s").Replace("T", "_").Replace(":", "") + "_" + GetSettings("filename", "")
         End If
 
-        ' isStaticFile ends up True only when staticfile is empty. It is passed unchanged to
-        ' HandleFileAfterUpload.
+        ' isStaticFile ends up True only when staticfile is empty.
         If (Not staticfile = "") Then
             valToReplace = staticfile
 
@@ -475,7 +474,8 @@ Partial Public Class frmMain
 
             End If
 
-            HandleFileAfterUpload(valToReplace, tempVal, isStaticFile)
+            ' Only a server run's name is a full path; a local one is under strPath, as writtenFile is.
+            HandleFileAfterUpload(valToReplace, tempVal, RunFromWebService)
         End If
 
         ' Returns the local upload source, not the remote name.

@@ -68,7 +68,8 @@ Public Class CloudTests
                                             "overwrite_type", "selective", "sub_type_id", "T1"))
         Save("MainSettings.xml", types.Select(Function(t) Profile(t, "datatype", t, "source", TempFile(t & ".csv", "k,v|1,x"), "filename", t & "_out.csv",
                                                                   "write_debug_zip_file", If(t = "items", "1", ""))).ToArray())
-        Assert.Equal(0, RunProgram(""))
+        ' Started from another folder, as 003 starts it.
+        Assert.Equal(0, RunProgram("", startIn:=Temp))
         Dim posts = Requests().Where(Function(r) CStr(r("Method")) = "POST").ToList()
         Assert.Equal(types.Select(Function(t) "/sdk/bulk/" & t & "?overwrite=selective&subtype=t1"), posts.Select(Function(r) CStr(r("Path"))))
         Assert.All(posts, Sub(r) Assert.Equal("k;v" & vbLf & "1;x" & vbLf, CStr(r("Body")).Replace(vbCr, "").TrimStart(ChrW(&HFEFF))))

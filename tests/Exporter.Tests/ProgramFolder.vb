@@ -96,10 +96,10 @@ Public MustInherit Class ProgramFolder
         Return file
     End Function
 
-    ' Starts Exporter.exe as a user does, from its folder, and waits for it to end on its timer.
-    Protected Function RunProgram(ByVal args As String, Optional ByVal whileRunning As Action = Nothing) As Integer
+    ' Starts Exporter.exe as a user does, from its folder or the one given, and waits for it to end on its timer.
+    Protected Function RunProgram(ByVal args As String, Optional ByVal whileRunning As Action = Nothing, Optional ByVal startIn As String = Nothing) As Integer
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(Folder, "Exporter.exe") & """ " & args)
-        psi.WorkingDirectory = Folder
+        psi.WorkingDirectory = If(startIn, Folder)
         psi.UseShellExecute = False
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         If String.IsNullOrEmpty(psi.EnvironmentVariables("DISPLAY")) Then psi.EnvironmentVariables("DISPLAY") = ":99"
