@@ -425,7 +425,6 @@ Partial Public Class frmMain
         Dim bIsUniqueKey As Boolean = False
         If collKeys.Contains(sKey) = False Or sKey = "PriceLevel" Or sKey = "Property" Or sKey = "Attribute" Or sKey = "Boolean" Or sKey = "SalesRepCode" Then
             bIsUniqueKey = True
-            collKeys.Add(sKey, sKey) ' monitor unique keys
         Else
             bIsUniqueKey = False
             WriteWarnLog("this mapping key already exists: " + sKey)

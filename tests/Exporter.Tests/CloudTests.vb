@@ -47,14 +47,18 @@ Public Class CloudTests
         ' that changer.xml maps to stock and price, under their changed names.
         Save("changer.xml", Table("t", "old,new,wrnty", "code", "code", "ItemExternalID", "stock", "qty", "InStockQuantity", "price", "cost", "Price"))
         Assert.Equal(3, Export("code,stock,price|1,4,25|2,30,5", "datatype", "items", "change", "1", "create_categories", "1", "create_filters", "1",
-                               "categoriesurl", web.BaseUrl & "exporter/categories", "filtersurl", web.BaseUrl & "exporter/filters", "keepsource", "1").Length)
+                               "categoriesurl", web.BaseUrl & "exporter/categories", "filtersurl", web.BaseUrl & "exporter/filters", "keepsource", "1",
+                               "remap", "1", "mappingurl", web.BaseUrl & "exporter/mappings").Length)
+        ' The general category's filters map to "Property" three times, a key that may repeat.
+        Dim mapping As String = CStr(Requests().Last(Function(r) CStr(r("Path")) = "/exporter/mappings")("Body"))
+        Assert.Equal(3, Text.RegularExpressions.Regex.Matches(mapping, """Key"": ""Property""").Count)
         ' A second run on the same form: only its own filters are posted.
         Assert.True(lastRun.ProcessCurrentFile())
         Dim earlier As Integer = Requests().Count
         lastRun.RunSavedFilters()
         sent = Requests()
         Assert.Single(sent.Skip(earlier))
-        Assert.Contains("""General""", CStr(sent(sent.Count - 2)("Body")))
+        Assert.Contains("""General""", CStr(sent.Last(Function(r) CStr(r("Path")) = "/exporter/categories")("Body")))
         Dim general = Newtonsoft.Json.Linq.JObject.Parse(CStr(sent.Last()("Body")))("filters")
         Assert.Equal({"SHOW ALL", "Less than 10 in Stock", "Over 10 in Stock", "Low Price Items(<20)", "Higher Price Items(>=20)"}, general.Select(Function(f) CStr(f("FilterName"))))
     End Sub
