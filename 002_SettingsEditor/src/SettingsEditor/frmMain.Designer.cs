@@ -170,15 +170,15 @@ namespace SettingsEditor {
             [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
             [global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                System.EventHandler val = new System.EventHandler(this.btnSaveMainSettings_Click);
-                System.Windows.Forms.Button obj = this._btnSaveMainSettings;
-                if ((obj != null)) {
-                    obj.Click -= val;
+                System.EventHandler clickHandler = new System.EventHandler(this.btnSaveMainSettings_Click);
+                System.Windows.Forms.Button button = this._btnSaveMainSettings;
+                if ((button != null)) {
+                    button.Click -= clickHandler;
                 }
                 this._btnSaveMainSettings = value;
-                obj = this._btnSaveMainSettings;
-                if ((obj != null)) {
-                    obj.Click += val;
+                button = this._btnSaveMainSettings;
+                if ((button != null)) {
+                    button.Click += clickHandler;
                 }
             }
         }
@@ -203,15 +203,15 @@ namespace SettingsEditor {
             [global::System.Diagnostics.DebuggerNonUserCodeAttribute()]
             [global::System.Runtime.CompilerServices.MethodImpl(global::System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
             set {
-                System.EventHandler val = new System.EventHandler(this.btnGUID_Click);
-                System.Windows.Forms.Button obj = this._btnGUID;
-                if ((obj != null)) {
-                    obj.Click -= val;
+                System.EventHandler clickHandler = new System.EventHandler(this.btnGUID_Click);
+                System.Windows.Forms.Button button = this._btnGUID;
+                if ((button != null)) {
+                    button.Click -= clickHandler;
                 }
                 this._btnGUID = value;
-                obj = this._btnGUID;
-                if ((obj != null)) {
-                    obj.Click += val;
+                button = this._btnGUID;
+                if ((button != null)) {
+                    button.Click += clickHandler;
                 }
             }
         }

@@ -47,11 +47,11 @@ namespace SettingsEditor {
             dgMain.DataSource = dsMain.Tables[0];
         }
         
-        private void LoadFile(string stype, DataSet tempds, string s) {
+        private void LoadFile(string stype, DataSet tempds, string xmlTemplate) {
             if (File.Exists(AppDomain.CurrentDomain.BaseDirectory + stype + ".xml")) {
                 if (tempds.Tables.Count == 0) tempds.ReadXml(AppDomain.CurrentDomain.BaseDirectory + stype + ".xml");
             } else {
-                StringReader reader = new StringReader(s.Trim());
+                StringReader reader = new StringReader(xmlTemplate.Trim());
                 tempds.ReadXml(reader);
 
                 this.SaveDataSet(tempds, stype);

@@ -26,9 +26,9 @@ namespace SettingsEditor.My {
         public static MySettings Default {
             get {
                 if ((addedHandler == false)) {
-                    object low = addedHandlerLockObject;
-                    global::Microsoft.VisualBasic.CompilerServices.ObjectFlowControl.CheckForSyncLockOnValueType(low);
-                    System.Threading.Monitor.Enter(low);
+                    object lockObject = addedHandlerLockObject;
+                    global::Microsoft.VisualBasic.CompilerServices.ObjectFlowControl.CheckForSyncLockOnValueType(lockObject);
+                    System.Threading.Monitor.Enter(lockObject);
                     try {
                         if ((addedHandler == false)) {
                             My.MyProject.Application.Shutdown += new Microsoft.VisualBasic.ApplicationServices.ShutdownEventHandler(MySettings.AutoSaveSettings);
@@ -36,7 +36,7 @@ namespace SettingsEditor.My {
                         }
                     }
                     finally {
-                        System.Threading.Monitor.Exit(low);
+                        System.Threading.Monitor.Exit(lockObject);
                     }
                 }
                 return defaultInstance;
