@@ -49,7 +49,7 @@ Public Class QBEditor
     ''' <summary>
     ''' Selected does not fire for the tab shown at startup, so the Main tab is also loaded here.
     ''' </summary>
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub QBEditor_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Me.dgMain.DataSource = Nothing
         LoadFile("MainSettings", dsMain, "<?xml version='1.0' encoding='utf-8' ?><MainSettings><row><key></key><value></value></row></MainSettings>")
@@ -57,7 +57,7 @@ Public Class QBEditor
         Me.dgMain.DataSource = dsMain.Tables(0)
 
     End Sub
-    Public Sub LoadFile(ByVal stype As String, ByVal tempds As DataSet, ByVal s As String)
+    Public Sub LoadFile(ByVal stype As String, ByVal tempds As DataSet, ByVal xmlTemplate As String)
 
         ' A first table that already has rows is kept as it is, so switching tabs does not discard
         ' unsaved grid edits.
@@ -74,7 +74,7 @@ Public Class QBEditor
             tempds.ReadXml(AppDomain.CurrentDomain.BaseDirectory & "\" & stype & ".xml")
         Else
             If tempds.Tables.Count = 0 Then
-                Dim streadersrc As New StringReader(s)
+                Dim streadersrc As New StringReader(xmlTemplate)
                 tempds.ReadXml(streadersrc)
                 tempds.WriteXml(AppDomain.CurrentDomain.BaseDirectory & "\" & stype & ".xml", XmlWriteMode.WriteSchema)
             End If
@@ -487,7 +487,7 @@ ErrorHandler:
     ''' becomes one generic exception.
     ''' </summary>
     Private Function GetSettings(ByVal sKey As String) As String
-        Dim iI As Integer
+        Dim i As Integer
         Dim sReturn As String = ""
         Try
 
@@ -499,21 +499,21 @@ ErrorHandler:
                     ' Sorting on key lets Find search the key column. Find returns the index of a
                     ' matching row or -1.
                     dvSettings = New DataView(dtSettings, "", "key", DataViewRowState.CurrentRows)
-                    iI = dvSettings.Find(sKey)
-                    If iI > -1 Then
-                        If Not IsDBNull(dvSettings.Item(iI).Item("value")) Then
+                    i = dvSettings.Find(sKey)
+                    If i > -1 Then
+                        If Not IsDBNull(dvSettings.Item(i).Item("value")) Then
                             ' Line breaks are removed and the ends are trimmed. For example, "  12
                             ' " & vbCrLf becomes "12".
-                            sReturn = dvSettings.Item(iI).Item("value").Replace(vbCrLf, "").Trim
+                            sReturn = dvSettings.Item(i).Item("value").Replace(vbCrLf, "").Trim
                         End If
                     End If
 
                 Else
-                    iI = dvSettings.Find(sKey)
+                    i = dvSettings.Find(sKey)
 
-                    If iI > -1 Then
-                        If Not IsDBNull(dvSettings.Item(iI).Item("value")) Then
-                            sReturn = dvSettings.Item(iI).Item("value").Replace(vbCrLf, "").Trim
+                    If i > -1 Then
+                        If Not IsDBNull(dvSettings.Item(i).Item("value")) Then
+                            sReturn = dvSettings.Item(i).Item("value").Replace(vbCrLf, "").Trim
                         Else
                             sReturn = ""
                         End If
