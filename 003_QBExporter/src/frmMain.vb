@@ -226,19 +226,19 @@ Public Class frmMain
             If RunFromOnline Then
 
             Else
-                Dim singletoExecute As String = qbProcess.GetSettings("run_exe_path", ".\exporter\Exporter.exe")
-                If singletoExecute <> "" Then
+                Dim fileToExecute As String = qbProcess.GetSettings("run_exe_path", ".\exporter\Exporter.exe")
+                If fileToExecute <> "" Then
                     Try
 
                         ' An empty run_exe_path falls back to the default before the path is
                         ' resolved.
-                        singletoExecute = qbProcess.GetFilePath(IIf(qbProcess.GetSettings("run_exe_path", "") = "", ".\exporter\Exporter.exe", qbProcess.GetSettings("run_exe_path", "")))
+                        fileToExecute = qbProcess.GetFilePath(IIf(qbProcess.GetSettings("run_exe_path", "") = "", ".\exporter\Exporter.exe", qbProcess.GetSettings("run_exe_path", "")))
                         Dim arguments As String
 
 
                         If userParameters.Length = 1 Then
-                            RichTextBox1.AppendText("staring process: " & singletoExecute & vbNewLine)
-                            Process.Start(singletoExecute)
+                            RichTextBox1.AppendText("staring process: " & fileToExecute & vbNewLine)
+                            Process.Start(fileToExecute)
 
                         Else
 
@@ -248,8 +248,8 @@ Public Class frmMain
                                 arguments = arguments & userParameters(x) & " "
                             Next
 
-                            RichTextBox1.AppendText("staring process: " & singletoExecute & " " & arguments.Trim & vbNewLine)
-                            Process.Start(singletoExecute, arguments.Trim)
+                            RichTextBox1.AppendText("staring process: " & fileToExecute & " " & arguments.Trim & vbNewLine)
+                            Process.Start(fileToExecute, arguments.Trim)
 
                         End If
 
