@@ -501,7 +501,7 @@ Public Class ProcessHandler
             ' before reporting. The reported value is the status current when the message is
             ' logged.
             backProcess.WorkerReportsProgress = True
-            backProcess.ReportProgress(CType(processStatus, Integer))
+            backProcess.ReportProgress(processStatus)
         End If
 
         log.Info(strLog)
