@@ -21,7 +21,7 @@ Public Class frmMain
     Dim userParameters() As String
     Dim RunFromOnline As Boolean        'depicts whether to run application in online mode, once DLL application is ready
     Dim CurrentOnlineConfigFile As String
-    Dim OnlineFullDataSet As Object = New DataSet()
+    Dim OnlineFullDataSet As New DataSet()
 
     Private Sub ProcessAllFiles()
 
