@@ -61,9 +61,9 @@ Public Class Main
             If (row.Table.Columns.Contains("temp_exp_col")) Then
                 row.Table.Columns("temp_exp_col").Expression = expression
             Else
-                Dim val As DataColumn = New DataColumn("temp_exp_col")
-                val.Expression = expression
-                row.Table.Columns.Add(val)
+                Dim tempColumn As DataColumn = New DataColumn("temp_exp_col")
+                tempColumn.Expression = expression
+                row.Table.Columns.Add(tempColumn)
             End If
             row.Table.AcceptChanges()
             GPLogger.WriteDebugLog("getExpressionValue returned : " & row.Item("temp_exp_col").ToString(), DebugLog)
@@ -396,9 +396,9 @@ Public Class Main
         Response.ClientId = GetSettingsFromDataTable(SettingTable, "clientid")
         Response.LogDetails = DebugMessage
 
-        Dim x As New Xml.Serialization.XmlSerializer(Response.GetType)
+        Dim serializer As New Xml.Serialization.XmlSerializer(Response.GetType)
         Dim writer As New ExtentedStringWriter(System.Text.Encoding.UTF8)
-        x.Serialize(writer, Response)
+        serializer.Serialize(writer, Response)
         Dim responseXml As String = writer.ToString
         Dim responseUrl As String = GPCommon.Main.GetSettingsFromDataTable(SettingTable, "signalr_export_response_url")
         DebugMessage = DebugMessage & " Sending response to: " & responseUrl
@@ -490,8 +490,6 @@ Public Class Main
     End Function
 
     Public Shared Sub SaveSettingsToDataTable(ByVal SettingTable As DataTable, ByVal sKey As String, ByVal sValue As String)
-        Dim retValue As String = ""
-
         Dim view As DataView = New DataView(SettingTable, "", "key", DataViewRowState.CurrentRows)
         Dim idx As Int32 = view.Find(sKey)
         If idx > -1 Then
@@ -558,7 +556,6 @@ Public Class Main
 
     Private Shared Function MapSourceRowToTargetRow(ByVal DataSourceRow As DataRow, ByVal MappingTable As DataTable, ByVal TargetObjectType As Type, Optional ByVal HardCodedValues As Hashtable = Nothing, Optional ByRef DebugLog As String = "")
         GPLogger.WriteInfoLog("Creating object instance: " & TargetObjectType.Name)
-        Dim targeObjectTypeName = TargetObjectType.Name
         Dim objResult As Object = Activator.CreateInstance(TargetObjectType)
 
         For Each mappingRow As DataRow In MappingTable.Rows
@@ -616,19 +613,19 @@ Public Class Main
             End While
 
 
-            Dim objProperty2 = TargetObjectType.GetProperty(FieldName)
+            Dim fieldProperty = TargetObjectType.GetProperty(FieldName)
 
-            If objProperty2 Is Nothing Then
+            If fieldProperty Is Nothing Then
                 Throw New Exception("Could not find such field : " & FieldName)
             End If
 
             Dim fieldType As Type
 
-            If objProperty2.PropertyType.IsGenericType Then
+            If fieldProperty.PropertyType.IsGenericType Then
                 ' type is a generic, probably Nullable
-                fieldType = Nullable.GetUnderlyingType(objProperty2.PropertyType)
+                fieldType = Nullable.GetUnderlyingType(fieldProperty.PropertyType)
             Else
-                fieldType = objProperty2.PropertyType
+                fieldType = fieldProperty.PropertyType
             End If
 
             If fieldType.IsEnum Then
@@ -645,7 +642,7 @@ Public Class Main
 
 
             If Not FieldValue Is Nothing AndAlso Not FieldValue.ToString = "" Then
-                objProperty2.SetValue(TargetObject, FieldValue, Nothing)
+                fieldProperty.SetValue(TargetObject, FieldValue, Nothing)
             End If
 
         Catch ex As Exception
@@ -1086,9 +1083,9 @@ Public Class Main
                 Throw New Exception("missing Name column in XML")
             End If
 
-            Dim accountsUpdatePepperiIdReqYears As String = Trim(GetSettingsFromDataTable(SettingTable, "account_update_fields"))
-            If accountsUpdatePepperiIdReqYears <> "" Then
-                Dim strContent As String = accountsUpdatePepperiIdReqYears & vbCrLf & CustomerExId & "," & customerWrntyId & "," & customerName
+            Dim accountUpdateFields As String = Trim(GetSettingsFromDataTable(SettingTable, "account_update_fields"))
+            If accountUpdateFields <> "" Then
+                Dim strContent As String = accountUpdateFields & vbCrLf & CustomerExId & "," & customerWrntyId & "," & customerName
                 Dim ImportFile As String = "E-S-update_pepperi_id.csv"
                 FTP_Writer = System.Net.WebRequest.Create("ftp://" + GetSettingsFromDataTable(SettingTable, "ftp") + "/" + GetSettingsFromDataTable(SettingTable, "ftp_in_folder") + "/" + ImportFile)
                 FTP_Writer.Method = System.Net.WebRequestMethods.Ftp.UploadFile
