@@ -52,8 +52,7 @@ Public Class Main
     End Function
 
     Public Shared Function GetValFromRowOrExpression(ByVal sValue As String, ByVal row As DataRow, Optional ByRef DebugLog As String = "") As Object
-        Dim value As Object = GetExpressionValue(sValue, row, DebugLog)
-        Return value
+        Return GetExpressionValue(sValue, row, DebugLog)
     End Function
     Private Shared Function GetExpressionValue(ByVal expression As String, ByVal row As DataRow, Optional ByRef DebugLog As String = "") As Object
         Try
@@ -250,8 +249,7 @@ Public Class Main
         End Using
     End Function
     Public Function GetExportFileName(ByVal ObjectName As String, ByVal SettingsTable As Data.DataTable, Optional ByVal IsStatic As Boolean = False, Optional ByVal RunAsService As Boolean = True, Optional ByVal RemoveSpaces As Boolean = False) As String
-        Dim strFile4Export As String = GetFileFullName(ObjectName, "root_client_files_directory", "csv", SettingsTable, IsStatic, RunAsService, RemoveSpaces)
-        Return strFile4Export
+        Return GetFileFullName(ObjectName, "root_client_files_directory", "csv", SettingsTable, IsStatic, RunAsService, RemoveSpaces)
     End Function
 
     Public Function GetImportFilesFolder(ByVal SettingsTable As DataTable, Optional ByVal RunAsService As Boolean = True) As String
@@ -344,13 +342,13 @@ Public Class Main
         Return strExtFile
     End Function
 
-    Private Shared Function CreateDirectories(ByVal strDirectory As String)
+    Private Shared Sub CreateDirectories(ByVal strDirectory As String)
         If strDirectory <> "" Then
             If Not Directory.Exists(strDirectory) Then
                 Directory.CreateDirectory(strDirectory)
             End If
         End If
-    End Function
+    End Sub
 
     Public Shared Function SendXML(ByVal url As String, ByVal XMLContent As String, ByVal httpMethod As String, Optional ByVal SettingTable As DataTable = Nothing) As String
         System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls Or System.Net.SecurityProtocolType.Tls11 Or System.Net.SecurityProtocolType.Tls12
@@ -537,8 +535,7 @@ Public Class Main
 
     Public Shared Function PopulateMappedSingleObject(ByVal DataSourceRow As DataRow, ByVal MappingTable As DataTable, ByVal TargetObjectType As Type, Optional ByVal HardCodedValues As Hashtable = Nothing, Optional ByRef DebugLog As String = "")
         GPLogger.WriteDebugLog("entered PopulateMappedSingleObject target object type : " & TargetObjectType.Name & " number of mapping rows: " & MappingTable.Rows.Count.ToString)
-        Dim objResult As Object = MapSourceRowToTargetRow(DataSourceRow, MappingTable, TargetObjectType, HardCodedValues, DebugLog)
-        Return objResult
+        Return MapSourceRowToTargetRow(DataSourceRow, MappingTable, TargetObjectType, HardCodedValues, DebugLog)
     End Function
 
 
@@ -630,7 +627,7 @@ Public Class Main
 
             If fieldType.IsEnum Then
                 GPLogger.WriteDebugLog("Updating Enum value : " & FieldValue, DebugLog)
-                FieldValue = CObj([Enum].Parse(fieldType, CStr(FieldValue)))
+                FieldValue = [Enum].Parse(fieldType, CStr(FieldValue))
                 FieldValue = Convert.ChangeType(FieldValue, fieldType)
             ElseIf fieldType.Name = "Guid" Then
                 GPLogger.WriteDebugLog("Updating GUID value : " & FieldValue, DebugLog)
