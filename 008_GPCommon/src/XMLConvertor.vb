@@ -13,23 +13,19 @@ Public Class XmlConvertor
     Private pSkipElements As List(Of String)
 
     Public Function GetDataTableFromXmlFile(ByVal FileName As String, RowsElement As String, Optional SkipElements As List(Of String) = Nothing) As DataTable
-        Dim dt As DataTable
         Dim xd As XmlDocument
-        Dim xmlString As String
 
         xd = New XmlDocument()
         ' No resolver, so external DTDs and entities are not fetched while loading.
         xd.XmlResolver = Nothing
-        xmlString = File.ReadAllText(FileName)
-        xd.LoadXml(xmlString)
+        xd.LoadXml(File.ReadAllText(FileName))
         ' The trailing comma leaves XpathAddNode at its default.
-        dt = GetDataTableFromXmlDocument(xd, RowsElement, SkipElements,)
-        Return dt
+        Return GetDataTableFromXmlDocument(xd, RowsElement, SkipElements,)
     End Function 'GetDataTableFromXmlFile
 
     Public Function GetDataTableFromXmlDocument(XmlDocumentObject As XmlDocument, RowsElement As String, Optional SkipElements As List(Of String) = Nothing, Optional XpathAddNode As List(Of String) = Nothing, Optional NameSpaceURI As String = "", Optional isIncludeAttributes As Boolean = False _
                                                 , Optional isIncludeAllParentChild As Boolean = False) As DataTable
-        Dim xmNDList As XmlNodeList
+        Dim rowNodes As XmlNodeList
         Dim dt As DataTable
 
         dt = New DataTable()
@@ -38,11 +34,11 @@ Public Class XmlConvertor
 
         ' Matches at any depth, so nested elements with the same name each become their own row as
         ' well.
-        xmNDList = XmlDocumentObject.GetElementsByTagName(RowsElement)
+        rowNodes = XmlDocumentObject.GetElementsByTagName(RowsElement)
         Dim i As Integer
 
         ' add all rows
-        For Each xmlnode As XmlNode In xmNDList
+        For Each xmlnode As XmlNode In rowNodes
             ' create new collections
             columnCol = New Collection()
             ' Reset per row, so duplicate numbering restarts each row while columns accumulate in
@@ -61,12 +57,12 @@ Public Class XmlConvertor
                     addnode = addnode.Trim()
                     Dim xmlnodenew As XmlNode
                     If NameSpaceURI <> "" Then
-                        Dim m_namespaceManager As XmlNamespaceManager
+                        Dim namespaceManager As XmlNamespaceManager
                         ' XPath in XpathAddNode must use the ns: prefix whenever NameSpaceURI is
                         ' given.
-                        m_namespaceManager = New XmlNamespaceManager(XmlDocumentObject.NameTable)
-                        m_namespaceManager.AddNamespace("ns", NameSpaceURI)
-                        xmlnodenew = xmlnode.SelectSingleNode(addnode, m_namespaceManager)
+                        namespaceManager = New XmlNamespaceManager(XmlDocumentObject.NameTable)
+                        namespaceManager.AddNamespace("ns", NameSpaceURI)
+                        xmlnodenew = xmlnode.SelectSingleNode(addnode, namespaceManager)
                     Else
                         xmlnodenew = xmlnode.SelectSingleNode(addnode)
                     End If
@@ -75,8 +71,7 @@ Public Class XmlConvertor
                         If isIncludeAttributes Then
                             If Not xmlnodenew.Attributes Is Nothing Then
                                 For Each attr As XmlAttribute In xmlnodenew.Attributes
-                                    Dim attname As String = attr.Name
-                                    AddColumnOrValue(dr, attname, attr.Value)
+                                    AddColumnOrValue(dr, attr.Name, attr.Value)
                                 Next
                             End If
                         End If
@@ -96,8 +91,7 @@ Public Class XmlConvertor
             If isIncludeAttributes Then
                 If Not xmlnode.Attributes Is Nothing Then
                     For Each attr As XmlAttribute In xmlnode.Attributes
-                        Dim attname As String = attr.Name
-                        AddColumnOrValue(dr, attname, attr.Value)
+                        AddColumnOrValue(dr, attr.Name, attr.Value)
                     Next
                 End If
             End If
@@ -119,7 +113,6 @@ Public Class XmlConvertor
     ''' '#' is stripped.
     ''' </summary>
     Public Function Get1RowFromXmlDocument(XmlDocumentObject As XmlDocument, Optional SkipElements As List(Of String) = Nothing, Optional XpathAddNode As List(Of String) = Nothing, Optional NameSpaceURI As String = "", Optional isIncludeAttributes As Boolean = False) As DataTable
-        Dim xmNDList As XmlNodeList
         Dim dt As DataTable
 
         dt = New DataTable()
@@ -145,10 +138,10 @@ Public Class XmlConvertor
                 addnode = addnode.Trim()
                 Dim xmlnodenew As XmlNode
                 If NameSpaceURI <> "" Then
-                    Dim m_namespaceManager As XmlNamespaceManager
-                    m_namespaceManager = New XmlNamespaceManager(XmlDocumentObject.NameTable)
-                    m_namespaceManager.AddNamespace("ns", NameSpaceURI)
-                    xmlnodenew = xmlnodeRoot.SelectSingleNode(addnode, m_namespaceManager)
+                    Dim namespaceManager As XmlNamespaceManager
+                    namespaceManager = New XmlNamespaceManager(XmlDocumentObject.NameTable)
+                    namespaceManager.AddNamespace("ns", NameSpaceURI)
+                    xmlnodenew = xmlnodeRoot.SelectSingleNode(addnode, namespaceManager)
 
                 Else
                     xmlnodenew = xmlnodeRoot.SelectSingleNode(addnode)
@@ -160,8 +153,7 @@ Public Class XmlConvertor
                     If isIncludeAttributes Then
                         If Not xmlnodenew.Attributes Is Nothing Then
                             For Each attr As XmlAttribute In xmlnodenew.Attributes
-                                Dim attname As String = attr.Name
-                                AddColumnOrValue(dr, attname, attr.Value)
+                                AddColumnOrValue(dr, attr.Name, attr.Value)
                             Next
                         End If
                     End If
@@ -174,8 +166,7 @@ Public Class XmlConvertor
         If isIncludeAttributes Then
             If Not xmlnodeRoot.Attributes Is Nothing Then
                 For Each attr As XmlAttribute In xmlnodeRoot.Attributes
-                    Dim attname As String = attr.Name
-                    AddColumnOrValue(dr, attname, attr.Value)
+                    AddColumnOrValue(dr, attr.Name, attr.Value)
                 Next
             End If
 
@@ -191,11 +182,11 @@ Public Class XmlConvertor
 
     End Function 'Get1RowFromXmlDocument
 
-    Private Function CreateRowFromNodeList(xmNDList As XmlNodeList, ByRef row As DataRow, iColumn As Integer, Optional ByVal isIncludeAttributes As Boolean = False) As Integer
+    Private Function CreateRowFromNodeList(nodes As XmlNodeList, ByRef row As DataRow, iColumn As Integer, Optional ByVal isIncludeAttributes As Boolean = False) As Integer
         Dim dt As DataTable = row.Table
         Dim columnname As String = ""
 
-        For Each xmlnode As XmlNode In xmNDList
+        For Each xmlnode As XmlNode In nodes
             If Not pSkipElements Is Nothing Then
                 ' Compared with the qualified node name. A match drops the node's whole subtree.
                 If pSkipElements.Contains(xmlnode.Name) Then
@@ -211,8 +202,7 @@ Public Class XmlConvertor
                 If isIncludeAttributes Then
                     If Not xmlnode.Attributes Is Nothing Then
                         For Each attr As XmlAttribute In xmlnode.Attributes
-                            Dim attname As String = attr.Name
-                            AddColumnOrValue(row, attname, attr.Value)
+                            AddColumnOrValue(row, attr.Name, attr.Value)
                         Next
                     End If
                 End If
@@ -225,12 +215,11 @@ Public Class XmlConvertor
                 ' simply add column here
                 Try
 
-                    columnname = CStr(GetColumnNameFromNode(xmlnode, pRowsElement))
+                    columnname = GetColumnNameFromNode(xmlnode, pRowsElement)
                     If isIncludeAttributes Then
                         If Not xmlnode.Attributes Is Nothing Then
                             For Each attr As XmlAttribute In xmlnode.Attributes
-                                Dim attname As String = attr.Name
-                                AddColumnOrValue(row, attname, attr.Value)
+                                AddColumnOrValue(row, attr.Name, attr.Value)
                             Next
                         End If
                     End If
@@ -249,7 +238,7 @@ Public Class XmlConvertor
         Return iColumn
     End Function 'CreateRowFromNodeList
 
-    Private Function GetColumnNameFromNode(objXmlNode As XmlNode, RowsElement As String) As Object
+    Private Function GetColumnNameFromNode(objXmlNode As XmlNode, RowsElement As String) As String
         ' name of the column which has no childs
         Dim xmlNodeSingle As XmlNode
         Dim columnName As String
