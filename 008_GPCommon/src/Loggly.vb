@@ -24,8 +24,7 @@ Public Class Loggly
       Me._LogMessageObj.ClientName = ClientName
       Dim MainSettingsObj As New MainSettings
       MainSettingsObj.SettingTable = SettingTable
-      Dim ApiUserName As String = MainSettingsObj.GetSettingsFromDbOrConfig("apiuser")
-      Me._LogMessageObj.ApiUser = ApiUserName
+      Me._LogMessageObj.ApiUser = MainSettingsObj.GetSettingsFromDbOrConfig("apiuser")
       Me._SettingTable = MainSettingsObj
     Catch ex As Exception
       ' Failures are logged, not thrown, so construction always returns.

@@ -756,8 +756,8 @@ Public Class Main
             Dim view As DataView
             temp = tbl.Clone()
             If orderby <> "" Then
-                Dim view2 As New DataView(tbl, "", orderby, DataViewRowState.CurrentRows)
-                tbl = view2.ToTable()
+                Dim orderedView As New DataView(tbl, "", orderby, DataViewRowState.CurrentRows)
+                tbl = orderedView.ToTable()
             End If
             view = New DataView(temp, "", key, DataViewRowState.CurrentRows)
             If Not temp.Columns.Contains("duplicates") Then

@@ -37,11 +37,11 @@ Public Class MainSettings
   ''' <summary>
   ''' With RunAsService False the given table is replaced by the file contents on the first lookup.
   ''' </summary>
-  Sub New(ByVal ServiceMainTabel As DataTable, Optional ByVal RunAsService As Boolean = False, Optional ByVal FileName As String = "")
+  Sub New(ByVal ServiceMainTable As DataTable, Optional ByVal RunAsService As Boolean = False, Optional ByVal FileName As String = "")
     If FileName <> "" Then
       sFileName = FileName
     End If
-    dtSettings = ServiceMainTabel
+    dtSettings = ServiceMainTable
     pRunAsService = RunAsService
   End Sub
 
@@ -63,7 +63,7 @@ Public Class MainSettings
   Function GetSettings(ByVal sKey As String, Optional ByVal sValue As String = "") As String
     Dim sReturnValue As String = ""
     Dim iRow As Integer
-    Dim sDir As String = AppDomain.CurrentDomain.BaseDirectory + sFileName
+    Dim sFilePath As String = AppDomain.CurrentDomain.BaseDirectory + sFileName
 
     Try
 
@@ -73,10 +73,10 @@ Public Class MainSettings
       Else
         ' In file mode the file is read once and cached in dvSettings.
         If dvSettings Is Nothing Then
-          If Not IO.File.Exists(sDir) Then Throw New Exception("MISSING MAINSETTINGS FILE !!")
+          If Not IO.File.Exists(sFilePath) Then Throw New Exception("MISSING MAINSETTINGS FILE !!")
 
           dsSettings = New DataSet
-          dsSettings.ReadXml(sDir)
+          dsSettings.ReadXml(sFilePath)
 
           dtSettings = dsSettings.Tables(0)
 
@@ -106,7 +106,7 @@ Public Class MainSettings
 
             dtSettings.Rows.Add(drRow)
             dtSettings.AcceptChanges()
-            dsSettings.WriteXml(sDir, XmlWriteMode.WriteSchema)
+            dsSettings.WriteXml(sFilePath, XmlWriteMode.WriteSchema)
 
           Else
             sReturnValue = sValue

@@ -28,9 +28,9 @@ Public Class frmClients
     ' the LIKE wildcards * and % and the brackets are bracketed so they match as plain characters.
     tblClients.DefaultView.RowFilter = "name like '%" & System.Text.RegularExpressions.Regex.Replace(Me.txtSearch.Text.Trim.Replace("'", "''"), "[\[\]*%]", "[$0]") & "%'"
     ' The list is bound to a copy, so it keeps this result until All rebinds the filtered view.
-    Dim tblAllClients As DataTable = tblClients.DefaultView.ToTable()
+    Dim tblFoundClients As DataTable = tblClients.DefaultView.ToTable()
 
-    Me.lstClients.DataSource = tblAllClients.DefaultView
+    Me.lstClients.DataSource = tblFoundClients.DefaultView
 
     lstClients.DisplayMember = "name"
 
