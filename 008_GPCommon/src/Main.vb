@@ -52,8 +52,7 @@ Public Class Main
     End Function
 
     Public Shared Function GetValFromRowOrExpression(ByVal sValue As String, ByVal row As DataRow, Optional ByRef DebugLog As String = "") As Object
-        Dim value As Object = GetExpressionValue(sValue, row, DebugLog)
-        Return value
+        Return GetExpressionValue(sValue, row, DebugLog)
     End Function
     Private Shared Function GetExpressionValue(ByVal expression As String, ByVal row As DataRow, Optional ByRef DebugLog As String = "") As Object
         Try
@@ -61,9 +60,9 @@ Public Class Main
             If (row.Table.Columns.Contains("temp_exp_col")) Then
                 row.Table.Columns("temp_exp_col").Expression = expression
             Else
-                Dim val As DataColumn = New DataColumn("temp_exp_col")
-                val.Expression = expression
-                row.Table.Columns.Add(val)
+                Dim tempColumn As DataColumn = New DataColumn("temp_exp_col")
+                tempColumn.Expression = expression
+                row.Table.Columns.Add(tempColumn)
             End If
             row.Table.AcceptChanges()
             GPLogger.WriteDebugLog("getExpressionValue returned : " & row.Item("temp_exp_col").ToString(), DebugLog)
@@ -250,8 +249,7 @@ Public Class Main
         End Using
     End Function
     Public Function GetExportFileName(ByVal ObjectName As String, ByVal SettingsTable As Data.DataTable, Optional ByVal IsStatic As Boolean = False, Optional ByVal RunAsService As Boolean = True, Optional ByVal RemoveSpaces As Boolean = False) As String
-        Dim strFile4Export As String = GetFileFullName(ObjectName, "root_client_files_directory", "csv", SettingsTable, IsStatic, RunAsService, RemoveSpaces)
-        Return strFile4Export
+        Return GetFileFullName(ObjectName, "root_client_files_directory", "csv", SettingsTable, IsStatic, RunAsService, RemoveSpaces)
     End Function
 
     Public Function GetImportFilesFolder(ByVal SettingsTable As DataTable, Optional ByVal RunAsService As Boolean = True) As String
@@ -344,13 +342,13 @@ Public Class Main
         Return strExtFile
     End Function
 
-    Private Shared Function CreateDirectories(ByVal strDirectory As String)
+    Private Shared Sub CreateDirectories(ByVal strDirectory As String)
         If strDirectory <> "" Then
             If Not Directory.Exists(strDirectory) Then
                 Directory.CreateDirectory(strDirectory)
             End If
         End If
-    End Function
+    End Sub
 
     Public Shared Function SendXML(ByVal url As String, ByVal XMLContent As String, ByVal httpMethod As String, Optional ByVal SettingTable As DataTable = Nothing) As String
         System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls Or System.Net.SecurityProtocolType.Tls11 Or System.Net.SecurityProtocolType.Tls12
@@ -396,9 +394,9 @@ Public Class Main
         Response.ClientId = GetSettingsFromDataTable(SettingTable, "clientid")
         Response.LogDetails = DebugMessage
 
-        Dim x As New Xml.Serialization.XmlSerializer(Response.GetType)
+        Dim serializer As New Xml.Serialization.XmlSerializer(Response.GetType)
         Dim writer As New ExtentedStringWriter(System.Text.Encoding.UTF8)
-        x.Serialize(writer, Response)
+        serializer.Serialize(writer, Response)
         Dim responseXml As String = writer.ToString
         Dim responseUrl As String = GPCommon.Main.GetSettingsFromDataTable(SettingTable, "signalr_export_response_url")
         DebugMessage = DebugMessage & " Sending response to: " & responseUrl
@@ -490,8 +488,6 @@ Public Class Main
     End Function
 
     Public Shared Sub SaveSettingsToDataTable(ByVal SettingTable As DataTable, ByVal sKey As String, ByVal sValue As String)
-        Dim retValue As String = ""
-
         Dim view As DataView = New DataView(SettingTable, "", "key", DataViewRowState.CurrentRows)
         Dim idx As Int32 = view.Find(sKey)
         If idx > -1 Then
@@ -539,8 +535,7 @@ Public Class Main
 
     Public Shared Function PopulateMappedSingleObject(ByVal DataSourceRow As DataRow, ByVal MappingTable As DataTable, ByVal TargetObjectType As Type, Optional ByVal HardCodedValues As Hashtable = Nothing, Optional ByRef DebugLog As String = "")
         GPLogger.WriteDebugLog("entered PopulateMappedSingleObject target object type : " & TargetObjectType.Name & " number of mapping rows: " & MappingTable.Rows.Count.ToString)
-        Dim objResult As Object = MapSourceRowToTargetRow(DataSourceRow, MappingTable, TargetObjectType, HardCodedValues, DebugLog)
-        Return objResult
+        Return MapSourceRowToTargetRow(DataSourceRow, MappingTable, TargetObjectType, HardCodedValues, DebugLog)
     End Function
 
 
@@ -558,7 +553,6 @@ Public Class Main
 
     Private Shared Function MapSourceRowToTargetRow(ByVal DataSourceRow As DataRow, ByVal MappingTable As DataTable, ByVal TargetObjectType As Type, Optional ByVal HardCodedValues As Hashtable = Nothing, Optional ByRef DebugLog As String = "")
         GPLogger.WriteInfoLog("Creating object instance: " & TargetObjectType.Name)
-        Dim targeObjectTypeName = TargetObjectType.Name
         Dim objResult As Object = Activator.CreateInstance(TargetObjectType)
 
         For Each mappingRow As DataRow In MappingTable.Rows
@@ -616,24 +610,24 @@ Public Class Main
             End While
 
 
-            Dim objProperty2 = TargetObjectType.GetProperty(FieldName)
+            Dim fieldProperty = TargetObjectType.GetProperty(FieldName)
 
-            If objProperty2 Is Nothing Then
+            If fieldProperty Is Nothing Then
                 Throw New Exception("Could not find such field : " & FieldName)
             End If
 
             Dim fieldType As Type
 
-            If objProperty2.PropertyType.IsGenericType Then
+            If fieldProperty.PropertyType.IsGenericType Then
                 ' type is a generic, probably Nullable
-                fieldType = Nullable.GetUnderlyingType(objProperty2.PropertyType)
+                fieldType = Nullable.GetUnderlyingType(fieldProperty.PropertyType)
             Else
-                fieldType = objProperty2.PropertyType
+                fieldType = fieldProperty.PropertyType
             End If
 
             If fieldType.IsEnum Then
                 GPLogger.WriteDebugLog("Updating Enum value : " & FieldValue, DebugLog)
-                FieldValue = CObj([Enum].Parse(fieldType, CStr(FieldValue)))
+                FieldValue = [Enum].Parse(fieldType, CStr(FieldValue))
                 FieldValue = Convert.ChangeType(FieldValue, fieldType)
             ElseIf fieldType.Name = "Guid" Then
                 GPLogger.WriteDebugLog("Updating GUID value : " & FieldValue, DebugLog)
@@ -645,7 +639,7 @@ Public Class Main
 
 
             If Not FieldValue Is Nothing AndAlso Not FieldValue.ToString = "" Then
-                objProperty2.SetValue(TargetObject, FieldValue, Nothing)
+                fieldProperty.SetValue(TargetObject, FieldValue, Nothing)
             End If
 
         Catch ex As Exception
@@ -762,8 +756,8 @@ Public Class Main
             Dim view As DataView
             temp = tbl.Clone()
             If orderby <> "" Then
-                Dim view2 As New DataView(tbl, "", orderby, DataViewRowState.CurrentRows)
-                tbl = view2.ToTable()
+                Dim orderedView As New DataView(tbl, "", orderby, DataViewRowState.CurrentRows)
+                tbl = orderedView.ToTable()
             End If
             view = New DataView(temp, "", key, DataViewRowState.CurrentRows)
             If Not temp.Columns.Contains("duplicates") Then
@@ -1086,9 +1080,9 @@ Public Class Main
                 Throw New Exception("missing Name column in XML")
             End If
 
-            Dim accountsUpdatePepperiIdReqYears As String = Trim(GetSettingsFromDataTable(SettingTable, "account_update_fields"))
-            If accountsUpdatePepperiIdReqYears <> "" Then
-                Dim strContent As String = accountsUpdatePepperiIdReqYears & vbCrLf & CustomerExId & "," & customerWrntyId & "," & customerName
+            Dim accountUpdateFields As String = Trim(GetSettingsFromDataTable(SettingTable, "account_update_fields"))
+            If accountUpdateFields <> "" Then
+                Dim strContent As String = accountUpdateFields & vbCrLf & CustomerExId & "," & customerWrntyId & "," & customerName
                 Dim ImportFile As String = "E-S-update_pepperi_id.csv"
                 FTP_Writer = System.Net.WebRequest.Create("ftp://" + GetSettingsFromDataTable(SettingTable, "ftp") + "/" + GetSettingsFromDataTable(SettingTable, "ftp_in_folder") + "/" + ImportFile)
                 FTP_Writer.Method = System.Net.WebRequestMethods.Ftp.UploadFile
