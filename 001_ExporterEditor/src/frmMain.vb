@@ -1,6 +1,5 @@
 Imports System.Data
 Imports System.Data.DataTable
-Imports System.Data.SqlServerCe
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
 Imports GenericParsing
