@@ -12,9 +12,9 @@ Partial Public Class frmMain
     End Sub
     ''' <summary>
     ''' Loads the dataset for one settings file, named stype plus ".xml" in the application folder.
-    ''' If the file is missing, it is built from the XML text in s and saved.
+    ''' If the file is missing, it is built from the XML text in sSkeleton and saved.
     ''' </summary>
-    Public Sub LoadFile(stype As String, tempds As DataSet, s As String)
+    Public Sub LoadFile(stype As String, tempds As DataSet, sSkeleton As String)
 
         Dim sr As StringReader
         If File.Exists(AppDomain.CurrentDomain.BaseDirectory & stype & ".xml") Then
@@ -23,7 +23,7 @@ Partial Public Class frmMain
             If tempds.Tables.Count = 0 Then tempds.ReadXml(AppDomain.CurrentDomain.BaseDirectory & stype & ".xml")
 
         Else
-            sr = New StringReader(s)
+            sr = New StringReader(sSkeleton)
             tempds.ReadXml(sr)
 
             ' The template rows for MainSettings are not kept. Its table is emptied and refilled
@@ -43,7 +43,7 @@ Partial Public Class frmMain
         End If
     End Sub
     Public Sub LoadGeneralFile()
-        Dim gs As String
+        Dim sScheme As String
         If File.Exists(AppDomain.CurrentDomain.BaseDirectory & "GeneralSettings.xml") Then
             dsGeneral = New DataSet
             dsGeneral.ReadXml(AppDomain.CurrentDomain.BaseDirectory & "GeneralSettings.xml")
@@ -52,8 +52,8 @@ Partial Public Class frmMain
         Else
             ' The template gives one empty row. That row becomes "ftp", and every other key is
             ' added after it.
-            Dim gs1 As String = "<?xml version='1.0' encoding='utf-8' ?><GeneralSettings><row><key></key><value></value></row></GeneralSettings>"
-            Dim sr As New StringReader(gs1)
+            Dim sTemplate As String = "<?xml version='1.0' encoding='utf-8' ?><GeneralSettings><row><key></key><value></value></row></GeneralSettings>"
+            Dim sr As New StringReader(sTemplate)
             dsGeneral.ReadXml(sr)
             With dsGeneral.Tables(0)
                 .Rows(0)("key") = "ftp"
@@ -73,9 +73,9 @@ Partial Public Class frmMain
                 AddGeneralKeys(dsGeneral.Tables(0), "odbc", "")
                 AddGeneralKeys(dsGeneral.Tables(0), "commandtimeout", "300")
                 If GetSettings("ssl") = "1" Then
-                    gs = "https://"
+                    sScheme = "https://"
                 Else
-                    gs = "http://"
+                    sScheme = "http://"
                 End If
                 Dim sStage As String
                 If GetSettings("stage") = "" Then
@@ -84,13 +84,13 @@ Partial Public Class frmMain
                     sStage = GetSettings("stage") & "."
                 End If
                 AddGeneralKeys(dsGeneral.Tables(0), "api_timeout", "1000000")
-                AddGeneralKeys(dsGeneral.Tables(0), "uploadurl", gs & sStage & "erpapi.vendor.example/IntegAPI.Data.svc/V1/CreateUploadDataJob")
-                AddGeneralKeys(dsGeneral.Tables(0), "getstatusurl", gs & sStage & "erpapi.vendor.example/IntegAPI.Data.svc/V1/GetUploadDataJobStatus")
-                AddGeneralKeys(dsGeneral.Tables(0), "mappingurl", gs & sStage & "erpapi.vendor.example/IntegAPI.Setup.svc/V1/SetMyOrganizationMapping")
-                AddGeneralKeys(dsGeneral.Tables(0), "settingurl", gs & sStage & "erpapi.vendor.example/IntegAPI.Setup.svc/V1/UpdateMyOrganizationSettings")
-                AddGeneralKeys(dsGeneral.Tables(0), "categoriesurl", gs & sStage & "erpapi.vendor.example/IntegAPI.Setup.svc/V1/CreateMainCategories")
-                AddGeneralKeys(dsGeneral.Tables(0), "filtersurl", gs & sStage & "erpapi.vendor.example/IntegAPI.Setup.svc/V1/CreateFilters")
-                AddGeneralKeys(dsGeneral.Tables(0), "authorizeurl", gs & sStage & "erpapi.vendor.example/IntegAPI.Setup.svc/V1/AuthorizeUser")
+                AddGeneralKeys(dsGeneral.Tables(0), "uploadurl", sScheme & sStage & "erpapi.vendor.example/IntegAPI.Data.svc/V1/CreateUploadDataJob")
+                AddGeneralKeys(dsGeneral.Tables(0), "getstatusurl", sScheme & sStage & "erpapi.vendor.example/IntegAPI.Data.svc/V1/GetUploadDataJobStatus")
+                AddGeneralKeys(dsGeneral.Tables(0), "mappingurl", sScheme & sStage & "erpapi.vendor.example/IntegAPI.Setup.svc/V1/SetMyOrganizationMapping")
+                AddGeneralKeys(dsGeneral.Tables(0), "settingurl", sScheme & sStage & "erpapi.vendor.example/IntegAPI.Setup.svc/V1/UpdateMyOrganizationSettings")
+                AddGeneralKeys(dsGeneral.Tables(0), "categoriesurl", sScheme & sStage & "erpapi.vendor.example/IntegAPI.Setup.svc/V1/CreateMainCategories")
+                AddGeneralKeys(dsGeneral.Tables(0), "filtersurl", sScheme & sStage & "erpapi.vendor.example/IntegAPI.Setup.svc/V1/CreateFilters")
+                AddGeneralKeys(dsGeneral.Tables(0), "authorizeurl", sScheme & sStage & "erpapi.vendor.example/IntegAPI.Setup.svc/V1/AuthorizeUser")
                 AddGeneralKeys(dsGeneral.Tables(0), "reconfig", "0")
                 AddGeneralKeys(dsGeneral.Tables(0), "remap", "0")
                 AddGeneralKeys(dsGeneral.Tables(0), "create_categories", "0")
@@ -151,21 +151,21 @@ Partial Public Class frmMain
 
 
             sFile = OpenFileDialog1.FileName
-            x.SetDataSource(sFile)
-            x.ColumnDelimiter = Chr(CInt(TextBox1.Text))
-            x.TrimResults = True
+            parser.SetDataSource(sFile)
+            parser.ColumnDelimiter = Chr(CInt(TextBox1.Text))
+            parser.TrimResults = True
             ' CheckState becomes Boolean here, so only Unchecked means the file has no header row.
-            x.FirstRowHasHeader = ChkHeaders.CheckState
+            parser.FirstRowHasHeader = ChkHeaders.CheckState
             ' Only the first 100 rows are read, because the data is used only to list column
             ' names.
-            x.MaxRows = 100
+            parser.MaxRows = 100
             ' The first load swaps the bound "old" text column for a combo column on the same
             ' property, placed first. Later loads only refill its items, and dtChanger keeps the
             ' first file's table.
             If cmb Is Nothing Then
                 cmb = New DataGridViewComboBoxColumn
                 cmb.HeaderText = "old"
-                dtChanger = x.GetDataTable
+                dtChanger = parser.GetDataTable
 
                 cmb.DataPropertyName = "old"
                 For Each item As DataColumn In dtChanger.Columns
@@ -177,7 +177,7 @@ Partial Public Class frmMain
                 cmb.ValueMember = "old"
                 DataGridView1.Columns.Insert(0, cmb)
             Else
-                Dim dt As DataTable = x.GetDataTable
+                Dim dt As DataTable = parser.GetDataTable
                 cmb.Items.Clear()
                 For Each item As DataColumn In dt.Columns
                     cmb.Items.Add(item.ColumnName)
@@ -243,8 +243,7 @@ Partial Public Class frmMain
         ' Runs before dgCurrent and curFileSettings change, so it still sees the previous tab's
         ' values. Tabs not listed below keep those values.
         HandleSelectedTab(e.TabPage.Name)
-        Dim name As String = e.TabPage.Name
-        Select Case name
+        Select Case e.TabPage.Name
             Case "tabReplace"
                 dgCurrent = DataGridView4
                 curFileSettings = sXMLReplace

@@ -326,12 +326,12 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub AddNewTableToDs(ByVal tempds As DataSet, ByVal st As String, ByVal filename As String)
+    Private Sub AddNewTableToDs(ByVal tempds As DataSet, ByVal sProfile As String, ByVal filename As String)
         ' Copies the first table's columns only. Clear drops the copied rows, so the new profile
         ' starts empty.
         Dim tblCopy As DataTable = tempds.Tables.Item(0).Copy
         tblCopy.Clear()
-        tblCopy.TableName = st
+        tblCopy.TableName = sProfile
 
         ' MainSettings gets the full key list. Every other settings file gets one blank row.
         If tempds.DataSetName = "MainSettings" Then
@@ -456,22 +456,22 @@ Partial Public Class frmMain
 
     Private Function SelectFileName()
         Dim dr As DataRow
-        Dim str As String = InputBox("Please type in file settings name", "Settings name")
+        Dim sName As String = InputBox("Please type in file settings name", "Settings name")
 
         ' InputBox returns "" on Cancel. That and whitespace-only input add nothing.
-        str = str.Replace(vbLf, "").Replace(vbCr, "").Trim
+        sName = sName.Replace(vbLf, "").Replace(vbCr, "").Trim
 
-        If str <> "" Then
-            cmboSettings.Items.Add(str)
+        If sName <> "" Then
+            cmboSettings.Items.Add(sName)
 
             dr = dsFileSettings.Tables.Item(0).Rows.Add()
 
-            dr("name") = str
+            dr("name") = sName
             SaveSettingsFile()
         End If
 
 
-        Return str
+        Return sName
 
     End Function
 
@@ -519,10 +519,10 @@ Partial Public Class frmMain
 
     Private Sub btnChangeName_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnChangeName.Click
 
-        Dim str As String = InputBox("Please type in file settings name", "Settings name")
+        Dim sNewName As String = InputBox("Please type in file settings name", "Settings name")
 
         ' An empty answer, including Cancel, leaves every file unchanged.
-        If str <> "" Then
+        If sNewName <> "" Then
 
             For Each fileName As String In colDataset.Keys
                 Dim tempDs As DataSet = colDataset(fileName)
@@ -530,7 +530,7 @@ Partial Public Class frmMain
                 ' FileSettings.xml are updated. A file without a table for this profile is still
                 ' re-saved, as on delete.
                 If tempDs.Tables.Contains(cmboSettings.SelectedItem.ToString) Then
-                    tempDs.Tables(cmboSettings.SelectedItem.ToString).TableName = str
+                    tempDs.Tables(cmboSettings.SelectedItem.ToString).TableName = sNewName
                 End If
                 SaveDataSet(tempDs, fileName, False)
 
@@ -539,10 +539,10 @@ Partial Public Class frmMain
             ' The renamed profile moves to the end of the list, and FileSettings.xml is rebuilt in
             ' that order.
             cmboSettings.Items.Remove(cmboSettings.SelectedItem)
-            cmboSettings.Items.Add(str)
+            cmboSettings.Items.Add(sNewName)
 
             RebuildSettingsFile()
-            cmboSettings.SelectedIndex = cmboSettings.FindStringExact(str)
+            cmboSettings.SelectedIndex = cmboSettings.FindStringExact(sNewName)
 
         End If
     End Sub

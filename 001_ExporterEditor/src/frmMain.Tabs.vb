@@ -15,22 +15,22 @@ Partial Public Class frmMain
     Private Sub HandleSelectedTab(ByVal selectedTab As String)
 
 
-        Dim str As String
+        Dim sSkeleton As String
 
 
         Select Case selectedTab
             Case "tabChange"
-                str = "<?xml version='1.0' standalone='yes'?><" & sXMLChanger & "><" & cmboSettings.SelectedItem.ToString() & "><old></old><new></new><wrnty></wrnty></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLChanger & ">"
-                LoadFile(sXMLChanger, dsChanger, str)
+                sSkeleton = "<?xml version='1.0' standalone='yes'?><" & sXMLChanger & "><" & cmboSettings.SelectedItem.ToString() & "><old></old><new></new><wrnty></wrnty></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLChanger & ">"
+                LoadFile(sXMLChanger, dsChanger, sSkeleton)
                 LoadDataGrig(DataGridView1, dsChanger)
 
             Case "tabJoin"
-                str = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLJoin & "><" & cmboSettings.SelectedItem.ToString() & ">" & "<file></file><colsJoin></colsJoin><key></key></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLJoin & ">"
-                LoadFile(sXMLJoin, dsJoin, str)
+                sSkeleton = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLJoin & "><" & cmboSettings.SelectedItem.ToString() & ">" & "<file></file><colsJoin></colsJoin><key></key></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLJoin & ">"
+                LoadFile(sXMLJoin, dsJoin, sSkeleton)
                 LoadDataGrig(DataGridView2, dsJoin)
             Case "tabExpression"
-                str = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLExp & "><" & cmboSettings.SelectedItem.ToString() & "><type>System.String</type><exp></exp><newcol></newcol></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLExp & ">"
-                LoadFile(sXMLExp, dsExp, str)
+                sSkeleton = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLExp & "><" & cmboSettings.SelectedItem.ToString() & "><type>System.String</type><exp></exp><newcol></newcol></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLExp & ">"
+                LoadFile(sXMLExp, dsExp, sSkeleton)
                 LoadDataGrig(DataGridView3, dsExp)
 
                 Try
@@ -47,13 +47,13 @@ Partial Public Class frmMain
                 End Try
 
             Case "tabReplace"
-                str = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLReplace & "><" & cmboSettings.SelectedItem.ToString() & "><col></col><old></old><new></new></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLReplace & ">"
-                LoadFile(sXMLReplace, dsReplace, str)
+                sSkeleton = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLReplace & "><" & cmboSettings.SelectedItem.ToString() & "><col></col><old></old><new></new></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLReplace & ">"
+                LoadFile(sXMLReplace, dsReplace, sSkeleton)
                 LoadDataGrig(DataGridView4, dsReplace)
 
             Case "tabExpFirst"
-                str = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLExplFirst & "><" & cmboSettings.SelectedItem.ToString() & "><type>System.String</type><exp></exp><newcol></newcol></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLExplFirst & ">"
-                LoadFile(sXMLExplFirst, dsExpFirst, str)
+                sSkeleton = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLExplFirst & "><" & cmboSettings.SelectedItem.ToString() & "><type>System.String</type><exp></exp><newcol></newcol></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLExplFirst & ">"
+                LoadFile(sXMLExplFirst, dsExpFirst, sSkeleton)
                 LoadDataGrig(DataGridView5, dsExpFirst)
                 Try
                     If dsExpFirst.Tables.Count = 1 Then
@@ -65,38 +65,38 @@ Partial Public Class frmMain
                 End Try
 
             Case "tabMain"
-                str = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLMainSettings & "><" & cmboSettings.SelectedItem.ToString() & "><key></key><value></value></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLMainSettings & ">"
-                LoadFile(sXMLMainSettings, dsMainSettings, str)
+                sSkeleton = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLMainSettings & "><" & cmboSettings.SelectedItem.ToString() & "><key></key><value></value></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLMainSettings & ">"
+                LoadFile(sXMLMainSettings, dsMainSettings, sSkeleton)
                 LoadDataGrig(dgMainSettings, dsMainSettings)
             Case "tabFormat"
-                str = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLFormat & "><" & cmboSettings.SelectedItem.ToString() & "><col></col><format-num></format-num><format-date></format-date><case></case></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLFormat & ">"
-                LoadFile(sXMLFormat, dsFormat, str)
+                sSkeleton = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLFormat & "><" & cmboSettings.SelectedItem.ToString() & "><col></col><format-num></format-num><format-date></format-date><case></case></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLFormat & ">"
+                LoadFile(sXMLFormat, dsFormat, sSkeleton)
                 LoadDataGrig(dgFormat, dsFormat)
 
             Case "tabSQL"
-                str = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLSQL & "><" & cmboSettings.SelectedItem.ToString() & "><connection></connection><statement></statement></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLSQL & ">"
-                LoadFile(sXMLSQL, dsSQL, str)
+                sSkeleton = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLSQL & "><" & cmboSettings.SelectedItem.ToString() & "><connection></connection><statement></statement></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLSQL & ">"
+                LoadFile(sXMLSQL, dsSQL, sSkeleton)
                 LoadDataGrig(dgSQL, dsSQL)
                 LoadSqlTab()
 
             Case "tabUnion"
-                str = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLUnion & "><" & cmboSettings.SelectedItem.ToString() & ">" & "<file></file></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLUnion & ">"
-                LoadFile(sXMLUnion, dsUnion, str)
+                sSkeleton = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLUnion & "><" & cmboSettings.SelectedItem.ToString() & ">" & "<file></file></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLUnion & ">"
+                LoadFile(sXMLUnion, dsUnion, sSkeleton)
                 LoadDataGrig(dgUnion, dsUnion)
             Case "tabPivot"
-                str = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLPivot & "><" & cmboSettings.SelectedItem.ToString() & ">" & "<file></file><sql></sql><pivotcolumn></pivotcolumn><pivotvalue></pivotvalue><functions></functions><key></key><map></map></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLPivot & ">"
+                sSkeleton = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLPivot & "><" & cmboSettings.SelectedItem.ToString() & ">" & "<file></file><sql></sql><pivotcolumn></pivotcolumn><pivotvalue></pivotvalue><functions></functions><key></key><map></map></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLPivot & ">"
 
-                LoadFile(sXMLPivot, dsPivot, str)
+                LoadFile(sXMLPivot, dsPivot, sSkeleton)
                 LoadDataGrig(dgPivot, dsPivot)
 
             Case "tabSplit"
-                str = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLSplit & "><" & cmboSettings.SelectedItem.ToString() & "><column></column><char></char><new_columns></new_columns></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLSplit & ">"
-                LoadFile(sXMLSplit, dsSplit, str)
+                sSkeleton = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLSplit & "><" & cmboSettings.SelectedItem.ToString() & "><column></column><char></char><new_columns></new_columns></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLSplit & ">"
+                LoadFile(sXMLSplit, dsSplit, sSkeleton)
                 LoadDataGrig(dgSplit, dsSplit)
 
             Case "tabSQLParameters"
-                str = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLSplit & "><" & cmboSettings.SelectedItem.ToString() & "><parameter></parameter><value></value></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLSplit & ">"
-                LoadFile(sXMLSqlParams, dsSqlParams, str)
+                sSkeleton = "<?xml version='1.0' encoding='utf-8' ?><" & sXMLSplit & "><" & cmboSettings.SelectedItem.ToString() & "><parameter></parameter><value></value></" & cmboSettings.SelectedItem.ToString() & "></" & sXMLSplit & ">"
+                LoadFile(sXMLSqlParams, dsSqlParams, sSkeleton)
                 LoadDataGrig(dgSqlParams, dsSqlParams)
 
         End Select
@@ -210,13 +210,13 @@ Partial Public Class frmMain
     ''' "sql"/"odbc" flags are written to match the selected connection type.
     ''' </summary>
     Private Sub btnSaveSql_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveSql.Click
-        Dim str As DialogResult
+        Dim answer As DialogResult
         ' This is an exact string comparison, so a difference only in spaces or letter case still
         ' triggers the prompt.
         If txtConStr.Text <> GetSettings("connection") Then ' if it is a different connection than the one saved
-            str = MessageBox.Show("Do you want to save this also to global settings?", "General Settings", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
+            answer = MessageBox.Show("Do you want to save this also to global settings?", "General Settings", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
 
-            If str = Windows.Forms.DialogResult.Yes Then
+            If answer = Windows.Forms.DialogResult.Yes Then
                 SaveSettings("connection", txtConStr.Text, AppDomain.CurrentDomain.BaseDirectory & "GeneralSettings.xml")
                 If cmboDbType.SelectedIndex > -1 Then
                     If cmboDbType.SelectedIndex = 0 Then
@@ -305,8 +305,8 @@ Partial Public Class frmMain
             dsSQL.AcceptChanges()
 
             If txtConStr.Text <> GetSettings("connection") Then ' if it is a different connection than the one saved
-                Dim str As DialogResult = MessageBox.Show("Do you want to save this also to global settings?", "General Settings", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
-                If str = Windows.Forms.DialogResult.Yes Then
+                Dim answer As DialogResult = MessageBox.Show("Do you want to save this also to global settings?", "General Settings", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1)
+                If answer = Windows.Forms.DialogResult.Yes Then
                     SaveSettings("connection", txtConStr.Text, AppDomain.CurrentDomain.BaseDirectory & "GeneralSettings.xml")
                     ' Only the "sql" flag is set here. The "odbc" entry keeps its current value.
                     SaveSettings("sql", "1", AppDomain.CurrentDomain.BaseDirectory & "GeneralSettings.xml")
@@ -353,9 +353,9 @@ Partial Public Class frmMain
                 dsParams.ReadXml(AppDomain.CurrentDomain.BaseDirectory & "sqlparams.xml")
                 Dim dtParams As DataTable = dsParams.Tables(cmboSettings.SelectedItem.ToString)
                 For Each rwParam As DataRow In dtParams.Rows()
-                    Dim par As String = rwParam("parameter").ToString.Trim().Replace(vbCrLf, "")
-                    Dim val As String = rwParam("value").ToString.Trim().Replace(vbCrLf, "")
-                    stm = stm.Replace("$$$" & par & "$$$", val)
+                    Dim sParam As String = rwParam("parameter").ToString.Trim().Replace(vbCrLf, "")
+                    Dim sValue As String = rwParam("value").ToString.Trim().Replace(vbCrLf, "")
+                    stm = stm.Replace("$$$" & sParam & "$$$", sValue)
                 Next
             End If
 
@@ -453,7 +453,7 @@ Partial Public Class frmMain
 
         writer.WriteLine(stringBuilder.ToString())
 
-        Dim temp As String
+        Dim sRowValues As String
         For Each currentrow In table.Rows
             Try
 
@@ -496,10 +496,10 @@ Partial Public Class frmMain
                 Dim itm As Object
                 ' The failing row's values are listed one per line in the message to identify it.
                 For Each itm In currentrow.ItemArray
-                    temp &= vbCrLf & itm.ToString
+                    sRowValues &= vbCrLf & itm.ToString
                 Next
 
-                Throw New Exception("exception while writing row" & vbCrLf & temp)
+                Throw New Exception("exception while writing row" & vbCrLf & sRowValues)
 
             End Try
         Next

@@ -79,7 +79,7 @@ Partial Public Class frmMain
     ''' A single parser adapter lives as long as the form and is reused rather than created per
     ''' call.
     ''' </summary>
-    Dim x As New GenericParserAdapter()
+    Dim parser As New GenericParserAdapter()
 
     ''' <summary>
     ''' These grid columns and dgCurrent are Nothing until they are assigned.
