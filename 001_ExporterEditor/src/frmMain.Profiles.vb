@@ -125,22 +125,22 @@ Partial Public Class frmMain
 
 
 
-            Dim dtMainSettings As DataTable
+            Dim dtCon As DataTable
             If dsSQL.Tables.Count = 1 Then
-                dtMainSettings = dsSQL.Tables(0)
+                dtCon = dsSQL.Tables(0)
             Else
-                dtMainSettings = dsSQL.Tables(cmboSettings.SelectedItem.ToString)
+                dtCon = dsSQL.Tables(cmboSettings.SelectedItem.ToString)
             End If
 
 
-            ' Row 0 holds the query in column 0 and the source in column 1.
-            Dim sSource As String = CType(dtMainSettings.Rows(0)(1), String)
-            Dim sSQL As String = CType(dtMainSettings.Rows(0)(0), String)
+            ' Row 0 holds the connection in column 0 and the statement in column 1.
+            Dim sStatement As String = CType(dtCon.Rows(0)(1), String)
+            Dim sConnection As String = CType(dtCon.Rows(0)(0), String)
 
             ' Date.Now.ToString("s") gives "yyyy-MM-ddTHH:mm:ss". After the replacements a time of
             ' 14:05:09 ends in "_140509", which keeps colons out of the file name.
             Dim fileName As String = GetSettings("prefix") & Date.Now.ToString("s").Replace("T", "_").Replace(":", "") & "_" & GetSettings("filename")
-            DataTable2CSV_Change(GetDataTable(sSource, sSQL), fileName)
+            DataTable2CSV_Change(GetDataTable(sStatement, sConnection), fileName)
 
 
             System.Diagnostics.Process.Start(fileName)
