@@ -548,7 +548,7 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub Form1_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub frmMain_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         Me.Text = Me.Text + "   Version: " + My.Application.Info.Version.ToString
         ' File names must be set before the datasets are loaded.
         InitFileNames()

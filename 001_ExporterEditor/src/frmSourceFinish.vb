@@ -5,7 +5,7 @@ Public Class frmSourceFinish
     ''' <summary>
     ''' The Close button's DialogResult is Cancel, so ShowDialog returns Cancel after success.
     ''' </summary>
-    Private Sub Next_Button_Click(sender As Object, e As EventArgs) Handles btnDone.Click
+    Private Sub btnDone_Click(sender As Object, e As EventArgs) Handles btnDone.Click
         Me.Close()
 
     End Sub
