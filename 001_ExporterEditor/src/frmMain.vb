@@ -1,6 +1,5 @@
 Imports System.Data
 Imports System.Data.DataTable
-Imports System.Data.SqlServerCe
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
 Imports GenericParsing
@@ -80,7 +79,7 @@ Partial Public Class frmMain
     ''' A single parser adapter lives as long as the form and is reused rather than created per
     ''' call.
     ''' </summary>
-    Dim x As New GenericParserAdapter()
+    Dim parser As New GenericParserAdapter()
 
     ''' <summary>
     ''' These grid columns and dgCurrent are Nothing until they are assigned.

@@ -125,22 +125,22 @@ Partial Public Class frmMain
 
 
 
-            Dim dtMainSettings As DataTable
+            Dim dtCon As DataTable
             If dsSQL.Tables.Count = 1 Then
-                dtMainSettings = dsSQL.Tables(0)
+                dtCon = dsSQL.Tables(0)
             Else
-                dtMainSettings = dsSQL.Tables(cmboSettings.SelectedItem.ToString)
+                dtCon = dsSQL.Tables(cmboSettings.SelectedItem.ToString)
             End If
 
 
-            ' Row 0 holds the query in column 0 and the source in column 1.
-            Dim sSource As String = CType(dtMainSettings.Rows(0)(1), String)
-            Dim sSQL As String = CType(dtMainSettings.Rows(0)(0), String)
+            ' Row 0 holds the connection in column 0 and the statement in column 1.
+            Dim sStatement As String = CType(dtCon.Rows(0)(1), String)
+            Dim sConnection As String = CType(dtCon.Rows(0)(0), String)
 
             ' Date.Now.ToString("s") gives "yyyy-MM-ddTHH:mm:ss". After the replacements a time of
             ' 14:05:09 ends in "_140509", which keeps colons out of the file name.
             Dim fileName As String = GetSettings("prefix") & Date.Now.ToString("s").Replace("T", "_").Replace(":", "") & "_" & GetSettings("filename")
-            DataTable2CSV_Change(GetDataTable(sSource, sSQL), fileName)
+            DataTable2CSV_Change(GetDataTable(sStatement, sConnection), fileName)
 
 
             System.Diagnostics.Process.Start(fileName)
@@ -326,12 +326,12 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub AddNewTableToDs(ByVal tempds As DataSet, ByVal st As String, ByVal filename As String)
+    Private Sub AddNewTableToDs(ByVal tempds As DataSet, ByVal sProfile As String, ByVal filename As String)
         ' Copies the first table's columns only. Clear drops the copied rows, so the new profile
         ' starts empty.
         Dim tblCopy As DataTable = tempds.Tables.Item(0).Copy
         tblCopy.Clear()
-        tblCopy.TableName = st
+        tblCopy.TableName = sProfile
 
         ' MainSettings gets the full key list. Every other settings file gets one blank row.
         If tempds.DataSetName = "MainSettings" Then
@@ -456,22 +456,22 @@ Partial Public Class frmMain
 
     Private Function SelectFileName()
         Dim dr As DataRow
-        Dim str As String = InputBox("Please type in file settings name", "Settings name")
+        Dim sName As String = InputBox("Please type in file settings name", "Settings name")
 
         ' InputBox returns "" on Cancel. That and whitespace-only input add nothing.
-        str = str.Replace(vbLf, "").Replace(vbCr, "").Trim
+        sName = sName.Replace(vbLf, "").Replace(vbCr, "").Trim
 
-        If str <> "" Then
-            cmboSettings.Items.Add(str)
+        If sName <> "" Then
+            cmboSettings.Items.Add(sName)
 
             dr = dsFileSettings.Tables.Item(0).Rows.Add()
 
-            dr("name") = str
+            dr("name") = sName
             SaveSettingsFile()
         End If
 
 
-        Return str
+        Return sName
 
     End Function
 
@@ -519,10 +519,10 @@ Partial Public Class frmMain
 
     Private Sub btnChangeName_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnChangeName.Click
 
-        Dim str As String = InputBox("Please type in file settings name", "Settings name")
+        Dim sNewName As String = InputBox("Please type in file settings name", "Settings name")
 
         ' An empty answer, including Cancel, leaves every file unchanged.
-        If str <> "" Then
+        If sNewName <> "" Then
 
             For Each fileName As String In colDataset.Keys
                 Dim tempDs As DataSet = colDataset(fileName)
@@ -530,7 +530,7 @@ Partial Public Class frmMain
                 ' FileSettings.xml are updated. A file without a table for this profile is still
                 ' re-saved, as on delete.
                 If tempDs.Tables.Contains(cmboSettings.SelectedItem.ToString) Then
-                    tempDs.Tables(cmboSettings.SelectedItem.ToString).TableName = str
+                    tempDs.Tables(cmboSettings.SelectedItem.ToString).TableName = sNewName
                 End If
                 SaveDataSet(tempDs, fileName, False)
 
@@ -539,16 +539,16 @@ Partial Public Class frmMain
             ' The renamed profile moves to the end of the list, and FileSettings.xml is rebuilt in
             ' that order.
             cmboSettings.Items.Remove(cmboSettings.SelectedItem)
-            cmboSettings.Items.Add(str)
+            cmboSettings.Items.Add(sNewName)
 
             RebuildSettingsFile()
-            cmboSettings.SelectedIndex = cmboSettings.FindStringExact(str)
+            cmboSettings.SelectedIndex = cmboSettings.FindStringExact(sNewName)
 
         End If
     End Sub
 
 
-    Private Sub Form1_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub frmMain_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         Me.Text = Me.Text + "   Version: " + My.Application.Info.Version.ToString
         ' File names must be set before the datasets are loaded.
         InitFileNames()
