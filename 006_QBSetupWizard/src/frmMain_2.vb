@@ -40,7 +40,7 @@ Public Class frmMain_2
     End Sub
     Private Sub btnBack_Click(sender As Object, e As EventArgs) Handles btnBack.Click
         Me.Visible = False
-        frmMain_1.Show()
+        frmLogin.Show()
     End Sub
     Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
         If ConfirmMessage() Then

@@ -14,7 +14,7 @@ Public Class StepTests
 
     <Fact>
     Public Sub Step1_WellFormedLoginIsRefusedByTheLicenceServerAndStaysOnStep1()
-        Dim step1 As frmMain_1 = Steps.frmMain_1
+        Dim step1 As frmLogin = Steps.frmLogin
         step1.Show()
         Find(Of TextBox)(step1, "txtUser").Text = "user@example.com"
         Find(Of TextBox)(step1, "txtPass").Text = "secret"
@@ -32,7 +32,7 @@ Public Class StepTests
     <InlineData("", "Please fill in user name and password")>
     <InlineData("user.example.com", "Please enter a valid email as user name.")>
     Public Sub Step1_RefusesAnEmptyOrNonEmailUserWithoutAsking(ByVal user As String, ByVal message As String)
-        Dim step1 As frmMain_1 = Steps.frmMain_1
+        Dim step1 As frmLogin = Steps.frmLogin
         step1.Show()
         Find(Of TextBox)(step1, "txtUser").Text = user
         Find(Of TextBox)(step1, "txtPass").Text = "secret"
@@ -201,7 +201,7 @@ Public Class StepTests
 
     <Fact>
     Public Sub CancelAsksToConfirmLogsTheReasonAndPostsTheWizardLogOnExit()
-        Steps.frmMain_1.Show() ' its Load hooks the exit
+        Steps.frmLogin.Show() ' its Load hooks the exit
         Dim step3 As frmMain_3 = Steps.frmMain_3
         step3.Show()
         Expect("No")

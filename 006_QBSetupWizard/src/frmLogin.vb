@@ -3,17 +3,17 @@ Imports System
 Imports System.Configuration
 Imports System.Web
 
-Public Class frmMain_1
+Public Class frmLogin
     Public strResult As String 'Global var to save the result of installing QuickBooks plugin
 
 #Region "Messages Functions"
-    Private Sub frmMain_1_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmLogin_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         If isExitConfirmed = True Then
             Application.Exit()
         End If
     End Sub
 
-    Private Sub frmMain_1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmLogin_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         'Ask if really exit wizard
         If ConfirmMessage() = True Then
             isExitConfirmed = True
@@ -24,7 +24,7 @@ Public Class frmMain_1
 #End Region
 
 #Region "loading"
-    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmLogin_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'We do need admin for that
         WriteWizardLog("started 1st form")
         AddHandler Application.ApplicationExit, AddressOf OnApplicationExit
