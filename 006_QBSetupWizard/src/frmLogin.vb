@@ -131,7 +131,7 @@ Public Class frmLogin
         If strResult = "" Then
             BackgroundWorker2.RunWorkerAsync()
             Me.Visible = False
-            frmMain_2.Show()
+            frmPermissions.Show()
         Else
             ShowMessage(strResult)
         End If

@@ -47,7 +47,7 @@ Public Class frmMain_3
 
     Private Sub btnBack_Click(sender As Object, e As EventArgs) Handles btnBack.Click
         Me.Visible = False
-        frmMain_2.Show()
+        frmPermissions.Show()
     End Sub
 
     Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click

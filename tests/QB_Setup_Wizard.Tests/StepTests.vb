@@ -25,7 +25,7 @@ Public Class StepTests
         Assert.Equal("This account does not have Plugin License." & vbCrLf & "Please contact Zendanor.", Said(0))
         Assert.Contains("""Path"":""/auth""", Requests())
         Assert.True(step1.Visible)
-        Assert.False(Steps.frmMain_2.Visible)
+        Assert.False(Steps.frmPermissions.Visible)
     End Sub
 
     <Theory>
@@ -46,7 +46,7 @@ Public Class StepTests
     <Fact>
     Public Sub Step2_ReadAndWriteApprovalsUnlockNextWhichSavesTheCompanyFile()
         Dim company As String = NewCompanyFile()
-        Dim step2 As frmMain_2 = Steps.frmMain_2
+        Dim step2 As frmPermissions = Steps.frmPermissions
         step2.Show()
         Find(Of TextBox)(step2, "txtCompany").Text = company
         Expect("Yes")
@@ -69,7 +69,7 @@ Public Class StepTests
     <Fact>
     Public Sub Step2_AFileTheHostCannotOpenShowsItsErrorAndKeepsNextLocked_UntilTheRightFileIsChosen()
         Dim notACompany As String = NotACompanyFile()
-        Dim step2 As frmMain_2 = Steps.frmMain_2
+        Dim step2 As frmPermissions = Steps.frmPermissions
         step2.Show()
         Expect("Open", notACompany)
         Click(step2, "btnOpenFile")
@@ -98,7 +98,7 @@ Public Class StepTests
     <Fact>
     Public Sub Step2_ApprovalsRunningAtOnceEachReportTheirOwnResult()
         Dim company As String = NewCompanyFile()
-        Dim step2 As frmMain_2 = Steps.frmMain_2
+        Dim step2 As frmPermissions = Steps.frmPermissions
         step2.Show()
         Dim file As TextBox = Find(Of TextBox)(step2, "txtCompany")
         file.Text = company
@@ -123,7 +123,7 @@ Public Class StepTests
     Public Sub Step2_WriteApprovalStillCountsWhenTheCloudCannotTakeTheCompanyFile()
         Server.Stop()
         Server = Nothing
-        Dim step2 As frmMain_2 = Steps.frmMain_2
+        Dim step2 As frmPermissions = Steps.frmPermissions
         step2.Show()
         Find(Of TextBox)(step2, "txtCompany").Text = NewCompanyFile()
         Expect("Yes")

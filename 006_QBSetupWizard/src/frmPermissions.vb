@@ -4,7 +4,7 @@ Imports System.Configuration
 ''' One wizard step. Next is enabled only after both READ and WRITE approvals succeed in this run,
 ''' in either order.
 ''' </summary>
-Public Class frmMain_2
+Public Class frmPermissions
     Public strResult As String
     Dim strResultImport As String 'The import (WRITE) approval's own result: the two workers may run at once
     Dim isApprovedRead As Boolean
@@ -15,7 +15,7 @@ Public Class frmMain_2
     ''' The other wizard steps are only hidden, not closed, so a confirmed close must exit the whole
     ''' application.
     ''' </summary>
-    Private Sub frmMain_2_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmPermissions_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         If isExitConfirmed Then
             Application.Exit()
         End If
@@ -23,7 +23,7 @@ Public Class frmMain_2
     ''' <summary>
     ''' If the user declines the confirmation, the form stays open.
     ''' </summary>
-    Private Sub frmMain_2_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmPermissions_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If ConfirmMessage() Then
             isExitConfirmed = True
         Else
@@ -266,7 +266,7 @@ Public Class frmMain_2
     ''' Prefills the path from the local settings file. If reading fails, the error is logged and
     ''' the box is left as it is.
     ''' </summary>
-    Private Sub frmMain_2_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmPermissions_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         WriteWizardLog("started 2nd form")
 
         ' This is the same file that btnNext and the read-side User Access Control path write to.
