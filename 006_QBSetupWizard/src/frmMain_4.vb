@@ -33,7 +33,7 @@ Public Class frmMain_4
     Private Sub btnBack_Click(sender As System.Object, e As System.EventArgs) Handles btnBack.Click
         ' Hiding rather than closing skips the exit confirmation in FormClosing.
         Me.Visible = False
-        frmMain_3.Show()
+        frmTransactionType.Show()
     End Sub
 
 

@@ -36,7 +36,7 @@ Public Class frmPermissions
 
         strcompanyFile = txtCompany.Text
         Me.Visible = False
-        frmMain_3.Show()
+        frmTransactionType.Show()
     End Sub
     Private Sub btnBack_Click(sender As Object, e As EventArgs) Handles btnBack.Click
         Me.Visible = False

@@ -63,7 +63,7 @@ Public Class StepTests
         Click(step2, "btnNext")
         Assert.Equal(company, GetSettings("companyfile", AppDomain.CurrentDomain.BaseDirectory & "QBExporterSettings.xml"))
         Assert.Equal(company, strcompanyFile)
-        Assert.True(Steps.frmMain_3.Visible)
+        Assert.True(Steps.frmTransactionType.Visible)
     End Sub
 
     <Fact>
@@ -136,7 +136,7 @@ Public Class StepTests
 
     <Fact>
     Public Sub Step3_StartsOnSalesOrderAndQueuesTheChosenTypeAsTheImportersCode()
-        Dim step3 As frmMain_3 = Steps.frmMain_3
+        Dim step3 As frmTransactionType = Steps.frmTransactionType
         step3.Show()
         Dim types As ComboBox = Find(Of ComboBox)(step3, "cmboTranType")
         Assert.Equal({"Sales Order", "Sales Receipt", "Invoice"}, types.Items.Cast(Of String)())
@@ -202,7 +202,7 @@ Public Class StepTests
     <Fact>
     Public Sub CancelAsksToConfirmLogsTheReasonAndPostsTheWizardLogOnExit()
         Steps.frmLogin.Show() ' its Load hooks the exit
-        Dim step3 As frmMain_3 = Steps.frmMain_3
+        Dim step3 As frmTransactionType = Steps.frmTransactionType
         step3.Show()
         Expect("No")
         Click(step3, "btnCancel")

@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class frmMain_3
+Partial Class frmTransactionType
     Inherits System.Windows.Forms.Form
 
     'Form overrides dispose to clean up the component list.
@@ -22,7 +22,7 @@ Partial Class frmMain_3
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmMain_3))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmTransactionType))
         Me.btnNext = New System.Windows.Forms.Button()
         Me.btnApproveImport = New System.Windows.Forms.Button()
         Me.btnApproveExport = New System.Windows.Forms.Button()
@@ -133,7 +133,7 @@ Partial Class frmMain_3
         Me.panelImage.Size = New System.Drawing.Size(284, 412)
         Me.panelImage.TabIndex = 5
         '
-        'frmMain_3
+        'frmTransactionType
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 16.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
@@ -147,7 +147,7 @@ Partial Class frmMain_3
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.Margin = New System.Windows.Forms.Padding(4)
         Me.MaximizeBox = False
-        Me.Name = "frmMain_3"
+        Me.Name = "frmTransactionType"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "Zendanor for QuickBooks Setup Wizard"
         Me.GroupBox1.ResumeLayout(False)

@@ -1,4 +1,4 @@
-Public Class frmMain_3
+Public Class frmTransactionType
     Public strResult As String
     Private isApprovedRead As Boolean
     Private isApprovedWrite As Boolean
@@ -10,7 +10,7 @@ Public Class frmMain_3
     ''' Closing this step ends the whole application only after the user confirmed the exit in
     ''' FormClosing.
     ''' </summary>
-    Private Sub frmMain_3_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmTransactionType_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         If isExitConfirmed Then
             Application.Exit()
         End If
@@ -20,7 +20,7 @@ Public Class frmMain_3
     ''' If the user declines the confirmation, the close is cancelled and the wizard stays on this
     ''' step.
     ''' </summary>
-    Private Sub frmMain_3_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmTransactionType_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If ConfirmMessage() Then
             isExitConfirmed = True
         Else
@@ -57,7 +57,7 @@ Public Class frmMain_3
         End If
     End Sub
 
-    Private Sub frmMain_3_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmTransactionType_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         WriteWizardLog("started 3rd form")
         Dim force_trn_type As String = ""
         If force_trn_type = "" Then
