@@ -1,4 +1,4 @@
-' The wizard's last step, shown by frmMain_4 when the first export and upload are done; Finish ends the wizard.
+' The wizard's last step, shown by frmFirstExport when the first export and upload are done; Finish ends the wizard.
 Public Class frmMain_5
     Inherits System.Windows.Forms.Form
     Friend WithEvents lblDone As New Label

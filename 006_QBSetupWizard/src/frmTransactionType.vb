@@ -42,7 +42,7 @@ Public Class frmTransactionType
         ' Hiding instead of closing avoids the exit confirmation and keeps this form available to
         ' Back.
         Me.Visible = False
-        frmMain_4.Show()
+        frmFirstExport.Show()
     End Sub
 
     Private Sub btnBack_Click(sender As Object, e As EventArgs) Handles btnBack.Click

@@ -147,7 +147,7 @@ Public Class StepTests
         Click(step3, "btnNext")
         ' Step 4 opens and sends the queue to the cloud first.
         Assert.True(Until(Function() Requests().Contains("{\""force_trn_type\"":\""88\""}")))
-        Assert.True(Until(Function() Not Steps.frmMain_4.backProcess.IsBusy))
+        Assert.True(Until(Function() Not Steps.frmFirstExport.backProcess.IsBusy))
     End Sub
 
     <Fact>
@@ -158,7 +158,7 @@ Public Class StepTests
             File.Delete(exported & name)
         Next
         strcompanyFile = NewCompanyFile()
-        Dim step4 As frmMain_4 = Steps.frmMain_4
+        Dim step4 As frmFirstExport = Steps.frmFirstExport
         step4.Show()
 
         Assert.True(Until(Function() Steps.frmMain_5.Visible))
@@ -176,7 +176,7 @@ Public Class StepTests
         Server.Stop()
         Server = Nothing
         strcompanyFile = NewCompanyFile()
-        Dim step4 As frmMain_4 = Steps.frmMain_4
+        Dim step4 As frmFirstExport = Steps.frmFirstExport
         step4.Show()
 
         Assert.True(Until(Function() Not step4.backProcess.IsBusy))
@@ -188,7 +188,7 @@ Public Class StepTests
     <Fact>
     Public Sub Step4_StaysWithTheHostsErrorWhenItCannotOpenTheCompanyFile()
         strcompanyFile = NotACompanyFile()
-        Dim step4 As frmMain_4 = Steps.frmMain_4
+        Dim step4 As frmFirstExport = Steps.frmFirstExport
         Dim completed As Boolean
         AddHandler step4.backProcess.RunWorkerCompleted, Sub() completed = True ' after the wizard's own handler returns
         step4.Show()

@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Partial Class frmMain_4
+Partial Class frmFirstExport
     Inherits System.Windows.Forms.Form
 
     'Form overrides dispose to clean up the component list.
@@ -22,7 +22,7 @@ Partial Class frmMain_4
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmMain_4))
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmFirstExport))
         Me.btnNext = New System.Windows.Forms.Button()
         Me.btnApproveImport = New System.Windows.Forms.Button()
         Me.btnApproveExport = New System.Windows.Forms.Button()
@@ -145,7 +145,7 @@ Partial Class frmMain_4
         Me.lblError.Size = New System.Drawing.Size(0, 17)
         Me.lblError.TabIndex = 14
         '
-        'frmMain_4
+        'frmFirstExport
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(8.0!, 16.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
@@ -163,7 +163,7 @@ Partial Class frmMain_4
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.Margin = New System.Windows.Forms.Padding(4)
         Me.MaximizeBox = False
-        Me.Name = "frmMain_4"
+        Me.Name = "frmFirstExport"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "Zendanor for QuickBooks Setup Wizard"
         Me.ResumeLayout(False)

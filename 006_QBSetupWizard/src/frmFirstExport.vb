@@ -8,21 +8,21 @@ Imports Newtonsoft.Json
 ''' ProgressChanged reads them on the UI thread, so each field must be set before ReportProgress is
 ''' called.
 ''' </summary>
-Public Class frmMain_4
+Public Class frmFirstExport
     Dim qbHandlerExport As New ProcessHandler
     Dim objExport As New Exporter.frmMain
     Dim strMainProgress As String
     Dim strSubProgress As String
     Dim isFinishedQB As Boolean
     Dim iMainPerc As Integer
-    Private Sub frmMain_4_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmFirstExport_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' Only a confirmed close ends the whole application.
         If isExitConfirmed Then
             Application.Exit()
         End If
     End Sub
 
-    Private Sub frmMain_4_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmFirstExport_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If ConfirmMessage() Then
             isExitConfirmed = True
         Else
@@ -186,7 +186,7 @@ Public Class frmMain_4
         frmMain_5.Show()
     End Sub
 
-    Private Sub frmMain_4_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub frmFirstExport_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         Me.ProgressBarMain.Value = 30
         iMainPerc = 30
         strMainProgress = "Exporting from quickBooks..."
@@ -201,7 +201,7 @@ Public Class frmMain_4
 
     End Sub
 
-    Private Sub frmMain_4_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub frmFirstExport_Load(sender As Object, e As EventArgs) Handles Me.Load
         WriteWizardLog("started 4th form")
     End Sub
 End Class
