@@ -183,7 +183,7 @@ Public Class frmFirstExport
         ProgressBarSub.Value = qbHandlerExport.processStatus
         ' The form is hidden, not closed, so FormClosing does not ask the user to confirm exit.
         Me.Visible = False
-        frmMain_5.Show()
+        frmFinish.Show()
     End Sub
 
     Private Sub frmFirstExport_Shown(sender As Object, e As EventArgs) Handles Me.Shown

@@ -161,7 +161,7 @@ Public Class StepTests
         Dim step4 As frmFirstExport = Steps.frmFirstExport
         step4.Show()
 
-        Assert.True(Until(Function() Steps.frmMain_5.Visible))
+        Assert.True(Until(Function() Steps.frmFinish.Visible))
         Assert.All(files, Sub(name) Assert.True(File.Exists(exported & name), name))
         Dim sent As String = Requests()
         Assert.Contains("""Path"":""/wizard/scheduler?ClientToken=&ApplicationId=13""", sent)
@@ -182,7 +182,7 @@ Public Class StepTests
         Assert.True(Until(Function() Not step4.backProcess.IsBusy))
         Assert.Equal("Error while uploading data. Please contact support.", Find(Of Label)(step4, "lblError").Text)
         Assert.True(step4.Visible)
-        Assert.False(Steps.frmMain_5.Visible)
+        Assert.False(Steps.frmFinish.Visible)
     End Sub
 
     <Fact>
@@ -196,7 +196,7 @@ Public Class StepTests
         Assert.True(Until(Function() completed))
         Assert.Equal("Error while exporting from QB. Please contact support.", Find(Of Label)(step4, "lblError").Text)
         Assert.True(step4.Visible)
-        Assert.False(Steps.frmMain_5.Visible)
+        Assert.False(Steps.frmFinish.Visible)
     End Sub
 
     <Fact>

@@ -1,5 +1,5 @@
 ' The wizard's last step, shown by frmFirstExport when the first export and upload are done; Finish ends the wizard.
-Public Class frmMain_5
+Public Class frmFinish
     Inherits System.Windows.Forms.Form
     Friend WithEvents lblDone As New Label
     Friend WithEvents btnFinish As New Button
@@ -20,7 +20,7 @@ Public Class frmMain_5
         Me.Close()
     End Sub
 
-    Private Sub frmMain_5_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmFinish_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         isExitConfirmed = True
         Application.Exit()
     End Sub
