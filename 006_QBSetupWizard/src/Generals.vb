@@ -44,7 +44,7 @@ Module modMain
 
         Dim d As New Dictionary(Of String, String)
         d.Add("wizard_log", WizardLog)
-        Dim response As PostResult = modMain.SaveSettingsToCloud(d)
+        SaveSettingsToCloud(d)
     End Sub
     Public Sub WriteWizardLog(log As String)
         Try
@@ -170,7 +170,6 @@ Module modMain
         Dim ds As DataSet
         Dim findRowIndex As Integer
         Dim aRow As DataRow
-        Dim tmp As String = ""
 
         strPath = GetFilePath(strPath)
 
@@ -214,8 +213,7 @@ Module modMain
         ' SendJson throws on any transport or non-success HTTP status, so callers see an exception
         ' rather than a PostResult with Success False.
         Dim resJ As String = SendJson(System.Web.HttpUtility.UrlPathEncode(System.Configuration.ConfigurationSettings.AppSettings("setting_api_url")), json, "POST")
-        Dim resObj As PostResult = JsonConvert.DeserializeObject(resJ, GetType(PostResult))
-        Return resObj
+        Return JsonConvert.DeserializeObject(resJ, GetType(PostResult))
 
 
     End Function
@@ -261,9 +259,7 @@ Module modMain
         If File.Exists(strPath) Then
             Dim ds As New DataSet
             ds.ReadXml(strPath)
-            Dim ret As String = ds.Tables("doctype").Rows(0).Item("typename").ToString.Trim()
-
-            Return ret
+            Return ds.Tables("doctype").Rows(0).Item("typename").ToString.Trim()
         Else
             Throw New Exception("Headers file could not be found. file: " & strPath)
         End If

@@ -58,8 +58,7 @@ Public Class frmFirstExport
                                                     "?ClientToken=" & ClientToken &
                                                     "&ApplicationId=" & ApplicationId.ToString)
 
-        Dim ExportPlease = SendJson(strPost, "", "POST", "", "")
-        objPostRes = JsonConvert.DeserializeObject(ExportPlease, GetType(PostResult))
+        objPostRes = JsonConvert.DeserializeObject(SendJson(strPost, "", "POST", "", ""), GetType(PostResult))
         WriteDebugLog("Scheduled export on cloud.success: " & objPostRes.Success.ToString & " message: " & objPostRes.Message)
         WriteWizardLog("Finished Scheduling export on cloud...")
 
