@@ -67,10 +67,10 @@ Module modMain
 
             If res = System.Windows.Forms.DialogResult.Yes Then
                 WriteWizardLog("user chose to exit the wizard")
-                Dim win As String = InputBox("To help us help you - please specify the reason you are quiting the wizard", "Quit Information")
+                Dim reason As String = InputBox("To help us help you - please specify the reason you are quiting the wizard", "Quit Information")
                 ' An empty reason, including a cancelled input box, is not logged.
-                If win <> "" Then
-                    WriteWizardLog("reason : " + win)
+                If reason <> "" Then
+                    WriteWizardLog("reason : " + reason)
                 End If
                 Return True
             Else

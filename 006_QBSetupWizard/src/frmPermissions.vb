@@ -85,7 +85,7 @@ Public Class frmPermissions
         End If
     End Sub
 
-    Private Sub btnOpenFile_Click_1(sender As Object, e As EventArgs) Handles btnOpenFile.Click
+    Private Sub btnOpenFile_Click(sender As Object, e As EventArgs) Handles btnOpenFile.Click
         WriteWizardLog("selecting company file..")
         OpenFileDialog1.Multiselect = False
         OpenFileDialog1.Filter = "QuickBooks company files (*.qbw)|*.qbw"
