@@ -14,7 +14,7 @@ Public Class StepTests
 
     <Fact>
     Public Sub Step1_WellFormedLoginIsRefusedByTheLicenceServerAndStaysOnStep1()
-        Dim step1 As frmMain_1 = Steps.frmMain_1
+        Dim step1 As frmLogin = Steps.frmLogin
         step1.Show()
         Find(Of TextBox)(step1, "txtUser").Text = "user@example.com"
         Find(Of TextBox)(step1, "txtPass").Text = "secret"
@@ -25,14 +25,14 @@ Public Class StepTests
         Assert.Equal("This account does not have Plugin License." & vbCrLf & "Please contact Zendanor.", Said(0))
         Assert.Contains("""Path"":""/auth""", Requests())
         Assert.True(step1.Visible)
-        Assert.False(Steps.frmMain_2.Visible)
+        Assert.False(Steps.frmPermissions.Visible)
     End Sub
 
     <Theory>
     <InlineData("", "Please fill in user name and password")>
     <InlineData("user.example.com", "Please enter a valid email as user name.")>
     Public Sub Step1_RefusesAnEmptyOrNonEmailUserWithoutAsking(ByVal user As String, ByVal message As String)
-        Dim step1 As frmMain_1 = Steps.frmMain_1
+        Dim step1 As frmLogin = Steps.frmLogin
         step1.Show()
         Find(Of TextBox)(step1, "txtUser").Text = user
         Find(Of TextBox)(step1, "txtPass").Text = "secret"
@@ -46,7 +46,7 @@ Public Class StepTests
     <Fact>
     Public Sub Step2_ReadAndWriteApprovalsUnlockNextWhichSavesTheCompanyFile()
         Dim company As String = NewCompanyFile()
-        Dim step2 As frmMain_2 = Steps.frmMain_2
+        Dim step2 As frmPermissions = Steps.frmPermissions
         step2.Show()
         Find(Of TextBox)(step2, "txtCompany").Text = company
         Expect("Yes")
@@ -63,13 +63,13 @@ Public Class StepTests
         Click(step2, "btnNext")
         Assert.Equal(company, GetSettings("companyfile", AppDomain.CurrentDomain.BaseDirectory & "QBExporterSettings.xml"))
         Assert.Equal(company, strcompanyFile)
-        Assert.True(Steps.frmMain_3.Visible)
+        Assert.True(Steps.frmTransactionType.Visible)
     End Sub
 
     <Fact>
     Public Sub Step2_AFileTheHostCannotOpenShowsItsErrorAndKeepsNextLocked_UntilTheRightFileIsChosen()
         Dim notACompany As String = NotACompanyFile()
-        Dim step2 As frmMain_2 = Steps.frmMain_2
+        Dim step2 As frmPermissions = Steps.frmPermissions
         step2.Show()
         Expect("Open", notACompany)
         Click(step2, "btnOpenFile")
@@ -98,7 +98,7 @@ Public Class StepTests
     <Fact>
     Public Sub Step2_ApprovalsRunningAtOnceEachReportTheirOwnResult()
         Dim company As String = NewCompanyFile()
-        Dim step2 As frmMain_2 = Steps.frmMain_2
+        Dim step2 As frmPermissions = Steps.frmPermissions
         step2.Show()
         Dim file As TextBox = Find(Of TextBox)(step2, "txtCompany")
         file.Text = company
@@ -123,7 +123,7 @@ Public Class StepTests
     Public Sub Step2_WriteApprovalStillCountsWhenTheCloudCannotTakeTheCompanyFile()
         Server.Stop()
         Server = Nothing
-        Dim step2 As frmMain_2 = Steps.frmMain_2
+        Dim step2 As frmPermissions = Steps.frmPermissions
         step2.Show()
         Find(Of TextBox)(step2, "txtCompany").Text = NewCompanyFile()
         Expect("Yes")
@@ -136,7 +136,7 @@ Public Class StepTests
 
     <Fact>
     Public Sub Step3_StartsOnSalesOrderAndQueuesTheChosenTypeAsTheImportersCode()
-        Dim step3 As frmMain_3 = Steps.frmMain_3
+        Dim step3 As frmTransactionType = Steps.frmTransactionType
         step3.Show()
         Dim types As ComboBox = Find(Of ComboBox)(step3, "cmboTranType")
         Assert.Equal({"Sales Order", "Sales Receipt", "Invoice"}, types.Items.Cast(Of String)())
@@ -147,7 +147,7 @@ Public Class StepTests
         Click(step3, "btnNext")
         ' Step 4 opens and sends the queue to the cloud first.
         Assert.True(Until(Function() Requests().Contains("{\""force_trn_type\"":\""88\""}")))
-        Assert.True(Until(Function() Not Steps.frmMain_4.backProcess.IsBusy))
+        Assert.True(Until(Function() Not Steps.frmFirstExport.backProcess.IsBusy))
     End Sub
 
     <Fact>
@@ -158,10 +158,10 @@ Public Class StepTests
             File.Delete(exported & name)
         Next
         strcompanyFile = NewCompanyFile()
-        Dim step4 As frmMain_4 = Steps.frmMain_4
+        Dim step4 As frmFirstExport = Steps.frmFirstExport
         step4.Show()
 
-        Assert.True(Until(Function() Steps.frmMain_5.Visible))
+        Assert.True(Until(Function() Steps.frmFinish.Visible))
         Assert.All(files, Sub(name) Assert.True(File.Exists(exported & name), name))
         Dim sent As String = Requests()
         Assert.Contains("""Path"":""/wizard/scheduler?ClientToken=&ApplicationId=13""", sent)
@@ -176,19 +176,19 @@ Public Class StepTests
         Server.Stop()
         Server = Nothing
         strcompanyFile = NewCompanyFile()
-        Dim step4 As frmMain_4 = Steps.frmMain_4
+        Dim step4 As frmFirstExport = Steps.frmFirstExport
         step4.Show()
 
         Assert.True(Until(Function() Not step4.backProcess.IsBusy))
         Assert.Equal("Error while uploading data. Please contact support.", Find(Of Label)(step4, "lblError").Text)
         Assert.True(step4.Visible)
-        Assert.False(Steps.frmMain_5.Visible)
+        Assert.False(Steps.frmFinish.Visible)
     End Sub
 
     <Fact>
     Public Sub Step4_StaysWithTheHostsErrorWhenItCannotOpenTheCompanyFile()
         strcompanyFile = NotACompanyFile()
-        Dim step4 As frmMain_4 = Steps.frmMain_4
+        Dim step4 As frmFirstExport = Steps.frmFirstExport
         Dim completed As Boolean
         AddHandler step4.backProcess.RunWorkerCompleted, Sub() completed = True ' after the wizard's own handler returns
         step4.Show()
@@ -196,13 +196,13 @@ Public Class StepTests
         Assert.True(Until(Function() completed))
         Assert.Equal("Error while exporting from QB. Please contact support.", Find(Of Label)(step4, "lblError").Text)
         Assert.True(step4.Visible)
-        Assert.False(Steps.frmMain_5.Visible)
+        Assert.False(Steps.frmFinish.Visible)
     End Sub
 
     <Fact>
     Public Sub CancelAsksToConfirmLogsTheReasonAndPostsTheWizardLogOnExit()
-        Steps.frmMain_1.Show() ' its Load hooks the exit
-        Dim step3 As frmMain_3 = Steps.frmMain_3
+        Steps.frmLogin.Show() ' its Load hooks the exit
+        Dim step3 As frmTransactionType = Steps.frmTransactionType
         step3.Show()
         Expect("No")
         Click(step3, "btnCancel")

@@ -8,21 +8,21 @@ Imports Newtonsoft.Json
 ''' ProgressChanged reads them on the UI thread, so each field must be set before ReportProgress is
 ''' called.
 ''' </summary>
-Public Class frmMain_4
+Public Class frmFirstExport
     Dim qbHandlerExport As New ProcessHandler
     Dim objExport As New Exporter.frmMain
     Dim strMainProgress As String
     Dim strSubProgress As String
     Dim isFinishedQB As Boolean
     Dim iMainPerc As Integer
-    Private Sub frmMain_4_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frmFirstExport_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' Only a confirmed close ends the whole application.
         If isExitConfirmed Then
             Application.Exit()
         End If
     End Sub
 
-    Private Sub frmMain_4_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frmFirstExport_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If ConfirmMessage() Then
             isExitConfirmed = True
         Else
@@ -33,7 +33,7 @@ Public Class frmMain_4
     Private Sub btnBack_Click(sender As System.Object, e As System.EventArgs) Handles btnBack.Click
         ' Hiding rather than closing skips the exit confirmation in FormClosing.
         Me.Visible = False
-        frmMain_3.Show()
+        frmTransactionType.Show()
     End Sub
 
 
@@ -58,8 +58,7 @@ Public Class frmMain_4
                                                     "?ClientToken=" & ClientToken &
                                                     "&ApplicationId=" & ApplicationId.ToString)
 
-        Dim ExportPlease = SendJson(strPost, "", "POST", "", "")
-        objPostRes = JsonConvert.DeserializeObject(ExportPlease, GetType(PostResult))
+        objPostRes = JsonConvert.DeserializeObject(SendJson(strPost, "", "POST", "", ""), GetType(PostResult))
         WriteDebugLog("Scheduled export on cloud.success: " & objPostRes.Success.ToString & " message: " & objPostRes.Message)
         WriteWizardLog("Finished Scheduling export on cloud...")
 
@@ -183,10 +182,10 @@ Public Class frmMain_4
         ProgressBarSub.Value = qbHandlerExport.processStatus
         ' The form is hidden, not closed, so FormClosing does not ask the user to confirm exit.
         Me.Visible = False
-        frmMain_5.Show()
+        frmFinish.Show()
     End Sub
 
-    Private Sub frmMain_4_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub frmFirstExport_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         Me.ProgressBarMain.Value = 30
         iMainPerc = 30
         strMainProgress = "Exporting from quickBooks..."
@@ -201,7 +200,7 @@ Public Class frmMain_4
 
     End Sub
 
-    Private Sub frmMain_4_Load(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub frmFirstExport_Load(sender As Object, e As EventArgs) Handles Me.Load
         WriteWizardLog("started 4th form")
     End Sub
 End Class
