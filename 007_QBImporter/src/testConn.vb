@@ -72,7 +72,7 @@ Public Class testConn
     End Function
     Public Function Connect() As Boolean
         ' Create the session manager object
-        On Error GoTo L0
+        On Error GoTo err
 
         cAppName = "Zendanor_QB_Importer"
 
@@ -91,7 +91,7 @@ Public Class testConn
         msgSetRequest = GetLatestMsgSetRequest(qbSessionManager)
         Return True
 
-L0:
+err:
         ' Any failure in Connect jumps here. Two codes get their own message, and any other shows
         ' the code in decimal and hex with its description.
         If Err.Number = &H80040416 Then
@@ -114,8 +114,8 @@ L0:
                 msgSetRequest.Attributes.OnError = QBFC13Lib.ENRqOnError.roeContinue
 
                 'Now add the host query to the request set msgSetRequest
-                Dim customerRq As QBFC13Lib.IHostQuery
-                customerRq = msgSetRequest.AppendHostQueryRq()
+                Dim hostRq As QBFC13Lib.IHostQuery
+                hostRq = msgSetRequest.AppendHostQueryRq()
 
 
                 'Perform the request and receive a response
