@@ -4,7 +4,7 @@ Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
     Private Function AddNewCreditMemo(ByVal dtItems As DataTable, ByVal dtHeaders As DataTable, ByVal dtItemsFields As DataTable) As Boolean
-        Dim bRowAdded As Boolean = False
+        Dim bHasListID As Boolean = False
         ' Header values are all taken from the first item row, so an empty dtItems throws here.
         ' Later rows only supply line fields.
         Dim row As DataRow = dtItems.Rows(0)
@@ -24,15 +24,15 @@ Partial Public Class frmMain
                     Case "CustomerListID"
                         If value <> "" Then
                             CreditMemoAdd.CustomerRef.ListID.SetValue(value)
-                            bRowAdded = True
+                            bHasListID = True
                         Else
-                            bRowAdded = False
+                            bHasListID = False
                         End If
                     Case "CustomerFullName"
                         If value <> "" Then
                             ' FullName is set unless a CustomerListID value came earlier in
                             ' dtHeaders.
-                            If bRowAdded = False Then
+                            If bHasListID = False Then
                                 CreditMemoAdd.CustomerRef.FullName.SetValue(value)
                             End If
                             'Lock Customer

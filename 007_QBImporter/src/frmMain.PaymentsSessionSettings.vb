@@ -25,7 +25,7 @@ Partial Public Class frmMain
         allOk = True
         ' Turns True when a CustomerListID mapping yields a value; a CustomerFullName row after it
         ' then leaves FullName unset.
-        Dim deleteTargetObject As Boolean = False
+        Dim bHasListID As Boolean = False
         ' Only the first row is used; an empty table throws here.
         Dim dr As DataRow = dtData.Rows(0)
 
@@ -52,14 +52,14 @@ Partial Public Class frmMain
                     Case "CustomerListID"
                         If (expressionVal <> "") Then
                             reqeustPayment.CustomerRef.ListID.SetValue(expressionVal)
-                            deleteTargetObject = True
+                            bHasListID = True
                         Else
-                            deleteTargetObject = False
+                            bHasListID = False
                         End If
 
                     Case "CustomerFullName"
                         If (expressionVal <> "") Then
-                            If (Not deleteTargetObject) Then
+                            If (Not bHasListID) Then
                                 reqeustPayment.CustomerRef.FullName.SetValue(expressionVal)
                             End If
                             strCustID = expressionVal

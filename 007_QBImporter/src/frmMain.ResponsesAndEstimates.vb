@@ -215,7 +215,7 @@ Partial Public Class frmMain
 
         Dim sField As String = ""
         Dim sValue As String
-        Dim bCreditCreated As Boolean = False
+        Dim bHasListID As Boolean = False
         rowCredit = dtItems.Rows(0)
 
         sValue = ""
@@ -245,13 +245,13 @@ Partial Public Class frmMain
                     Case "CustomerListID"
                         If sValue <> "" Then
                             estimateAdd.CustomerRef.ListID.SetValue(sValue)
-                            bCreditCreated = True
+                            bHasListID = True
                         Else
-                            bCreditCreated = False
+                            bHasListID = False
                         End If
                     Case "CustomerFullName"
                         If sValue <> "" Then
-                            If bCreditCreated = False Then
+                            If bHasListID = False Then
                                 estimateAdd.CustomerRef.FullName.SetValue(sValue)
                             End If
 

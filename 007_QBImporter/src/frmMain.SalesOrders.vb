@@ -10,7 +10,7 @@ Partial Public Class frmMain
     ''' </summary>
     Private Function AddNewSalesOrder(ByVal dtItems As DataTable, ByVal dtHeaders As DataTable, ByVal dtItemsFields As DataTable) As Boolean
         Dim bStatus As Boolean
-        Dim bNewCust As Boolean = False
+        Dim bHasListID As Boolean = False
         ' An empty dtItems throws here, so callers must pass at least one row.
         Dim rowItem As DataRow = dtItems.Rows(0)
         Dim strTargetColumn As String = ""
@@ -35,18 +35,18 @@ Partial Public Class frmMain
                         If strPutValue <> "" Then
                             SalesOrderAdd.RefNumber.SetValue(strPutValue)
                         End If
-                    ' A ListID sets bNewCust, and CustomerFullName then leaves the name out. With
+                    ' A ListID sets bHasListID, and CustomerFullName then leaves the name out. With
                     ' no ListID, or the name mapped before it, the name is put on the order.
                     Case "CustomerListID"
                         If strPutValue <> "" Then
                             SalesOrderAdd.CustomerRef.ListID.SetValue(strPutValue)
-                            bNewCust = True
+                            bHasListID = True
                         Else
-                            bNewCust = False
+                            bHasListID = False
                         End If
                     Case "CustomerFullName"
                         If strPutValue <> "" Then
-                            If Not bNewCust Then
+                            If Not bHasListID Then
                                 SalesOrderAdd.CustomerRef.FullName.SetValue(strPutValue)
                             End If
                             ' strCustID is recorded even when a ListID identifies the customer, so

@@ -16,7 +16,7 @@ Partial Public Class frmMain
     Private Function AddNewSalesReceipt(ByVal dtItems As DataTable, ByVal dtHeaders As DataTable, ByVal dtItemsFields As DataTable) As Boolean
         ' Turns True when a CustomerListID mapping yields a value. The full name is used unless
         ' that mapping row comes before CustomerFullName in dtHeaders.
-        Dim boolNewCustomer As Boolean = False
+        Dim bHasListID As Boolean = False
         Dim CurrentRow As DataRow
         CurrentRow = dtItems.Rows(0)
         WriteInfoLog("preparing headers ....." & vbNewLine)
@@ -44,15 +44,15 @@ Partial Public Class frmMain
                     Case "CustomerListID"
                         If Not expressionValue = ("") Then
                             SalesReceiptAdd.CustomerRef.ListID.SetValue(expressionValue)
-                            boolNewCustomer = True
+                            bHasListID = True
                             'If a customer ListID exists then calling CustomerFullName would throw an exception because it is harder 
                             'to find a customer using full name. So, list ID is given preference if it has a value.
                         Else
-                            boolNewCustomer = False
+                            bHasListID = False
                         End If
                     Case "CustomerFullName"
                         If Not expressionValue = ("") Then
-                            If boolNewCustomer = False Then
+                            If bHasListID = False Then
                                 SalesReceiptAdd.CustomerRef.FullName.SetValue(expressionValue)
                             End If
                             'collect CustID for AR and AP Monitor Job
