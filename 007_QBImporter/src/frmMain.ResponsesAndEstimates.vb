@@ -43,12 +43,12 @@ Partial Public Class frmMain
                             ' Each custom field goes out alone. msgSetResponse is overwritten by
                             ' every call, so any earlier response must already have been handled.
                             msgSetRequest.ClearRequests()
-                            Dim IDataExt As IDataExtMod = msgSetRequest.AppendDataExtModRq()
-                            IDataExt.DataExtName.SetValue(sCustom)
-                            IDataExt.DataExtValue.SetValue(ColValue)
-                            IDataExt.OwnerID.SetValue("0")
-                            IDataExt.ORListTxn.ListDataExt.ListDataExtType.SetValue(ENListDataExtType.ldetCustomer)
-                            IDataExt.ORListTxn.ListDataExt.ListObjRef.ListID.SetValue(CustomerListId)
+                            Dim DataExtMod As IDataExtMod = msgSetRequest.AppendDataExtModRq()
+                            DataExtMod.DataExtName.SetValue(sCustom)
+                            DataExtMod.DataExtValue.SetValue(ColValue)
+                            DataExtMod.OwnerID.SetValue("0")
+                            DataExtMod.ORListTxn.ListDataExt.ListDataExtType.SetValue(ENListDataExtType.ldetCustomer)
+                            DataExtMod.ORListTxn.ListDataExt.ListObjRef.ListID.SetValue(CustomerListId)
 
                             WriteDebugLog("writing custom field. name: " & sCustom & "  value: " & ColValue)
                             msgSetResponse = qbSessionManager.DoRequests(msgSetRequest)
@@ -211,12 +211,12 @@ Partial Public Class frmMain
     ''' every row becomes a line. An empty dtItems throws at Rows(0).
     ''' </summary>
     Private Function AddNewEstimate(ByVal dtItems As DataTable, ByVal dtHeaders As DataTable, ByVal dtItemsFields As DataTable) As Boolean
-        Dim rowCredit As DataRow
+        Dim rowFirstItem As DataRow
 
         Dim sField As String = ""
         Dim sValue As String
         Dim bHasListID As Boolean = False
-        rowCredit = dtItems.Rows(0)
+        rowFirstItem = dtItems.Rows(0)
 
         sValue = ""
 
@@ -229,7 +229,7 @@ Partial Public Class frmMain
         ' request unsent, and the next call clears it.
         estimateAdd = msgSetRequest.AppendEstimateAddRq
         For Each rowHeader As DataRow In dtHeaders.Rows
-            sValue = getExpressionValue(rowHeader("source"), rowCredit)
+            sValue = getExpressionValue(rowHeader("source"), rowFirstItem)
 
             ' Each header field has its own Try, so a failing field is logged and skipped while the
             ' other fields are still set; a value that fails to convert, such as an unparsable date,
@@ -415,21 +415,21 @@ Partial Public Class frmMain
                         End If
                     Case "ItemName"
                         If sValue <> "" Then
-                            estimateLineAdd.EstimateLineAdd.ItemRef.FullName.SetValue(CStr(sValue))
+                            estimateLineAdd.EstimateLineAdd.ItemRef.FullName.SetValue(sValue)
                         End If
                     Case "Rate"
                         If sValue <> "" Then
                             Dim dAmount As Decimal
                             ' Invariant culture means "12.50" always parses as 12.5 whatever the
                             ' machine locale is; so do Quantity and Amount.
-                            dAmount = New Decimal(Convert.ToDouble(sValue.ToString(), System.Globalization.CultureInfo.InvariantCulture))
+                            dAmount = New Decimal(Convert.ToDouble(sValue, System.Globalization.CultureInfo.InvariantCulture))
 
                             estimateLineAdd.EstimateLineAdd.ORRate.Rate.SetValue(dAmount)
                         End If
                     Case "RatePercent"
                         If sValue <> "" Then
                             Dim dAmount As Decimal
-                            dAmount = New Decimal(Convert.ToDouble(sValue.ToString(), System.Globalization.CultureInfo.InvariantCulture))
+                            dAmount = New Decimal(Convert.ToDouble(sValue, System.Globalization.CultureInfo.InvariantCulture))
 
                             estimateLineAdd.EstimateLineAdd.ORRate.RatePercent.SetValue(dAmount)
                         End If
@@ -437,14 +437,14 @@ Partial Public Class frmMain
                     Case "MarkupRatePercent"
                         If sValue <> "" Then
                             Dim dAmount As Decimal
-                            dAmount = New Decimal(Convert.ToDouble(sValue.ToString(), System.Globalization.CultureInfo.InvariantCulture))
+                            dAmount = New Decimal(Convert.ToDouble(sValue, System.Globalization.CultureInfo.InvariantCulture))
 
                             estimateLineAdd.EstimateLineAdd.ORMarkupRatePriceLevel.MarkupRatePercent.SetValue(dAmount)
                         End If
                     Case "MarkupRate"
                         If sValue <> "" Then
                             Dim dAmount As Decimal
-                            dAmount = New Decimal(Convert.ToDouble(sValue.ToString(), System.Globalization.CultureInfo.InvariantCulture))
+                            dAmount = New Decimal(Convert.ToDouble(sValue, System.Globalization.CultureInfo.InvariantCulture))
 
                             estimateLineAdd.EstimateLineAdd.ORMarkupRatePriceLevel.MarkupRate.SetValue(dAmount)
                         End If
@@ -494,10 +494,10 @@ Partial Public Class frmMain
                         If sField.ToLower.Contains("custom_") Then
 
                             Dim sCustom As String = sField.Substring(7, (sField.Length - 7))
-                            Dim IDataExt3 As IDataExt = estimateLineAdd.EstimateLineAdd.DataExtList.Append()
-                            IDataExt3.OwnerID.SetValue("0")
-                            IDataExt3.DataExtName.SetValue(sCustom)
-                            IDataExt3.DataExtValue.SetValue(sValue)
+                            Dim estimateDataExt As IDataExt = estimateLineAdd.EstimateLineAdd.DataExtList.Append()
+                            estimateDataExt.OwnerID.SetValue("0")
+                            estimateDataExt.DataExtName.SetValue(sCustom)
+                            estimateDataExt.DataExtValue.SetValue(sValue)
 
                             WriteDebugLog("writing custom field. name: " & sCustom & "  value: " & sValue)
 
@@ -508,9 +508,9 @@ Partial Public Class frmMain
         ' The whole estimate with all its lines is sent in one request.
         msgSetResponse = qbSessionManager.DoRequests(msgSetRequest)
         ' The outside ID comes from the first source row, in the column named by InternalID.
-        Dim bHandle As Boolean = HandleTransactionRespone("Estimate", rowCredit(Me.InternalID).ToString)
+        Dim bHandle As Boolean = HandleTransactionRespone("Estimate", rowFirstItem(Me.InternalID).ToString)
         ' Runs whether or not the add succeeded. The return value reflects only the add response.
-        UpdateTxnCustomFields(rowCredit, dtHeaders)
+        UpdateTxnCustomFields(rowFirstItem, dtHeaders)
 
         Return bHandle
 
