@@ -222,8 +222,8 @@ Partial Public Class frmMain
                         If value <> "" Then
                             ' Price is parsed with the invariant culture, so "12.50" always means
                             ' twelve and a half; so do Quantity and Amount.
-                            Dim dblamount As Decimal = Convert.ToDouble(value.ToString, System.Globalization.CultureInfo.InvariantCulture)
-                            CreditMemoLineAdd.CreditMemoLineAdd.ORRatePriceLevel.Rate.SetValue(CDbl(dblamount))
+                            Dim price As Decimal = Convert.ToDouble(value, System.Globalization.CultureInfo.InvariantCulture)
+                            CreditMemoLineAdd.CreditMemoLineAdd.ORRatePriceLevel.Rate.SetValue(CDbl(price))
                         End If
                     Case "Quantity"
                         If value <> "" Then

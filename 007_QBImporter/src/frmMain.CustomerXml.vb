@@ -31,12 +31,12 @@ Partial Public Class frmMain
 
             ' Only one request was appended, so its response is at index 0.
             lResponse = lResponseList.GetAt(0)
-            Dim response As QBFC13Lib.ENResponseType = lResponse.Type.GetValue()
+            Dim responseType As QBFC13Lib.ENResponseType = lResponse.Type.GetValue()
             ' When Detail is Nothing, lCustomerRetList stays Nothing, so the Else branch adds a
             ' new customer.
             If Not lResponse.Detail Is Nothing Then
-                Dim responseType As QBFC13Lib.ENObjectType = lResponse.Detail.Type.GetValue()
-                If response = QBFC13Lib.ENResponseType.rtCustomerQueryRs And responseType = QBFC13Lib.ENObjectType.otCustomerRetList Then
+                Dim objectType As QBFC13Lib.ENObjectType = lResponse.Detail.Type.GetValue()
+                If responseType = QBFC13Lib.ENResponseType.rtCustomerQueryRs And objectType = QBFC13Lib.ENObjectType.otCustomerRetList Then
                     lCustomerRetList = lResponse.Detail
                 Else
                 End If

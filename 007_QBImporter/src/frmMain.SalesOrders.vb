@@ -227,8 +227,8 @@ Partial Public Class frmMain
                         If strPutValue <> "" Then
                             ' Parsed with the invariant culture, so "12.50" gives 12.5 whatever
                             ' the machine locale. The Double is then converted to Decimal.
-                            Dim strSalesOrderPrice As Decimal = Convert.ToDouble(strPutValue, System.Globalization.CultureInfo.InvariantCulture)
-                            SalesOrderLineAdd.SalesOrderLineAdd.ORRatePriceLevel.Rate.SetValue(strSalesOrderPrice)
+                            Dim salesOrderPrice As Decimal = Convert.ToDouble(strPutValue, System.Globalization.CultureInfo.InvariantCulture)
+                            SalesOrderLineAdd.SalesOrderLineAdd.ORRatePriceLevel.Rate.SetValue(salesOrderPrice)
                         End If
                     ' Quantity and Amount are parsed with the invariant culture too.
                     Case "Quantity"

@@ -76,9 +76,9 @@ Partial Public Class frmMain
                         End If
                     Case "DiscPercent"
                         If Not expressionValue = ("") Then
-                            Dim oRDiscountLineAdd As IDiscountLineAdd
-                            oRDiscountLineAdd = SalesReceiptAdd.DiscountLineAdd
-                            oRDiscountLineAdd.ORDiscountLineAdd.RatePercent.SetValue(Convert.ToDouble(expressionValue, System.Globalization.CultureInfo.InvariantCulture))
+                            Dim discountLineAdd As IDiscountLineAdd
+                            discountLineAdd = SalesReceiptAdd.DiscountLineAdd
+                            discountLineAdd.ORDiscountLineAdd.RatePercent.SetValue(Convert.ToDouble(expressionValue, System.Globalization.CultureInfo.InvariantCulture))
                         End If
                     Case "SalesRep"
                         If Not expressionValue = ("") Then
@@ -236,11 +236,11 @@ Partial Public Class frmMain
 
             WriteInfoLog("inserting line...")
             'map each field from the items fields mapping table
-            For Each dr2 As DataRow In dtItemsFields.Rows
+            For Each drField As DataRow In dtItemsFields.Rows
                 ' Line fields have no Try. A value Convert cannot parse throws out of the
                 ' function before anything is sent.
-                Dim expressionValue As String = getExpressionValue(dr2("source"), dr)
-                Select Case dr2("target")
+                Dim expressionValue As String = getExpressionValue(drField("source"), dr)
+                Select Case drField("target")
                     Case "ItemListID"
                         If Not expressionValue = ("") Then
                             rowItemAdd.SalesReceiptLineAdd.ItemRef.ListID.SetValue(expressionValue)
@@ -290,7 +290,7 @@ Partial Public Class frmMain
                         End If
 
                     Case Else
-                        Dim targetString As String = CStr(dr2("target"))
+                        Dim targetString As String = CStr(drField("target"))
                         ' The match ignores case, but the name is cut by position. For example,
                         ' "Custom_Color" gives the field name "Color".
                         If targetString.ToLower.Contains("custom_") Then
