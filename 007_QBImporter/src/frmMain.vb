@@ -59,14 +59,14 @@ Partial Public Class frmMain
 
 #Region " some help methods "
     Public Sub SendMailWithAttachments(ByVal subject As String, ByVal body As String, ByVal strfileName As String())
-        Dim s As String = GetSettings("smtp_from", "")
-        Dim Mail As New System.Net.Mail.MailMessage(s, GetSettings("smtp_to", ""), subject, body)
+        Dim sFrom As String = GetSettings("smtp_from", "")
+        Dim Mail As New System.Net.Mail.MailMessage(sFrom, GetSettings("smtp_to", ""), subject, body)
 
         ' From, ReplyTo and Sender all use the smtp_from address, with the address itself as the
         ' display name.
-        Mail.From = New MailAddress(s, s)
-        Mail.ReplyTo = New MailAddress(s, s)
-        Mail.Sender = New MailAddress(s, s)
+        Mail.From = New MailAddress(sFrom, sFrom)
+        Mail.ReplyTo = New MailAddress(sFrom, sFrom)
+        Mail.Sender = New MailAddress(sFrom, sFrom)
 
         Dim SmtpMail As New System.Net.Mail.SmtpClient(GetSettings("smtp_server", "")) ' setup smtp client
         SmtpMail.UseDefaultCredentials = False
@@ -139,7 +139,6 @@ Partial Public Class frmMain
 
 
     Private Sub AbortExporterIfRunning()
-        Dim IsAlreadyRunning As Boolean = False
         Try
             Dim pname() As System.Diagnostics.Process = System.Diagnostics.Process.GetProcessesByName("QBExporter")
             If pname.Length > 0 Then
@@ -221,13 +220,13 @@ Partial Public Class frmMain
 
     Public Sub ProcessFiles()
 
-        Dim s() As String = System.Environment.GetCommandLineArgs()
+        Dim args() As String = System.Environment.GetCommandLineArgs()
         ' Index 0 is the program path, so any extra argument switches to online mode. The argument
         ' must be the Base64 form of the UTF-8 file path. This runs before the Try below, so a bad
         ' argument or unreadable file skips the Finally that starts the close timer.
-        If s.Length > 1 Then
+        If args.Length > 1 Then
             RunFromOnline = True
-            CurrentOnlineFile = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(s(1)))
+            CurrentOnlineFile = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(args(1)))
             OnlineFullDataSet = New DataSet
             OnlineFullDataSet.ReadXml(CurrentOnlineFile)
             OnlineSettingsTbl = OnlineFullDataSet.Tables("settings_table")
@@ -248,7 +247,6 @@ Partial Public Class frmMain
                 If aryFi.Length > 0 Then
                     ConnectToQuickBooks()
                     'read files
-                    Dim sheaderTable, sheaderActivitiesTable As DataTable
                     ' Account files are processed before all other files.
                     For Each fi As IO.FileInfo In di.GetFiles("*Account*." & sExt)
                         Try
@@ -306,24 +304,22 @@ Partial Public Class frmMain
                                 If GetSettings("online_mode", "0") = "0" Then
                                     ReadMappingFiles(dsActiveHead, "headers")
                                     ReadMappingFiles(dsActiveItem, "items")
-                                    sheaderTable = dsActiveHead.Tables("doctype")
-                                    sheaderActivitiesTable = dsActiveHead.Tables("headers")
                                     ProcessTransaction(fi.FullName, dsActiveHead, dsActiveItem)
                                 End If
                             ElseIf fi.Name.Substring(0, 4) = "ACTV" Then
                                 ReadMappingFiles(dsActivities, "activities")
-                                Dim dsActivities1 As New DataSet
-                                dsActivities1.ReadXml(fi.FullName)
-                                Dim tblActivities1 As DataTable = dsActivities1.Tables(0)
-                                InternalID = If(tblActivities1.Columns.Contains("BellatroID"), "BellatroID", "InternalID")
+                                Dim dsActivityFile As New DataSet
+                                dsActivityFile.ReadXml(fi.FullName)
+                                Dim tblActivityFile As DataTable = dsActivityFile.Tables(0)
+                                InternalID = If(tblActivityFile.Columns.Contains("BellatroID"), "BellatroID", "InternalID")
                                 Dim tblMapping As DataTable = dsActivities.Tables(0)
-                                allOk = AddNewPayment(tblActivities1, tblMapping)
-                                AddProcessDate(dsActivities1, fi.FullName)
+                                allOk = AddNewPayment(tblActivityFile, tblMapping)
+                                AddProcessDate(dsActivityFile, fi.FullName)
                                 If allOk Then
                                     HandleFileAfterProcess(fi.FullName)
                                 Else
                                     If Not bTryAgain Then
-                                        HandleFailedFile(dsActivities1, fi.FullName, "Activity")
+                                        HandleFailedFile(dsActivityFile, fi.FullName, "Activity")
                                     End If
                                 End If
                                 WriteInfoLog("Finished processing file: " & fi.FullName)
@@ -408,7 +404,7 @@ Partial Public Class frmMain
 
     Private Sub ProcessTransaction(ByVal fileName As String, ByVal dsHeaders As DataSet, ByVal dsItems As DataSet)
 
-        Dim shead, sheadActivites, sActivitiesRelations As DataTable
+        Dim shead, sAccountRelations As DataTable
         sTxnNumber = ""
         sTxnID = ""
         sTotal = ""
@@ -421,11 +417,11 @@ Partial Public Class frmMain
 
         Dim dtItemLines As DataTable
         If Not RunFromOnline Then
-            Dim RefNumTable As DataTable
-            RefNumTable = dsHeaders.Tables("doctype")
+            Dim docTypeTable As DataTable
+            docTypeTable = dsHeaders.Tables("doctype")
             ' First cell of the doctype table with CR/LF removed and trimmed; it must equal one of
             ' the Case labels below exactly, e.g. "Sales Order".
-            trnType = RefNumTable.Rows(0).Item(0).ToString.Replace(vbCrLf, "").Trim
+            trnType = docTypeTable.Rows(0).Item(0).ToString.Replace(vbCrLf, "").Trim
 
             shead = dsHeaders.Tables("headers")
             dtItemLines = dsItems.Tables(0)
@@ -457,8 +453,7 @@ Partial Public Class frmMain
 
             shead = dsHeaders.Tables("header_map_table")
             dtItemLines = dsHeaders.Tables("lines_map_table")
-            sActivitiesRelations = dsHeaders.Tables("account_mapping_table")
-            sheadActivites = dsHeaders.Tables("activity_mapping_table")
+            sAccountRelations = dsHeaders.Tables("account_mapping_table")
 
 
         End If
@@ -510,7 +505,7 @@ Partial Public Class frmMain
                     End If
 
                 Case "Customer"
-                    If Not AddUpdateCustomerFromDataRow(drHold, sActivitiesRelations) Then
+                    If Not AddUpdateCustomerFromDataRow(drHold, sAccountRelations) Then
                         allOk = False
                     End If
 
