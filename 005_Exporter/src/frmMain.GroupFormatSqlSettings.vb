@@ -1,10 +1,7 @@
 Imports GPCommon.Main
-Imports GPCommon.ExporterLog
-Imports GPCommon.Enums
 Imports GenericParsing
 Imports System.IO
 Imports System.Data.Odbc
-Imports edtFTPnet
 Imports Pepperi.SDK.DataObjects
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Text
-Imports Exporter.GPCommon
 Imports GenericParsing
 
 Partial Public Class frmMain

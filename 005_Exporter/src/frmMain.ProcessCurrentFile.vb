@@ -4,7 +4,6 @@ Imports System.Web
 Imports System.Data.OleDb
 Imports Newtonsoft.Json
 Imports Newtonsoft.Json.Linq
-Imports edtFTPnet
 Imports System.Data.SqlClient
 Imports GenericParsing
 Imports log4net
