@@ -13,30 +13,30 @@ Partial Public Class frmMain
 #End Region
     Private Sub RemoveRestOfColumns(sFile As String, bToRemove As Boolean)
 
-        Dim bbbb As New DataSet()
-        Dim muappings As DataTable
+        Dim dsChanger As New DataSet()
+        Dim mappings As DataTable
         If RunFromWebService Then
-            muappings = pChangerTable
+            mappings = pChangerTable
         Else
-            bbbb.ReadXml(strPath & "\changer.xml")
-            muappings = bbbb.Tables(CurrentFile)
+            dsChanger.ReadXml(strPath & "\changer.xml")
+            mappings = dsChanger.Tables(CurrentFile)
         End If
         ' curTable must already exist; an empty table is loaded first so its column names can be
         ' checked.
         If curTable.Rows.Count = 0 Then LoadToTable(sFile)
 
-        Dim col3 As New Collection
+        Dim unmappedCols As New Collection
         ' Find searches the sort column, so the view must be sorted on "new". Find returns -1 for
         ' names not in the mapping.
-        Dim dv2 As New DataView(muappings, "", "new", DataViewRowState.CurrentRows)
+        Dim dvMapping As New DataView(mappings, "", "new", DataViewRowState.CurrentRows)
         For Each curCol As DataColumn In curTable.Columns
-            Dim bContinue As Boolean = False
-            Dim iRow As Integer = dv2.Find(curCol.ColumnName)
+            Dim bIsMapped As Boolean = False
+            Dim iRow As Integer = dvMapping.Find(curCol.ColumnName)
             If iRow > -1 Then
-                bContinue = True
+                bIsMapped = True
             End If
-            If Not bContinue Then
-                col3.Add(curCol, curCol.ColumnName)
+            If Not bIsMapped Then
+                unmappedCols.Add(curCol, curCol.ColumnName)
             End If
 
         Next
@@ -46,7 +46,7 @@ Partial Public Class frmMain
         RemoveCols = New Collection
 
 
-        For Each item In col3
+        For Each item In unmappedCols
             ' Each name is added separately, so one failure is logged without losing the rest.
             Try
                 RemoveCols.Add(DirectCast(item, System.Data.DataColumn).ColumnName)
