@@ -444,7 +444,7 @@ Partial Public Class frmMain
 
         Try
             Dim uncompressed As Byte() = System.IO.File.ReadAllBytes(file)
-            Dim compressed As Byte() = ConvertToByteArray(uncompressed)
+            Dim compressed As Byte() = GzipBytes(uncompressed)
             System.IO.File.WriteAllBytes(file + ".gz", compressed)
             System.IO.File.Delete(file)
             Return file + ".gz"
@@ -454,7 +454,7 @@ Partial Public Class frmMain
     End Function
 
 
-    Public Function ConvertToByteArray(ByVal source As Byte()) As Byte()
+    Public Function GzipBytes(ByVal source As Byte()) As Byte()
 
         Dim ms As New MemoryStream
         ' leaveOpen is True so the memory stream can still be read after the gzip stream is

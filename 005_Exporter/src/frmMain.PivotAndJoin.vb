@@ -230,7 +230,7 @@ Partial Public Class frmMain
     Dim isXMLInput As Boolean = False
     iJoinNum = 0
 
-    Dim pPivotDS As New DataSet
+    Dim dsJoin As New DataSet
     Dim path As String = System.AppDomain.CurrentDomain.BaseDirectory
 
     Dim strOtherKeys() As String, strInternalKeys() As String
@@ -241,8 +241,8 @@ Partial Public Class frmMain
     ' Without caller settings, rows come from join.xml next to the executable, using the table
     ' named by CurrentFile.
     If JoinSettingsDataTable Is Nothing Then
-      pPivotDS.ReadXml(path & "\join.xml")
-      pJoinTable = pPivotDS.Tables(CurrentFile)
+      dsJoin.ReadXml(path & "\join.xml")
+      pJoinTable = dsJoin.Tables(CurrentFile)
     Else
       pJoinTable = JoinSettingsDataTable
     End If

@@ -63,9 +63,9 @@ Partial Public Class frmMain
         End If
 
         ' Only mapping rows flagged is_const='1' become constant columns.
-        Dim ds As New DataView(ExportObjecMapping, "is_const='1'", "", DataViewRowState.CurrentRows)
+        Dim dvConst As New DataView(ExportObjecMapping, "is_const='1'", "", DataViewRowState.CurrentRows)
         Dim i As Int32 = 1
-        For Each r As DataRowView In ds
+        For Each r As DataRowView In dvConst
             Dim newColName As String
             If r.Row.Item("new_col_name") <> "" Then
                 newColName = r.Row.Item("new_col_name")
@@ -244,8 +244,8 @@ Partial Public Class frmMain
                 counter = 0
                 ReDim exportArray(dsettingsTable.Tables(0).Rows.Count - 1)
                 WriteInfoLog("Processing all files on FileSettings.xml:  ")
-                For Each strRow As DataRow In dsettingsTable.Tables(0).Rows
-                    exportArray(counter) = strRow("name")
+                For Each profileRow As DataRow In dsettingsTable.Tables(0).Rows
+                    exportArray(counter) = profileRow("name")
                     counter += 1
                 Next
             Else

@@ -90,7 +90,7 @@ Partial Public Class frmMain
         ' An existing file of this name is overwritten.
         writer = New StreamWriter(writtenFile, False, csvEncoding)
         Dim columnSep, sHeader, sHeaderValue As String
-        Dim tkSupport As Boolean
+        Dim skipColumn As Boolean
         Dim sbLine As System.Text.StringBuilder
         Dim sbLineKeyVal As System.Text.StringBuilder
         Dim newColName As String
@@ -146,7 +146,7 @@ Partial Public Class frmMain
 
         columnSep = ""
 
-        tkSupport = False
+        skipColumn = False
         sbLine = New System.Text.StringBuilder()
         sbLineKeyVal = New System.Text.StringBuilder()
 
@@ -172,28 +172,28 @@ Partial Public Class frmMain
             curDataView.Sort = GetSettings("orderby", "")
         End If
 
-        ' tkSupport True means the column is left out: byte-array columns always, plus names in
+        ' skipColumn True means the column is left out: byte-array columns always, plus names in
         ' removecols and RemoveCols.
         For Each col As DataColumn In table.Columns
-            tkSupport = False
+            skipColumn = False
             If col.DataType.ToString = "System.Byte[]" Then
-                tkSupport = True
+                skipColumn = True
             End If
             If removeColsSetting <> "" Then
                 Dim removelist As String() = removeColsSetting.Split(",")
                 For Each removeitem As String In removelist
                     If col.ColumnName = removeitem Then
-                        tkSupport = True
+                        skipColumn = True
                     End If
                 Next
             End If
             For Each removeitem As String In Me.RemoveCols
                 If col.ColumnName = removeitem Then
-                    tkSupport = True
+                    skipColumn = True
                 End If
             Next
 
-            If (Not tkSupport) Then
+            If (Not skipColumn) Then
                 newColName = col.ColumnName
 
                 ' chrRemove is a comma-separated list of character codes; "9,34" strips tabs and
@@ -291,25 +291,25 @@ Partial Public Class frmMain
                 ' sepChar from the header or the previous row.
                 columnSep = ""
                 For Each col As DataColumn In table.Columns
-                    tkSupport = False
+                    skipColumn = False
                     If col.DataType.ToString = "System.Byte[]" Then
-                        tkSupport = True
+                        skipColumn = True
                     End If
                     If removeColsSetting <> "" Then
                         Dim removelist As String() = removeColsSetting.Split(",")
                         For Each removeitem As String In removelist
                             If col.ColumnName = removeitem Then
-                                tkSupport = True
+                                skipColumn = True
                             End If
                         Next
                     End If
                     For Each removeitem As String In Me.RemoveCols
                         If col.ColumnName = removeitem Then
-                            tkSupport = True
+                            skipColumn = True
                         End If
                     Next
 
-                    If (Not tkSupport) Then
+                    If (Not skipColumn) Then
 
                         objValue = ""
 
