@@ -123,12 +123,12 @@ Partial Public Class frmMain
             If IsNumeric(splitChar) Then splitChar = Chr(splitChar)
             Dim newcols As String = splitRow("new_columns").Replace(vbCrLf, "").Trim()
             For Each row As DataRow In dt.Rows
-                Dim val As String = IIf(IsDBNull(row(col)), "", row(col).ToString)
+                Dim cellValue As String = IIf(IsDBNull(row(col)), "", row(col).ToString)
                 ' Rows without the separator get no split values at all, not even an _1.
-                If val.Contains(splitChar) Then
+                If cellValue.Contains(splitChar) Then
                     ' The string argument becomes a Char here, so only the first character of
                     ' splitChar separates parts, while Contains above tests the whole string.
-                    Dim newval As String() = val.Split(splitChar)
+                    Dim newval As String() = cellValue.Split(splitChar)
                     Dim index As Integer = 0
                     For Each nv As String In newval
                         index += 1
@@ -161,11 +161,11 @@ Partial Public Class frmMain
             Dim tfcpos As Integer = 0
             Dim tbcpos As Integer = 0
             Dim cti As Integer = 0
-            For Each str As String In arrEmlColumns
-                If Not IsDBNull(row(str)) Then
-                    If row(str) <> "" Then
+            For Each emlColumn As String In arrEmlColumns
+                If Not IsDBNull(row(emlColumn)) Then
+                    If row(emlColumn) <> "" Then
                         Try
-                            Dim strMessageRFC822 As String = row(str).ToString
+                            Dim strMessageRFC822 As String = row(emlColumn).ToString
                             Dim dEmailDetails As EmailDetails = CdoWrapper.GetMessageDetails(strMessageRFC822)
 
                             ' The first source column with a message fills eml_subject, the next
@@ -190,7 +190,7 @@ Partial Public Class frmMain
 
                             ' The raw message is cleared only after all four values were
                             ' extracted.
-                            row(str) = ""
+                            row(emlColumn) = ""
                         Catch ex As Exception
                             WriteErrorLog(ex.ToString)
                         End Try
@@ -205,11 +205,11 @@ Partial Public Class frmMain
         Dim arrHtmlColumns As String() = strHtmlColumns.Split(",")
         For Each row As DataRow In dt.Rows
             Dim ctr As Integer = 0
-            For Each str As String In arrHtmlColumns
-                If Not IsDBNull(row(str)) Then
-                    If row(str) <> "" Then
+            For Each htmlColumn As String In arrHtmlColumns
+                If Not IsDBNull(row(htmlColumn)) Then
+                    If row(htmlColumn) <> "" Then
                         Try
-                            Dim strHtml As String = row(str).ToString
+                            Dim strHtml As String = row(htmlColumn).ToString
                             Dim strPlainText As String = CdoWrapper.HtmlToPlainText(strHtml)
                             Dim NewCol As String = "html_as_text" + IIf(ctr = 0, "", ("_" & ctr.ToString))
                             AddColValue(row, NewCol, strPlainText)

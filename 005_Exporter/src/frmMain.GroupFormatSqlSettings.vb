@@ -102,12 +102,12 @@ Partial Public Class frmMain
 
 
                             Dim newDrFunc As DataRow = funcTable.NewRow
-                            Dim val As String
+                            Dim funcValue As String
 
-                            val = GetExpressionValue(sFuncCol, drCurr)
+                            funcValue = GetExpressionValue(sFuncCol, drCurr)
 
-                            If IsNumeric(val) Then
-                                newDrFunc("pivotValues") = CDec(val)
+                            If IsNumeric(funcValue) Then
+                                newDrFunc("pivotValues") = CDec(funcValue)
                             Else
                                 newDrFunc("pivotValues") = 0
                             End If

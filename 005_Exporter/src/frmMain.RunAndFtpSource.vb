@@ -249,12 +249,12 @@ Partial Public Class frmMain
                     counter += 1
                 Next
             Else
-                Dim X As Integer = 0
+                Dim iProfile As Integer = 0
                 ReDim exportArray(args.Length - 2)
                 ' Index 0 is the executable path, so config names start at index 1.
                 For i As Integer = 1 To args.Length - 1
-                    exportArray(X) = args(i)
-                    X += 1
+                    exportArray(iProfile) = args(i)
+                    iProfile += 1
                 Next
             End If
             backProcess.RunWorkerAsync()
@@ -366,8 +366,8 @@ Partial Public Class frmMain
             ' file already there.
             Dim FileNm As String = AppDomain.CurrentDomain.BaseDirectory & GetSettings("ftp_source_file_name", "")
 
-            Dim Arr() As Byte = ftp.DownloadByteArray(GetSettings("ftp_source_file_name", ""))
-            File.WriteAllBytes(FileNm, Arr)
+            Dim fileBytes() As Byte = ftp.DownloadByteArray(GetSettings("ftp_source_file_name", ""))
+            File.WriteAllBytes(FileNm, fileBytes)
             Return FileNm
         Catch ftpExcp As EnterpriseDT.Net.Ftp.FTPException
             ' FTP reply 550 means the file is unavailable, which is treated as nothing to download
