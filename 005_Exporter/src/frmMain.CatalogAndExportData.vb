@@ -203,7 +203,6 @@ Partial Public Class frmMain
                             ' and B attaches the filter to A and B.
                             Dim uniqueFilters2 As DataTable = writeTable.DefaultView.ToTable(True, sCatName)
 
-                            Dim cu As Integer = uniqueFilters2.Rows.Count
                             Array.Resize(objCreateSingleFilter.FilterMainCategoryIds, uniqueFilters2.Rows.Count)
 
                             Dim iCatCount As Integer = 0

@@ -187,10 +187,7 @@ Partial Public Class frmMain
             End If
         End If
 
-        Dim dt1 As DataTable
-        dt1 = gpAdapter1.GetDataTable()
-
-        Return dt1
+        Return gpAdapter1.GetDataTable()
     End Function
 
 

@@ -316,11 +316,7 @@ Partial Public Class frmMain
                         ' DBNull becomes an empty field.
                         If (Not IsDBNull(row(col.ColumnName))) Then objValue = CStr(row(col.ColumnName)) Else objValue = ""
 
-                        Dim tmpVal As String = objValue
-                        tmpVal = HandleReverseCols(tmpVal, col, row, reverseCols, reverseColsEng, reverseColsHeb)
-                        If (Not objValue = tmpVal) Then
-                            objValue = tmpVal
-                        End If
+                        objValue = HandleReverseCols(objValue, col, row, reverseCols, reverseColsEng, reverseColsHeb)
 
                         If Not chrRemove = "" Then
                             Dim remelist As String() = chrRemove.Split(",")
@@ -375,18 +371,17 @@ Partial Public Class frmMain
                         If Not strPathValues = "" Then
                             If col.ColumnName <> tableID And col.ColumnName <> mainkeycol And col.ColumnName <> secondArykeycol And col.ColumnName <> hiddencol Then
 
-                                Dim colName1 As String = GetValidCsvValue(col.ColumnName, qualifier, sepChar)
+                                Dim csvColName As String = GetValidCsvValue(col.ColumnName, qualifier, sepChar)
                                 ' objValue is already quoted and escaped above.
-                                Dim objValue1 As String = objValue
 
                                 If (Not col.ColumnName = mainkeycol And Not col.ColumnName = secondArykeycol And Not col.ColumnName = hiddencol) Then
                                     sbLineKeyVal.Append(keyValSeparator)
                                     keyValSeparator = GetSettings("key_val_separator", "~")
 
 
-                                    sbLineKeyVal.Append(colName1)
+                                    sbLineKeyVal.Append(csvColName)
                                     sbLineKeyVal.Append(keyValSeparator)
-                                    sbLineKeyVal.Append(objValue1)
+                                    sbLineKeyVal.Append(objValue)
                                 End If
                             End If
                         End If
