@@ -176,7 +176,7 @@ Partial Public Class frmMain
         End If
 
         If GetSettings("text_qualifier_in", "") = "" Then
-            gpAdapter1.TextQualifier = CChar(Chr(34))
+            gpAdapter1.TextQualifier = ControlChars.Quote
         Else
             ' "null" is checked before GetQualifier, so the word itself is never used as a
             ' qualifier.
@@ -289,7 +289,7 @@ Partial Public Class frmMain
         End If
 
         If GetSettings("text_qualifier_in", "") = "" Then
-            gpAdapter1.TextQualifier = CChar(Chr(34))
+            gpAdapter1.TextQualifier = ControlChars.Quote
         Else
             If GetSettings("text_qualifier_in", "") = "null" Then
                 gpAdapter1.TextQualifier = CChar("")
@@ -378,9 +378,9 @@ Partial Public Class frmMain
                     gpAdapter1.MaxBufferSize = CInt(GetSettings("maxbuffer", ""))
                 End If
 
-                gpAdapter1.TextQualifier = CType("""", Char)
+                gpAdapter1.TextQualifier = """"c
                 If GetSettings("text_qualifier_in", "") = "" Then
-                    gpAdapter1.TextQualifier = CType("""", Char)
+                    gpAdapter1.TextQualifier = """"c
                 Else
                     If GetSettings("text_qualifier_in", "") = "null" Then
                         gpAdapter1.TextQualifier = CType("", Char)

@@ -184,7 +184,7 @@ Partial Public Class frmMain
                 WriteDebugLog("running from remote server")
                 Dim strB64 As String = args(1)
                 strB64 = strB64.Substring(3, strB64.Length - 3)
-                Dim file As String = System.Text.ASCIIEncoding.UTF8.GetString(Convert.FromBase64String(strB64))
+                Dim file As String = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(strB64))
                 WriteDebugLog("config file name is : " + file)
 
                 Dim ds As New DataSet
@@ -313,8 +313,8 @@ Partial Public Class frmMain
         Else
             ' Nobody is listening
         End If
-        ' With no listener this returns False, because 0 converts to False.
-        Return 0
+        ' With no listener this returns False.
+        Return False
     End Function
 
     Private Function DeleteFromFtp() As String

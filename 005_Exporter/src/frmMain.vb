@@ -74,13 +74,13 @@ Partial Public Class frmMain
 
         Dim csvEncoding As System.Text.Encoding
 
-        ' Local runs write in the system ANSI code page (UnicodeEncoding.Default is the inherited
-        ' Encoding.Default) and server runs write UTF-8. A non-empty encoding-out overrides both
-        ' and must be a name Encoding.GetEncoding accepts, or it throws.
+        ' Local runs write in the system ANSI code page (Encoding.Default) and server runs write
+        ' UTF-8. A non-empty encoding-out overrides both and must be a name Encoding.GetEncoding
+        ' accepts, or it throws.
         If (Not RunFromWebService) Then
-            csvEncoding = System.Text.UnicodeEncoding.Default
+            csvEncoding = System.Text.Encoding.Default
         Else
-            csvEncoding = System.Text.UnicodeEncoding.UTF8
+            csvEncoding = System.Text.Encoding.UTF8
         End If
 
         If (Not GetSettings("encoding-out", "") = "") Then
