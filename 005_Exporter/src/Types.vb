@@ -1,7 +1,7 @@
-' Namespace-level types frmMain uses and no file of the first commit declares. Values and shapes
-' come from their uses: statusCodes is shown in 006's progress bar (0..100, ErrorStop -1),
-' GPAPILoginResponse follows GPCommon.Main's 1..4 login codes, APICodes.Success is the API's 0,
-' and the JSON classes carry the field names the web API reads and writes.
+' Namespace-level types frmMain uses. Values and shapes come from their uses: statusCodes is
+' shown in 006's progress bar (0..100, ErrorStop -1), GPAPILoginResponse follows GPCommon.Main's
+' 1..4 login codes, APICodes.Success is the API's 0, and the JSON classes carry the field names
+' the web API reads and writes.
 
 Public Enum statusCodes
     Begin = 0

@@ -1,5 +1,5 @@
 ''' <summary>
-''' The run plumbing around the first commit's code: the login worker hands over to
+''' The run plumbing around the export code: the login worker hands over to
 ''' ProcessAllFiles, backProcess runs each profile named in exportArray, and its end starts
 ''' Timer1, whose tick ends the program. The log goes to log4net, logText/logLine and the
 ''' window; a host such as 006's wizard hands in outerBackProcess to get the progress reports.
