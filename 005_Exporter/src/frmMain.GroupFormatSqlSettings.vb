@@ -27,7 +27,7 @@ Partial Public Class frmMain
             Dim sGroups As String = GetSettings("func_groupby_cols")
             Dim sFuncCol As String = GetSettings("func_col")
             Dim dvOrg As DataView
-            Dim coll As New Collection
+            Dim doneGroups As New Collection
 
 
             ' Sorting the view by the group columns lets FindRows below take one key value per
@@ -45,9 +45,9 @@ Partial Public Class frmMain
 
                 Dim arrGroups As String() = sGroups.Split(",")
                 ' Object keys: rows holding null in a group column form one group.
-                Dim arr(arrGroups.Length - 1) As Object
+                Dim arrKeys(arrGroups.Length - 1) As Object
                 Dim sFilter As String = ""
-                Dim sTemp As String = ""
+                Dim sSeparator As String = ""
 
 
                 For iGroups As Integer = 0 To arrGroups.Length - 1
@@ -61,22 +61,22 @@ Partial Public Class frmMain
 
                     ' The group key is the group values joined by commas, e.g. "North,2" for
                     ' Region North and Year 2.
-                    sFilter += sTemp
+                    sFilter += sSeparator
                     sFilter += drOrg(arrGroups(iGroups))
-                    arr(iGroups) = drOrg(arrGroups(iGroups))
+                    arrKeys(iGroups) = drOrg(arrGroups(iGroups))
 
-                    sTemp = ","
+                    sSeparator = ","
                 Next
 
                 ' Each group is computed once, on its first row, and that result is written to
                 ' every row in the group.
-                If coll.Contains(sFilter) = False Then
+                If doneGroups.Contains(sFilter) = False Then
                     WriteDebugLog("calculating group: " + sFilter)
-                    coll.Add(sFilter, sFilter)
+                    doneGroups.Add(sFilter, sFilter)
 
                     Dim dvRowsCol As DataRowView()
 
-                    dvRowsCol = dvOrg.FindRows(arr)
+                    dvRowsCol = dvOrg.FindRows(arrKeys)
 
                     If dvRowsCol.Length > 0 Then
                         Dim funcTable As New DataTable("temp_func")
@@ -177,11 +177,11 @@ Partial Public Class frmMain
     ''' </summary>
     Private Sub ColsToRows()
         Try
-            Dim arr() As String = sColToRows.Split(",")
+            Dim arrParts() As String = sColToRows.Split(",")
 
-            Dim iFirstCol As Integer = CInt(arr(0))
-            Dim sHeaderTitle As String = arr(1)
-            Dim sColHeaderTitle As String = arr(2)
+            Dim iFirstCol As Integer = CInt(arrParts(0))
+            Dim sHeaderTitle As String = arrParts(1)
+            Dim sColHeaderTitle As String = arrParts(2)
             Dim MyNewPivotTable As New DataTable()
             For Each oldDr As DataRow In curTable.Rows
                 For i As Integer = iFirstCol - 1 To curTable.Columns.Count - 1

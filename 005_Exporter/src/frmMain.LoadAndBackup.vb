@@ -320,7 +320,7 @@ Partial Public Class frmMain
             ' The schema is cloned after the date, expression and join columns are added to the
             ' first batch, so every batch is copied into these columns by name.
             curTable = dttemp.Clone
-            Dim ibbulk As Integer = gpAdapter1.SkipStartingDataRows
+            Dim iSkipRows As Integer = gpAdapter1.SkipStartingDataRows
             ' If the first batch is empty, the loop never runs and curTable stays an empty clone.
             While dttemp.Rows.Count > 0
 
@@ -393,8 +393,8 @@ Partial Public Class frmMain
                 ' second pass skips 1000 and reads 1000, the third skips 2000, and so on. The loop ends when a
                 ' read returns no rows.
                 gpAdapter1.MaxRows = iBulk
-                ibbulk = ibbulk + iBulk
-                gpAdapter1.SkipStartingDataRows = ibbulk
+                iSkipRows = iSkipRows + iBulk
+                gpAdapter1.SkipStartingDataRows = iSkipRows
 
 
                 dttemp = gpAdapter1.GetDataTable()

@@ -154,14 +154,14 @@ Partial Public Class frmMain
     Private Function GetSqlFromRow(ByVal strSQL As String, ByVal row As DataRow) As String
         Dim sTmp As String
         Dim sb As New System.Text.StringBuilder
-        Dim arr As String()
+        Dim words As String()
 
         ' A placeholder must be a whole space-separated token. A single space is appended after
         ' every token, including the last one.
-        arr = strSQL.Split(New Char() {" "c})
+        words = strSQL.Split(New Char() {" "c})
 
         Dim s As String
-        For Each s In arr
+        For Each s In words
 
             If s.IndexOf("$$$") = 0 Then
                 sTmp = s.Substring(3, s.LastIndexOf("$$$") - 3)
@@ -204,11 +204,11 @@ Partial Public Class frmMain
         Dim view As DataView
         ' Blank and failed values become "" in text mode and 0 otherwise, so numeric pivots always
         ' receive a decimal-compatible value.
-        Dim iBlank As String
+        Dim sBlank As String
         If GetSettings("pivot_text", "") = "1" Then
-            iBlank = ""
+            sBlank = ""
         Else
-            iBlank = "0"
+            sBlank = "0"
         End If
 
         Dim sKeyString As String
@@ -324,9 +324,9 @@ Partial Public Class frmMain
 
                     Try
                         pivotValue = GetExpressionValue(colPivotValues, rows(currentRow).Row)
-                        If pivotValue = "" Then pivotValue = iBlank
+                        If pivotValue = "" Then pivotValue = sBlank
                     Catch ex As Exception
-                        pivotValue = iBlank
+                        pivotValue = sBlank
                     End Try
 
                     Dim pvRow As DataRow = currentTable.NewRow()
@@ -345,13 +345,13 @@ Partial Public Class frmMain
                             If Not IsDBNull(dt.Rows(0).Item("pivotValues")) Then
                                 sourceRow.Item("##" & sPivotMap & "##" & sname) = dt.Rows(0).Item("pivotValues")
                             Else
-                                sourceRow.Item("##" & sPivotMap & "##" & sname) = iBlank
+                                sourceRow.Item("##" & sPivotMap & "##" & sname) = sBlank
                             End If
                         Else
                             If Not IsDBNull(dt.Rows(0).Item(pivotFunc(f) & "Col")) Then
                                 sourceRow.Item("##" & sPivotMap & "##" & sname & "_" & pivotFunc(f)) = dt.Rows(0).Item(pivotFunc(f) & "Col")
                             Else
-                                sourceRow.Item("##" & sPivotMap & "##" & sname & "_" & pivotFunc(f)) = iBlank
+                                sourceRow.Item("##" & sPivotMap & "##" & sname & "_" & pivotFunc(f)) = sBlank
                             End If
                         End If
                     Next
@@ -368,9 +368,9 @@ Partial Public Class frmMain
 
                 For y = 0 To pivotFunc.Length - 1
                     If pivotFunc(y).ToLower = "top" Then
-                        If IsDBNull(sourceRow.Item("##" & sPivotMap & "##" & pivotCount(i))) Then sourceRow.Item("##" & sPivotMap & "##" & pivotCount(i)) = iBlank
+                        If IsDBNull(sourceRow.Item("##" & sPivotMap & "##" & pivotCount(i))) Then sourceRow.Item("##" & sPivotMap & "##" & pivotCount(i)) = sBlank
                     Else
-                        If IsDBNull(sourceRow.Item("##" & sPivotMap & "##" & pivotCount(i) & "_" & pivotFunc(y))) Then sourceRow.Item("##" & sPivotMap & "##" & pivotCount(i) & "_" & pivotFunc(y)) = iBlank
+                        If IsDBNull(sourceRow.Item("##" & sPivotMap & "##" & pivotCount(i) & "_" & pivotFunc(y))) Then sourceRow.Item("##" & sPivotMap & "##" & pivotCount(i) & "_" & pivotFunc(y)) = sBlank
                     End If
 
                 Next
