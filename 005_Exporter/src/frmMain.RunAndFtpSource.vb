@@ -64,7 +64,6 @@ Partial Public Class frmMain
 
         ' Only mapping rows flagged is_const='1' become constant columns.
         Dim dvConst As New DataView(ExportObjecMapping, "is_const='1'", "", DataViewRowState.CurrentRows)
-        Dim i As Int32 = 1
         For Each r As DataRowView In dvConst
             Dim newColName As String
             If r.Row.Item("new_col_name") <> "" Then
