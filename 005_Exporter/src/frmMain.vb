@@ -531,7 +531,7 @@ Partial Public Class frmMain
             For Each reverseitem As String In revesereColsArray
                 If col.ColumnName = reverseitem Then
                     If sValToAppend.IndexOf(" "c) > -1 Then
-                        Dim sCharArr As String() = sValToAppend.Split(CChar(" "))
+                        Dim sCharArr As String() = sValToAppend.Split(" "c)
 
                         sValToAppend = ""
 
