@@ -43,22 +43,22 @@ Partial Public Class frmMain
 
             Dim objCreateCategories As New APICreateMainCategories()
             Dim dsChanger As New DataSet()
-            Dim pExportObjectMapping As DataTable
+            Dim dtMapping As DataTable
 
             ' The field is filled by ExportData. Without it, the mapping comes from the
             ' changer.xml table named by CurrentFile, whose target column is wrnty.
             If pExportObjecMapping Is Nothing Then
                 dsChanger.ReadXml(strPath & "\changer.xml")
-                pExportObjectMapping = dsChanger.Tables.Item(CurrentFile)
-                pExportObjectMapping.Columns.Add("bellatro", GetType(String), "wrnty")
+                dtMapping = dsChanger.Tables.Item(CurrentFile)
+                dtMapping.Columns.Add("bellatro", GetType(String), "wrnty")
             Else
-                pExportObjectMapping = pExportObjecMapping
+                dtMapping = pExportObjecMapping
             End If
 
-            If pExportObjectMapping.Rows.Count > 0 Then
+            If dtMapping.Rows.Count > 0 Then
                 ' Find and FindRows on this view search the bellatro column, which ExportData adds
                 ' as a copy of the target column, and the changer.xml branch above as one of wrnty.
-                Dim dvNewMapping As New DataView(pExportObjectMapping, "", "bellatro", DataViewRowState.CurrentRows)
+                Dim dvNewMapping As New DataView(dtMapping, "", "bellatro", DataViewRowState.CurrentRows)
                 Dim row_idx As Integer = dvNewMapping.Find(key:="MainCategory")
 
                 If row_idx > -1 Then
@@ -126,22 +126,22 @@ Partial Public Class frmMain
         processStatus = statusCodes.CreatingFilters
 
         Dim dsChanger As New DataSet()
-        Dim pExportObjectMapping As DataTable
+        Dim dtMapping As DataTable
         Dim dvNewMapping As DataView
         Dim foundRows As DataRowView()
 
         If pExportObjecMapping Is Nothing Then
             dsChanger.ReadXml(strPath & "\changer.xml")
-            pExportObjectMapping = dsChanger.Tables.Item(CurrentFile)
-            pExportObjectMapping.Columns.Add("bellatro", GetType(String), "wrnty")
+            dtMapping = dsChanger.Tables.Item(CurrentFile)
+            dtMapping.Columns.Add("bellatro", GetType(String), "wrnty")
             ' GetMappedSourceByTarget reads target and source: wrnty, and the column name after the change.
-            pExportObjectMapping.Columns.Add("target", GetType(String), "wrnty")
-            pExportObjectMapping.Columns.Add("source", GetType(String), "new")
+            dtMapping.Columns.Add("target", GetType(String), "wrnty")
+            dtMapping.Columns.Add("source", GetType(String), "new")
         Else
-            pExportObjectMapping = pExportObjecMapping
+            dtMapping = pExportObjecMapping
         End If
 
-        dvNewMapping = New DataView(pExportObjectMapping, "", "bellatro", DataViewRowState.CurrentRows)
+        dvNewMapping = New DataView(dtMapping, "", "bellatro", DataViewRowState.CurrentRows)
         WriteInfoLog("mapping rows found: " + dvNewMapping.Count.ToString)
         ' Every mapping row whose target is Filter(Property) names a source column to build
         ' filters from.
@@ -259,7 +259,7 @@ Partial Public Class frmMain
                 iFilterCount = iFilterCount + 1
 
 
-                sIsMappedCol = Main.GetMappedSourceByTarget("InStockQuantity", pExportObjectMapping, "")
+                sIsMappedCol = Main.GetMappedSourceByTarget("InStockQuantity", dtMapping, "")
                 If sIsMappedCol <> "" Then
                     bIsMapingToInStockExists = curTable.Columns.Contains(sIsMappedCol)
                     If bIsMapingToInStockExists = True Then
@@ -275,7 +275,7 @@ Partial Public Class frmMain
                     End If
                 End If
 
-                sIsMappedCol = Main.GetMappedSourceByTarget("Price", pExportObjectMapping, "")
+                sIsMappedCol = Main.GetMappedSourceByTarget("Price", dtMapping, "")
                 If sIsMappedCol <> "" Then
                     bIsMapingToPriceExists = curTable.Columns.Contains(sIsMappedCol)
                     If bIsMapingToPriceExists = True Then
