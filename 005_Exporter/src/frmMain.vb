@@ -43,31 +43,31 @@ Partial Public Class frmMain
 
         Dim writer As StreamWriter
         Dim keyValWriter As StreamWriter = Nothing
-        Dim valToReplace As String
+        Dim dataFile As String
 
         Dim writtenFile As String = ""
 
         If RunFromWebService Then
-            valToReplace = pWebServiceFileName
+            dataFile = pWebServiceFileName
         Else
             ' ToString("s") gives yyyy-MM-ddTHH:mm:ss, which becomes yyyy-MM-dd_HHmmss, a form
             ' allowed in Windows file names.
-            valToReplace = GetSettings("prefix", "") + DateTime.Now.ToString("s").Replace("T", "_").Replace(":", "") + "_" + GetSettings("filename", "")
+            dataFile = GetSettings("prefix", "") + DateTime.Now.ToString("s").Replace("T", "_").Replace(":", "") + "_" + GetSettings("filename", "")
         End If
 
         ' isStaticFile ends up True only when staticfile is empty.
         If (Not staticfile = "") Then
-            valToReplace = staticfile
+            dataFile = staticfile
 
         Else
             isStaticFile = True
         End If
 
         If RunFromWebService Then
-            writtenFile = valToReplace
+            writtenFile = dataFile
             WriteInfoLog("running on server. file : " & writtenFile)
         Else
-            writtenFile = strPath & valToReplace
+            writtenFile = strPath & dataFile
             WriteInfoLog("running on local desktop. file : " & writtenFile)
         End If
 
@@ -100,9 +100,9 @@ Partial Public Class frmMain
 
             Dim strModifiedDataPath As String
             If RunFromWebService Then
-                strModifiedDataPath = valToReplace
+                strModifiedDataPath = dataFile
             Else
-                strModifiedDataPath = strPath & valToReplace
+                strModifiedDataPath = strPath & dataFile
             End If
 
             ' The key/value file sits beside the data file with "key_val_" prefixed: out\data.csv
@@ -413,10 +413,10 @@ Partial Public Class frmMain
             keyValWriter.Close()
         End If
 
-        ' From here on, valToReplace and strPathValues hold what CompressFile returns, and those
+        ' From here on, dataFile and strPathValues hold what CompressFile returns, and those
         ' names are copied and uploaded.
         If (GetSettings("makezip", "") = "1") Then
-            valToReplace = CompressFile(valToReplace)
+            dataFile = CompressFile(dataFile)
             If (Not strPathValues = "") Then
                 strPathValues = CompressFile(strPathValues)
             End If
@@ -426,17 +426,17 @@ Partial Public Class frmMain
 
         InvokeProcessStatus(statusCodes.WritingCSV, logText)
 
-        Dim tempVal As String = valToReplace
+        Dim backupName As String = dataFile
 
         ' On an exit request the files are already written, but nothing is copied or uploaded.
         If InvokeCheckExit() Then
-            Return valToReplace
+            Return dataFile
         End If
 
         ' This runs before the key/value swap below, so the copy is of the data file or its zip,
         ' overwriting any existing file.
         If RunFromWebService Then
-            System.IO.File.Copy(valToReplace, pWebServiceFileStaticName, True)
+            System.IO.File.Copy(dataFile, pWebServiceFileStaticName, True)
         End If
 
         ' With a key/value file, that file replaces the data file as the one uploaded and
@@ -444,37 +444,37 @@ Partial Public Class frmMain
         ' data file, under strPath.
         If (Not strPathValues = "") Then
             pWebServiceFileName = strPathValues
-            valToReplace = If(RunFromWebService, strPathValues, Path.Combine(Path.GetDirectoryName(valToReplace), "key_val_" & Path.GetFileName(valToReplace)))
+            dataFile = If(RunFromWebService, strPathValues, Path.Combine(Path.GetDirectoryName(dataFile), "key_val_" & Path.GetFileName(dataFile)))
         End If
 
         If (Not IsDoNotSend) Then
 
             If (GetSettings("is_new_api", "") = "1") Then
 
-                InvokeProcessStatus(statusCodes.WritingCSV, "uploading through the NEW API..file name: " & valToReplace)
+                InvokeProcessStatus(statusCodes.WritingCSV, "uploading through the NEW API..file name: " & dataFile)
                 ' It returns the debug zip's path or Nothing, so the file is backed up under its own name.
-                UploadWithNewApi(valToReplace, Me.DataTypeAsString)
+                UploadWithNewApi(dataFile, Me.DataTypeAsString)
 
             Else
 
                 ' The previous API is also used whenever no FTP user is set. ".csv" is appended to
                 ' its result before HandleFileAfterUpload.
                 If (GetSettings("webapi", "") = "1") Or (GetSettings("user", "") = "") Then
-                    InvokeProcessStatus(statusCodes.WritingCSV, "uploading through the previous API..file name: " & valToReplace)
-                    tempVal = UploadWithApi(valToReplace, Me.DataTypeAsString) & ".csv"
+                    InvokeProcessStatus(statusCodes.WritingCSV, "uploading through the previous API..file name: " & dataFile)
+                    backupName = UploadWithApi(dataFile, Me.DataTypeAsString) & ".csv"
                 Else
-                    InvokeProcessStatus(statusCodes.WritingCSV, "uploading through FTP..file name: " & valToReplace)
-                    tempVal = upload(valToReplace)
+                    InvokeProcessStatus(statusCodes.WritingCSV, "uploading through FTP..file name: " & dataFile)
+                    backupName = upload(dataFile)
                 End If
 
             End If
 
             ' Only a server run's name is a full path; a local one is under strPath, as writtenFile is.
-            HandleFileAfterUpload(valToReplace, tempVal, RunFromWebService)
+            HandleFileAfterUpload(dataFile, backupName, RunFromWebService)
         End If
 
         ' Returns the local upload source, not the remote name.
-        Return valToReplace
+        Return dataFile
     End Function
 
     ''' <summary>
