@@ -203,17 +203,17 @@ Partial Public Class frmMain
         'and place the file endcoding option
         If RunFromWebService = False Then
             If GetSettings("encoding-out", "") = "" Then
-                Dim my_str As String
+                Dim csvText As String
                 ' With no encoding-out set, the file is read in the system's default ANSI code
                 ' page and re-encoded as UTF-8 before sending.
-                my_str = Encoding.Default.GetString(bytes)
-                bytes = Encoding.UTF8.GetBytes(my_str)
+                csvText = Encoding.Default.GetString(bytes)
+                bytes = Encoding.UTF8.GetBytes(csvText)
                 strCSVData = Encoding.UTF8.GetString(bytes)
 
             ElseIf GetSettings("encoding-out", "").ToLower <> "utf-8" Then
-                Dim my_str As String
-                my_str = Encoding.GetEncoding(GetSettings("encoding-out", "")).GetString(bytes)
-                bytes = Encoding.UTF8.GetBytes(my_str)
+                Dim csvText As String
+                csvText = Encoding.GetEncoding(GetSettings("encoding-out", "")).GetString(bytes)
+                bytes = Encoding.UTF8.GetBytes(csvText)
                 strCSVData = Encoding.UTF8.GetString(bytes)
 
             Else
