@@ -43,44 +43,44 @@ Partial Public Class frmMain
 
         Dim writer As StreamWriter
         Dim keyValWriter As StreamWriter = Nothing
-        Dim valToReplace As String
+        Dim dataFile As String
 
         Dim writtenFile As String = ""
 
         If RunFromWebService Then
-            valToReplace = pWebServiceFileName
+            dataFile = pWebServiceFileName
         Else
             ' ToString("s") gives yyyy-MM-ddTHH:mm:ss, which becomes yyyy-MM-dd_HHmmss, a form
             ' allowed in Windows file names.
-            valToReplace = GetSettings("prefix", "") + DateTime.Now.ToString("s").Replace("T", "_").Replace(":", "") + "_" + GetSettings("filename", "")
+            dataFile = GetSettings("prefix", "") + DateTime.Now.ToString("s").Replace("T", "_").Replace(":", "") + "_" + GetSettings("filename", "")
         End If
 
         ' isStaticFile ends up True only when staticfile is empty.
         If (Not staticfile = "") Then
-            valToReplace = staticfile
+            dataFile = staticfile
 
         Else
             isStaticFile = True
         End If
 
         If RunFromWebService Then
-            writtenFile = valToReplace
+            writtenFile = dataFile
             WriteInfoLog("running on server. file : " & writtenFile)
         Else
-            writtenFile = strPath & valToReplace
+            writtenFile = strPath & dataFile
             WriteInfoLog("running on local desktop. file : " & writtenFile)
         End If
 
 
         Dim csvEncoding As System.Text.Encoding
 
-        ' Local runs write in the system ANSI code page (UnicodeEncoding.Default is the inherited
-        ' Encoding.Default) and server runs write UTF-8. A non-empty encoding-out overrides both
-        ' and must be a name Encoding.GetEncoding accepts, or it throws.
+        ' Local runs write in the system ANSI code page (Encoding.Default) and server runs write
+        ' UTF-8. A non-empty encoding-out overrides both and must be a name Encoding.GetEncoding
+        ' accepts, or it throws.
         If (Not RunFromWebService) Then
-            csvEncoding = System.Text.UnicodeEncoding.Default
+            csvEncoding = System.Text.Encoding.Default
         Else
-            csvEncoding = System.Text.UnicodeEncoding.UTF8
+            csvEncoding = System.Text.Encoding.UTF8
         End If
 
         If (Not GetSettings("encoding-out", "") = "") Then
@@ -90,7 +90,7 @@ Partial Public Class frmMain
         ' An existing file of this name is overwritten.
         writer = New StreamWriter(writtenFile, False, csvEncoding)
         Dim columnSep, sHeader, sHeaderValue As String
-        Dim tkSupport As Boolean
+        Dim skipColumn As Boolean
         Dim sbLine As System.Text.StringBuilder
         Dim sbLineKeyVal As System.Text.StringBuilder
         Dim newColName As String
@@ -100,9 +100,9 @@ Partial Public Class frmMain
 
             Dim strModifiedDataPath As String
             If RunFromWebService Then
-                strModifiedDataPath = valToReplace
+                strModifiedDataPath = dataFile
             Else
-                strModifiedDataPath = strPath & valToReplace
+                strModifiedDataPath = strPath & dataFile
             End If
 
             ' The key/value file sits beside the data file with "key_val_" prefixed: out\data.csv
@@ -146,7 +146,7 @@ Partial Public Class frmMain
 
         columnSep = ""
 
-        tkSupport = False
+        skipColumn = False
         sbLine = New System.Text.StringBuilder()
         sbLineKeyVal = New System.Text.StringBuilder()
 
@@ -172,28 +172,28 @@ Partial Public Class frmMain
             curDataView.Sort = GetSettings("orderby", "")
         End If
 
-        ' tkSupport True means the column is left out: byte-array columns always, plus names in
+        ' skipColumn True means the column is left out: byte-array columns always, plus names in
         ' removecols and RemoveCols.
         For Each col As DataColumn In table.Columns
-            tkSupport = False
+            skipColumn = False
             If col.DataType.ToString = "System.Byte[]" Then
-                tkSupport = True
+                skipColumn = True
             End If
             If removeColsSetting <> "" Then
                 Dim removelist As String() = removeColsSetting.Split(",")
                 For Each removeitem As String In removelist
                     If col.ColumnName = removeitem Then
-                        tkSupport = True
+                        skipColumn = True
                     End If
                 Next
             End If
             For Each removeitem As String In Me.RemoveCols
                 If col.ColumnName = removeitem Then
-                    tkSupport = True
+                    skipColumn = True
                 End If
             Next
 
-            If (Not tkSupport) Then
+            If (Not skipColumn) Then
                 newColName = col.ColumnName
 
                 ' chrRemove is a comma-separated list of character codes; "9,34" strips tabs and
@@ -291,36 +291,32 @@ Partial Public Class frmMain
                 ' sepChar from the header or the previous row.
                 columnSep = ""
                 For Each col As DataColumn In table.Columns
-                    tkSupport = False
+                    skipColumn = False
                     If col.DataType.ToString = "System.Byte[]" Then
-                        tkSupport = True
+                        skipColumn = True
                     End If
                     If removeColsSetting <> "" Then
                         Dim removelist As String() = removeColsSetting.Split(",")
                         For Each removeitem As String In removelist
                             If col.ColumnName = removeitem Then
-                                tkSupport = True
+                                skipColumn = True
                             End If
                         Next
                     End If
                     For Each removeitem As String In Me.RemoveCols
                         If col.ColumnName = removeitem Then
-                            tkSupport = True
+                            skipColumn = True
                         End If
                     Next
 
-                    If (Not tkSupport) Then
+                    If (Not skipColumn) Then
 
                         objValue = ""
 
                         ' DBNull becomes an empty field.
                         If (Not IsDBNull(row(col.ColumnName))) Then objValue = CStr(row(col.ColumnName)) Else objValue = ""
 
-                        Dim tmpVal As String = objValue
-                        tmpVal = HandleReverseCols(tmpVal, col, row, reverseCols, reverseColsEng, reverseColsHeb)
-                        If (Not objValue = tmpVal) Then
-                            objValue = tmpVal
-                        End If
+                        objValue = HandleReverseCols(objValue, col, row, reverseCols, reverseColsEng, reverseColsHeb)
 
                         If Not chrRemove = "" Then
                             Dim remelist As String() = chrRemove.Split(",")
@@ -375,18 +371,17 @@ Partial Public Class frmMain
                         If Not strPathValues = "" Then
                             If col.ColumnName <> tableID And col.ColumnName <> mainkeycol And col.ColumnName <> secondArykeycol And col.ColumnName <> hiddencol Then
 
-                                Dim colName1 As String = GetValidCsvValue(col.ColumnName, qualifier, sepChar)
+                                Dim csvColName As String = GetValidCsvValue(col.ColumnName, qualifier, sepChar)
                                 ' objValue is already quoted and escaped above.
-                                Dim objValue1 As String = objValue
 
                                 If (Not col.ColumnName = mainkeycol And Not col.ColumnName = secondArykeycol And Not col.ColumnName = hiddencol) Then
                                     sbLineKeyVal.Append(keyValSeparator)
                                     keyValSeparator = GetSettings("key_val_separator", "~")
 
 
-                                    sbLineKeyVal.Append(colName1)
+                                    sbLineKeyVal.Append(csvColName)
                                     sbLineKeyVal.Append(keyValSeparator)
-                                    sbLineKeyVal.Append(objValue1)
+                                    sbLineKeyVal.Append(objValue)
                                 End If
                             End If
                         End If
@@ -418,10 +413,10 @@ Partial Public Class frmMain
             keyValWriter.Close()
         End If
 
-        ' From here on, valToReplace and strPathValues hold what CompressFile returns, and those
+        ' From here on, dataFile and strPathValues hold what CompressFile returns, and those
         ' names are copied and uploaded.
         If (GetSettings("makezip", "") = "1") Then
-            valToReplace = CompressFile(valToReplace)
+            dataFile = CompressFile(dataFile)
             If (Not strPathValues = "") Then
                 strPathValues = CompressFile(strPathValues)
             End If
@@ -431,17 +426,17 @@ Partial Public Class frmMain
 
         InvokeProcessStatus(statusCodes.WritingCSV, logText)
 
-        Dim tempVal As String = valToReplace
+        Dim backupName As String = dataFile
 
         ' On an exit request the files are already written, but nothing is copied or uploaded.
         If InvokeCheckExit() Then
-            Return valToReplace
+            Return dataFile
         End If
 
         ' This runs before the key/value swap below, so the copy is of the data file or its zip,
         ' overwriting any existing file.
         If RunFromWebService Then
-            System.IO.File.Copy(valToReplace, pWebServiceFileStaticName, True)
+            System.IO.File.Copy(dataFile, pWebServiceFileStaticName, True)
         End If
 
         ' With a key/value file, that file replaces the data file as the one uploaded and
@@ -449,37 +444,37 @@ Partial Public Class frmMain
         ' data file, under strPath.
         If (Not strPathValues = "") Then
             pWebServiceFileName = strPathValues
-            valToReplace = If(RunFromWebService, strPathValues, Path.Combine(Path.GetDirectoryName(valToReplace), "key_val_" & Path.GetFileName(valToReplace)))
+            dataFile = If(RunFromWebService, strPathValues, Path.Combine(Path.GetDirectoryName(dataFile), "key_val_" & Path.GetFileName(dataFile)))
         End If
 
         If (Not IsDoNotSend) Then
 
             If (GetSettings("is_new_api", "") = "1") Then
 
-                InvokeProcessStatus(statusCodes.WritingCSV, "uploading through the NEW API..file name: " & valToReplace)
+                InvokeProcessStatus(statusCodes.WritingCSV, "uploading through the NEW API..file name: " & dataFile)
                 ' It returns the debug zip's path or Nothing, so the file is backed up under its own name.
-                UploadWithNewApi(valToReplace, Me.DataTypeAsString)
+                UploadWithNewApi(dataFile, Me.DataTypeAsString)
 
             Else
 
                 ' The previous API is also used whenever no FTP user is set. ".csv" is appended to
                 ' its result before HandleFileAfterUpload.
                 If (GetSettings("webapi", "") = "1") Or (GetSettings("user", "") = "") Then
-                    InvokeProcessStatus(statusCodes.WritingCSV, "uploading through the previous API..file name: " & valToReplace)
-                    tempVal = UploadWithApi(valToReplace, Me.DataTypeAsString) & ".csv"
+                    InvokeProcessStatus(statusCodes.WritingCSV, "uploading through the previous API..file name: " & dataFile)
+                    backupName = UploadWithApi(dataFile, Me.DataTypeAsString) & ".csv"
                 Else
-                    InvokeProcessStatus(statusCodes.WritingCSV, "uploading through FTP..file name: " & valToReplace)
-                    tempVal = upload(valToReplace)
+                    InvokeProcessStatus(statusCodes.WritingCSV, "uploading through FTP..file name: " & dataFile)
+                    backupName = upload(dataFile)
                 End If
 
             End If
 
             ' Only a server run's name is a full path; a local one is under strPath, as writtenFile is.
-            HandleFileAfterUpload(valToReplace, tempVal, RunFromWebService)
+            HandleFileAfterUpload(dataFile, backupName, RunFromWebService)
         End If
 
         ' Returns the local upload source, not the remote name.
-        Return valToReplace
+        Return dataFile
     End Function
 
     ''' <summary>
@@ -536,7 +531,7 @@ Partial Public Class frmMain
             For Each reverseitem As String In revesereColsArray
                 If col.ColumnName = reverseitem Then
                     If sValToAppend.IndexOf(" "c) > -1 Then
-                        Dim sCharArr As String() = sValToAppend.Split(CChar(" "))
+                        Dim sCharArr As String() = sValToAppend.Split(" "c)
 
                         sValToAppend = ""
 

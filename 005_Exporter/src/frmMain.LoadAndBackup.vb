@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Text
-Imports Exporter.GPCommon
 Imports GenericParsing
 
 Partial Public Class frmMain
@@ -14,30 +13,30 @@ Partial Public Class frmMain
 #End Region
     Private Sub RemoveRestOfColumns(sFile As String, bToRemove As Boolean)
 
-        Dim bbbb As New DataSet()
-        Dim muappings As DataTable
+        Dim dsChanger As New DataSet()
+        Dim mappings As DataTable
         If RunFromWebService Then
-            muappings = pChangerTable
+            mappings = pChangerTable
         Else
-            bbbb.ReadXml(strPath & "\changer.xml")
-            muappings = bbbb.Tables(CurrentFile)
+            dsChanger.ReadXml(strPath & "\changer.xml")
+            mappings = dsChanger.Tables(CurrentFile)
         End If
         ' curTable must already exist; an empty table is loaded first so its column names can be
         ' checked.
         If curTable.Rows.Count = 0 Then LoadToTable(sFile)
 
-        Dim col3 As New Collection
+        Dim unmappedCols As New Collection
         ' Find searches the sort column, so the view must be sorted on "new". Find returns -1 for
         ' names not in the mapping.
-        Dim dv2 As New DataView(muappings, "", "new", DataViewRowState.CurrentRows)
+        Dim dvMapping As New DataView(mappings, "", "new", DataViewRowState.CurrentRows)
         For Each curCol As DataColumn In curTable.Columns
-            Dim bContinue As Boolean = False
-            Dim iRow As Integer = dv2.Find(curCol.ColumnName)
+            Dim bIsMapped As Boolean = False
+            Dim iRow As Integer = dvMapping.Find(curCol.ColumnName)
             If iRow > -1 Then
-                bContinue = True
+                bIsMapped = True
             End If
-            If Not bContinue Then
-                col3.Add(curCol, curCol.ColumnName)
+            If Not bIsMapped Then
+                unmappedCols.Add(curCol, curCol.ColumnName)
             End If
 
         Next
@@ -47,7 +46,7 @@ Partial Public Class frmMain
         RemoveCols = New Collection
 
 
-        For Each item In col3
+        For Each item In unmappedCols
             ' Each name is added separately, so one failure is logged without losing the rest.
             Try
                 RemoveCols.Add(DirectCast(item, System.Data.DataColumn).ColumnName)
@@ -177,7 +176,7 @@ Partial Public Class frmMain
         End If
 
         If GetSettings("text_qualifier_in", "") = "" Then
-            gpAdapter1.TextQualifier = CChar(Chr(34))
+            gpAdapter1.TextQualifier = ControlChars.Quote
         Else
             ' "null" is checked before GetQualifier, so the word itself is never used as a
             ' qualifier.
@@ -188,10 +187,7 @@ Partial Public Class frmMain
             End If
         End If
 
-        Dim dt1 As DataTable
-        dt1 = gpAdapter1.GetDataTable()
-
-        Return dt1
+        Return gpAdapter1.GetDataTable()
     End Function
 
 
@@ -293,7 +289,7 @@ Partial Public Class frmMain
         End If
 
         If GetSettings("text_qualifier_in", "") = "" Then
-            gpAdapter1.TextQualifier = CChar(Chr(34))
+            gpAdapter1.TextQualifier = ControlChars.Quote
         Else
             If GetSettings("text_qualifier_in", "") = "null" Then
                 gpAdapter1.TextQualifier = CChar("")
@@ -324,7 +320,7 @@ Partial Public Class frmMain
             ' The schema is cloned after the date, expression and join columns are added to the
             ' first batch, so every batch is copied into these columns by name.
             curTable = dttemp.Clone
-            Dim ibbulk As Integer = gpAdapter1.SkipStartingDataRows
+            Dim iSkipRows As Integer = gpAdapter1.SkipStartingDataRows
             ' If the first batch is empty, the loop never runs and curTable stays an empty clone.
             While dttemp.Rows.Count > 0
 
@@ -382,9 +378,9 @@ Partial Public Class frmMain
                     gpAdapter1.MaxBufferSize = CInt(GetSettings("maxbuffer", ""))
                 End If
 
-                gpAdapter1.TextQualifier = CType("""", Char)
+                gpAdapter1.TextQualifier = """"c
                 If GetSettings("text_qualifier_in", "") = "" Then
-                    gpAdapter1.TextQualifier = CType("""", Char)
+                    gpAdapter1.TextQualifier = """"c
                 Else
                     If GetSettings("text_qualifier_in", "") = "null" Then
                         gpAdapter1.TextQualifier = CType("", Char)
@@ -397,8 +393,8 @@ Partial Public Class frmMain
                 ' second pass skips 1000 and reads 1000, the third skips 2000, and so on. The loop ends when a
                 ' read returns no rows.
                 gpAdapter1.MaxRows = iBulk
-                ibbulk = ibbulk + iBulk
-                gpAdapter1.SkipStartingDataRows = ibbulk
+                iSkipRows = iSkipRows + iBulk
+                gpAdapter1.SkipStartingDataRows = iSkipRows
 
 
                 dttemp = gpAdapter1.GetDataTable()

@@ -63,9 +63,8 @@ Partial Public Class frmMain
         End If
 
         ' Only mapping rows flagged is_const='1' become constant columns.
-        Dim ds As New DataView(ExportObjecMapping, "is_const='1'", "", DataViewRowState.CurrentRows)
-        Dim i As Int32 = 1
-        For Each r As DataRowView In ds
+        Dim dvConst As New DataView(ExportObjecMapping, "is_const='1'", "", DataViewRowState.CurrentRows)
+        For Each r As DataRowView In dvConst
             Dim newColName As String
             If r.Row.Item("new_col_name") <> "" Then
                 newColName = r.Row.Item("new_col_name")
@@ -184,7 +183,7 @@ Partial Public Class frmMain
                 WriteDebugLog("running from remote server")
                 Dim strB64 As String = args(1)
                 strB64 = strB64.Substring(3, strB64.Length - 3)
-                Dim file As String = System.Text.ASCIIEncoding.UTF8.GetString(Convert.FromBase64String(strB64))
+                Dim file As String = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(strB64))
                 WriteDebugLog("config file name is : " + file)
 
                 Dim ds As New DataSet
@@ -244,17 +243,17 @@ Partial Public Class frmMain
                 counter = 0
                 ReDim exportArray(dsettingsTable.Tables(0).Rows.Count - 1)
                 WriteInfoLog("Processing all files on FileSettings.xml:  ")
-                For Each strRow As DataRow In dsettingsTable.Tables(0).Rows
-                    exportArray(counter) = strRow("name")
+                For Each profileRow As DataRow In dsettingsTable.Tables(0).Rows
+                    exportArray(counter) = profileRow("name")
                     counter += 1
                 Next
             Else
-                Dim X As Integer = 0
+                Dim iProfile As Integer = 0
                 ReDim exportArray(args.Length - 2)
                 ' Index 0 is the executable path, so config names start at index 1.
                 For i As Integer = 1 To args.Length - 1
-                    exportArray(X) = args(i)
-                    X += 1
+                    exportArray(iProfile) = args(i)
+                    iProfile += 1
                 Next
             End If
             backProcess.RunWorkerAsync()
@@ -313,8 +312,8 @@ Partial Public Class frmMain
         Else
             ' Nobody is listening
         End If
-        ' With no listener this returns False, because 0 converts to False.
-        Return 0
+        ' With no listener this returns False.
+        Return False
     End Function
 
     Private Function DeleteFromFtp() As String
@@ -366,8 +365,8 @@ Partial Public Class frmMain
             ' file already there.
             Dim FileNm As String = AppDomain.CurrentDomain.BaseDirectory & GetSettings("ftp_source_file_name", "")
 
-            Dim Arr() As Byte = ftp.DownloadByteArray(GetSettings("ftp_source_file_name", ""))
-            File.WriteAllBytes(FileNm, Arr)
+            Dim fileBytes() As Byte = ftp.DownloadByteArray(GetSettings("ftp_source_file_name", ""))
+            File.WriteAllBytes(FileNm, fileBytes)
             Return FileNm
         Catch ftpExcp As EnterpriseDT.Net.Ftp.FTPException
             ' FTP reply 550 means the file is unavailable, which is treated as nothing to download
